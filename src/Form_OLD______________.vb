@@ -18,7 +18,7 @@ Public Class Form_OLD_Классификатор
             ' All paths share one parent, so the sort orders the folder names.
             Array.Sort(A_Dir)
             For i = 0 To A_Dir.Length - 1
-                God = A_Dir(i).Substring(A_Dir(i).LastIndexOf("\") + 1)
+                God = A_Dir(i).Substring(A_Dir(i).LastIndexOfAny("\/".ToCharArray) + 1)
                 God = F_Str(God, "_", s_Dir_MES)
                 If IsNumeric(God) And IsNumeric(s_Dir_MES) Then
                     Combo_Box.Items.Add(God & "_" & s_Dir_MES)

@@ -42,7 +42,7 @@ Public Class Form_Классификатор
             Array.Sort(aFiles)
             For i = 1 To aFiles.Length - 1
                 sValue = aFiles(i).ToUpper
-                sValue = sValue.Substring(sValue.LastIndexOf("\"))
+                sValue = sValue.Substring(sValue.LastIndexOfAny("\/".ToCharArray))
                 F_Str(sValue, "SHIF", sValue)
                 sValue = F_Str(sValue, ".", sIni)
                 ' Each combo entry must be the text between "SHIF" and the extension, because

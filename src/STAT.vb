@@ -572,7 +572,7 @@ Public Class STAT
         For i_ = 0 To a_Dat.Length - 1
             ' The window title shows the archive folder being compared; it is restored from s_0
             ' after the loop.
-            s_ = a_Dat(i_) : Me.Text = s_.Substring(s_.LastIndexOf("\") + 1)
+            s_ = a_Dat(i_) : Me.Text = s_.Substring(s_.LastIndexOfAny("\/".ToCharArray) + 1)
             Dim a_File() As String = Directory.GetFiles(s_, "*.??")
             If a_File.Length > 0 Then
                 Array.Sort(a_File)
@@ -584,7 +584,7 @@ Public Class STAT
                     ' 3-character code (3), e.g. "\DAT_1503.001". g_Dir_Dat is joined directly in
                     ' front, so it must not end with a backslash.
                     s_LocServer = g_Dir_Dat & s_LocServer.Substring(s_LocServer.LastIndexOf("\DAT"), 13)
-                    s_ = sTXT.Substring(sTXT.LastIndexOf("\") + 1)
+                    s_ = sTXT.Substring(sTXT.LastIndexOfAny("\/".ToCharArray) + 1)
                     sLoc_File = s_LocServer & "\" & s_
                     If File.Exists(sLoc_File) Then
                         ' The last 3 characters of the live folder name are that code, e.g. "001".

@@ -51,7 +51,7 @@ Public Class STAT_ChCod
                 ' Only subfolders whose upper-cased name is longer than "DAT_" and starts with it
                 ' become nodes. These nodes are the work list for Change_Cod.
                 For Each t In Directory.GetDirectories(Dir_CodO)
-                    i = t.LastIndexOf("\")
+                    i = t.LastIndexOfAny("\/".ToCharArray)
                     t = t.Substring(i + 1).ToUpper
                     If t.Length > 4 Then
                         If t.Substring(0, 4) = "DAT_" Then
@@ -96,7 +96,7 @@ Public Class STAT_ChCod
                 If a.Length > 0 Then
                     For i = 0 To a.GetUpperBound(0)
                         d = a(i)
-                        poz = d.LastIndexOf("\")
+                        poz = d.LastIndexOfAny("\/".ToCharArray)
                         f_ = d.Substring(poz + 1)
                         Button1.Text = f_
                         s = f_.Substring(0, f_.IndexOf("."))
@@ -269,7 +269,7 @@ Public Class STAT_ChCod
 
             If Not Change_Cod_ Then
                 For Each File_Dat_In In a_File
-                    i = File_Dat_In.LastIndexOf("\")
+                    i = File_Dat_In.LastIndexOfAny("\/".ToCharArray)
                     s_Name = File_Dat_In.Substring(i + 1)
                     s_Ext = s_Name.Substring(s_Name.IndexOf(".") + 1)    'расширение файлу
                     Button1.Text = s_Name

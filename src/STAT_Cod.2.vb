@@ -821,7 +821,7 @@ Partial Module STAT_Cod
         For K = 0 To a_File.GetUpperBound(0)
             s_NN = a_File(K)
 
-            s_Poz = s_NN.LastIndexOf("\")
+            s_Poz = s_NN.LastIndexOfAny("\/".ToCharArray)
             s_NN = s_NN.Substring(s_Poz + 1)
 
             A_AddS(a_R, s_NN)
@@ -909,7 +909,7 @@ Partial Module STAT_Cod
                 s_Name = Mid(s_NN, i_Poz + 1)
                 s_Name = s_Name.ToUpper
                 If s_Name = ".PSP" Then
-                    i_Poz = s_NN.LastIndexOf("\")
+                    i_Poz = s_NN.LastIndexOfAny("\/".ToCharArray)
                     ' i_Poz + 2 starts just after the backslash, and the next line drops ".PSP".
                     ' "C:\R\- 7 - новый запрос.PSP" becomes "- 7 - новый запрос".
                     s_NN_File = Mid(s_NN, i_Poz + 2)

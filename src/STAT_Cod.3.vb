@@ -72,7 +72,7 @@ Partial Module STAT_Cod
 #End Region 'Создание запроса (old_stile)
 
 #Region "Определение базового периода"
-    Public Function Found_BasePer(ByRef a_Form(), _
+    Public Function Found_BasePer(ByRef a_Form() As Object, _
                          ByVal s_YYYY As String, _
                          ByVal s_MM As String, _
                          ByVal s_FFF As String, _
@@ -110,8 +110,8 @@ Partial Module STAT_Cod
 #End Region 'Определение базового периода
 
 #Region "Определение структуры раздела"
-    Public Function F_A_RR_Summ(ByRef a_Form(), _
-                        ByRef a_RR(), _
+    Public Function F_A_RR_Summ(ByRef a_Form() As Object, _
+                        ByRef a_RR() As Object, _
                         ByVal s_FFF As String, _
                         ByRef s_BasePer As String) As Boolean
         Dim ii As Integer
@@ -146,7 +146,7 @@ Partial Module STAT_Cod
         If Not IO.File.Exists(FILE_PASP_OLD) Then
             GoTo END_Function
         End If
-        INPUT = FILE_PASP_OLD.Substring(FILE_PASP_OLD.LastIndexOf("\") + 1)
+        INPUT = FILE_PASP_OLD.Substring(FILE_PASP_OLD.LastIndexOfAny("\/".ToCharArray) + 1)
         INPUT = INPUT.Substring(0, INPUT.Length - 4)
         INPUT = InputBox$("ВВЕДИТЕ НОВОЕ ИМЯ", _
                          "Переименование запроса.", INPUT)
@@ -269,7 +269,7 @@ End_Function:
         End If
         PAR = TREE_NODE.Tag
 
-        i = PAR.LastIndexOf("\") + 1
+        i = PAR.LastIndexOfAny("\/".ToCharArray) + 1
         PAR1 = PAR.Substring(i)
         PAR1 = InputBox$(PAR1, "Введите новое название раздела", PAR1)
         PAR1 = PAR1.Trim
@@ -318,7 +318,7 @@ end_Function:
 #End Region 'Редактирование запроса
 
 #Region "Проверка наличия параметра в секции"
-    Public Function In_A_Cnf(ByRef a_Cnf(), _
+    Public Function In_A_Cnf(ByRef a_Cnf() As Object, _
                                ByVal s_Par As String, _
                                ByVal s_Section As String) As Boolean
         Dim i As Integer
@@ -423,7 +423,7 @@ end_Function:
             GoTo end_Function
         End If
         Dir = O_Node.Tag
-        i = Dir.LastIndexOf("\") + 1
+        i = Dir.LastIndexOfAny("\/".ToCharArray) + 1
         Folder = Dir.Substring(i)
         b_Dir = F_Dir(STAT.g_A_CNF, "PASP")
         Folder_New = b_Dir & "\ARCHIVE"
@@ -554,7 +554,7 @@ end_F_A_Cnf:
 #End Region 'Добавление строки в массив строк
 
 #Region "Определение структуры раздела"
-    Private Function F_A_RR(ByRef a_RR(), ByVal s_Txt As String, _
+    Private Function F_A_RR(ByRef a_RR() As Object, ByVal s_Txt As String, _
                            ByVal s_Dir As String) As Boolean
         Dim RR(2) As Integer
         Dim COD_INI As Integer

@@ -18,7 +18,7 @@ Partial Module STAT_Cod
 
         For Each s_Find In Directory.GetDirectories(s_Dir)
 
-            i_Poz = s_Find.LastIndexOf("\")
+            i_Poz = s_Find.LastIndexOfAny("\/".ToCharArray)
             ' The +2 skips the backslash and turns the zero-based index into Mid's one-based
             ' start.
             s_Node_Scan = Mid(s_Find, i_Poz + 2)
@@ -70,7 +70,7 @@ Partial Module STAT_Cod
         ' This is the path without its extension, used to look for a template with the same base
         ' name.
         s_Scan_File = s_File.Substring(0, i_Poz)
-        i = s_File.LastIndexOf("\")
+        i = s_File.LastIndexOfAny("\/".ToCharArray)
         s_Print = Mid(s_File, i + 2)
         ' Drops the last four characters, the length of ".PSP".
         s_Print = Mid(s_Print, 1, s_Print.Length - 4)
@@ -317,7 +317,7 @@ Partial Module STAT_Cod
 
         FFF_Name = False
 
-        s_M = s_Dir.Substring(s_Dir.LastIndexOf("\") + 1).ToUpper
+        s_M = s_Dir.Substring(s_Dir.LastIndexOfAny("\/".ToCharArray) + 1).ToUpper
 
         ' The expected folder name is "DAT_" + YYMM + "." + a three-digit form code, exactly 12
         ' characters. Menu_DELPodr and F_Percent build the same pattern.
@@ -412,7 +412,7 @@ Partial Module STAT_Cod
 
         If System.IO.Directory.Exists(s_Dir) Then
             For Each ss In Directory.GetDirectories(s_Dir)
-                i = ss.LastIndexOf("\")
+                i = ss.LastIndexOfAny("\/".ToCharArray)
                 sss = Mid(ss, i + 2)
                 ' Catalogue folders are named YYYY_MM.FFF, 11 characters in all: four-digit year,
                 ' underscore, two-digit month, dot, three-digit form code.

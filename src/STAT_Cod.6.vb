@@ -186,7 +186,7 @@ Partial Module STAT_Cod
 
             If s_Path.Length > 0 Then
                 s_FName = s_Path(0)
-                s_Parm = s_FName.Substring(s_FName.LastIndexOf("\") + 1)
+                s_Parm = s_FName.Substring(s_FName.LastIndexOfAny("\/".ToCharArray) + 1)
                 s_Parm = s_Parm.Substring(0, s_Parm.IndexOf("."))
 
                 ' Periods compare as strings, so START and STOP names must be six digits like the
@@ -202,7 +202,7 @@ Partial Module STAT_Cod
 
                 If s_Path.Length > 0 Then
                     s_FName = s_Path(0)
-                    s_Parm = s_FName.Substring(s_FName.LastIndexOf("\") + 1)
+                    s_Parm = s_FName.Substring(s_FName.LastIndexOfAny("\/".ToCharArray) + 1)
                     s_Parm = s_Parm.Substring(0, s_Parm.IndexOf("."))
 
                     If s_Parm < s_YYMM Then
@@ -238,7 +238,7 @@ Partial Module STAT_Cod
             i_MM = CInt(STAT.Text_MM.Text)
 
             s_FName = s_Path(0)
-            s_Parm = s_FName.Substring(s_FName.LastIndexOf("\") + 1)
+            s_Parm = s_FName.Substring(s_FName.LastIndexOfAny("\/".ToCharArray) + 1)
             s_Parm = s_Parm.Substring(0, s_Parm.LastIndexOf("."))
             ' Commas and single or double spaces all become commas, so "3 6,9" becomes "3,6,9".
             ' The name is cut at its last dot.
@@ -395,7 +395,7 @@ Partial Module STAT_Cod
 
         If s_Lab.Length > 0 Then
             s_Path = s_Lab(0)
-            s_Path = s_Path.Substring(s_Path.LastIndexOf("\") + 1)
+            s_Path = s_Path.Substring(s_Path.LastIndexOfAny("\/".ToCharArray) + 1)
             s_Path = s_Path.Substring(0, s_Path.IndexOf("."))
 
             If IsNumeric(s_Path) And s_Path.Length = 6 Then
@@ -581,7 +581,7 @@ Partial Module STAT_Cod
 
         ' The expected name is FFF_YYMM.RR.ext: "12_2301.03.TXT" gives form "12", base period
         ' "202301" and section 3.
-        s_Data = s_File.Substring(s_File.LastIndexOf("\") + 1)
+        s_Data = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
         s_FFF = F_Str(s_Data, "_", s_Data)
 
         If s_FFF.Length > 0 Then

@@ -210,7 +210,7 @@ Partial Module STAT_Cod
                 For i_F = 0 To a_Dir_F.Length - 1
 
                     Dim sFileO As String = a_Dir_F(i_F)
-                    Dim sFileA As String = s_Dir_ARQI & "\" & sFileO.Substring(sFileO.LastIndexOf("\") + 1)
+                    Dim sFileA As String = s_Dir_ARQI & "\" & sFileO.Substring(sFileO.LastIndexOfAny("\/".ToCharArray) + 1)
 
                     Try
                         ' Existing archive copies are overwritten, so re-running the same archive

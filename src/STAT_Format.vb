@@ -21,7 +21,7 @@ Public Class STAT_Format
         If a_Dir.Length > 0 Then
             Array.Sort(a_Dir)
             For j = 0 To a_Dir.GetUpperBound(0)
-                s_Dir = a_Dir(j).ToUpper() : i = s_Dir.LastIndexOf("\")
+                s_Dir = a_Dir(j).ToUpper() : i = s_Dir.LastIndexOfAny("\/".ToCharArray)
                 s = s_Dir.Substring(i + 1) : s_cod = "" : s = F_Str(s, ".", s_cod)
                 If IsNumeric(s_cod) Then
                     s_year_mon = "" : s = F_Str(s, "DAT_", s_year_mon)
@@ -137,7 +137,7 @@ Public Class STAT_Format
         V_Format_ = False
         a_F = IO.Directory.GetFiles(s_Dir, "*." & N_Char(N_Razdel))
         For i = 0 To a_F.GetUpperBound(0)
-            s_Razdel = "" : s_Strok = a_F(i).Trim() : s_Strok = s_Strok.Substring(s_Strok.LastIndexOf("\") + 1)
+            s_Razdel = "" : s_Strok = a_F(i).Trim() : s_Strok = s_Strok.Substring(s_Strok.LastIndexOfAny("\/".ToCharArray) + 1)
             Dim s_key As String = F_Str(s_Strok, ".", s_Strok)
             If IsNumeric(s_key) Then
                 Index = A_Scan(a_Reg, s_key)

@@ -539,7 +539,7 @@ Partial Public Class Stat_LoadDD
 
         Dim s_Ext As String
         '-----------------------------------------------------------------------
-        s_FFF = s_File.Substring(s_File.LastIndexOf("\") + 1)
+        s_FFF = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
         s_Cod = F_Str(s_FFF, "_", s)
         ' Val keeps only the leading number and turns it back into text, so "007" becomes "7" and
         ' a non-numeric code becomes "0".

@@ -132,7 +132,7 @@ Partial Public Class Stat_LoadDD
             For ii = 0 To a_Names.Length - 1
                 ' Names are read as "<key>_<rest>": the numeric key comes before the first "_",
                 ' and the label comes after the last "-" of the rest, without the extension.
-                s_Per = a_Names(ii).Substring(a_Names(ii).LastIndexOf("\") + 1)
+                s_Per = a_Names(ii).Substring(a_Names(ii).LastIndexOfAny("\/".ToCharArray) + 1)
                 s_Per = STAT_Cod.F_Str(s_Per, "_", sys).ToString.Trim
                 If s_Per.Length > 0 Then
                     If IsNumeric(s_Per) Then
@@ -182,7 +182,7 @@ Partial Public Class Stat_LoadDD
 
                     For jj = 0 To a_Names.GetUpperBound(0)
                         node_file = New TreeNode
-                        node_file.Text = a_Names(jj).Substring(a_Names(jj).LastIndexOf("\") + 1)
+                        node_file.Text = a_Names(jj).Substring(a_Names(jj).LastIndexOfAny("\/".ToCharArray) + 1)
                         ' Tag keeps the full path, while Text shows only the file name.
                         node_file.Tag = a_Names(jj)
                         node_otch.Nodes.Add(node_file)

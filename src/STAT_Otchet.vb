@@ -189,7 +189,7 @@ Public Class STAT_Otchet
         a_RR = Nothing
         For ii = 0 To a_Dir.GetUpperBound(0)
             s_Path = a_Dir(ii)
-            i_ID = s_Path.LastIndexOf("\")
+            i_ID = s_Path.LastIndexOfAny("\/".ToCharArray)
             s_Path = s_Path.Substring(i_ID + 1)
 
             i_ID = s_Path.IndexOf(".")
@@ -479,7 +479,7 @@ Public Class STAT_Otchet
         a_RR = Nothing
         For ii = 0 To a_Dir.GetUpperBound(0)
             s_Path = a_Dir(ii)
-            i_ID = s_Path.LastIndexOf("\")
+            i_ID = s_Path.LastIndexOfAny("\/".ToCharArray)
             s_Path = s_Path.Substring(i_ID + 1)
 
             i_ID = s_Path.IndexOf(".")
@@ -604,7 +604,7 @@ Public Class STAT_Otchet
         If a_File.Length > 0 Then
             For ii = 0 To a_File.Length - 1
                 s_File = a_File(ii)
-                s_File = s_File.Substring(s_File.LastIndexOf("\") + 1)
+                s_File = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
                 s_File = s_File.Substring(0, s_File.IndexOf("."))
                 If IsNumeric(s_File) Then
                     If IsNothing(a_Cod) Then
@@ -725,7 +725,7 @@ Public Class STAT_Otchet
             ' earlier substitutions are kept.
             If Not i_Error Or i_File = a_HTM.GetUpperBound(0) Then
                 s_File_Out = a_HTM(i_File)
-                s_SS = s_File_Out.Substring(s_File_Out.LastIndexOf("\") + 1)
+                s_SS = s_File_Out.Substring(s_File_Out.LastIndexOfAny("\/".ToCharArray) + 1)
                 s_Reg = Name_Reg(STAT.g_A_Reg, s_Cod)
                 ' For example template "a.htm", form "001", year "2014", month "03" gives "<export
                 ' dir>\001_1403 - <region> - a.htm".

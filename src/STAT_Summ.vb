@@ -150,7 +150,7 @@ Public Class STAT_Summ
             s = a_Files(i)
             ' The unit code is the text between the last "\" and the first "."; each code is
             ' listed once, however many sections it submitted.
-            s = s.Substring(s.LastIndexOf("\") + 1)
+            s = s.Substring(s.LastIndexOfAny("\/".ToCharArray) + 1)
             s = s.Substring(0, s.IndexOf("."))
 
             If A_ScanS(aa, s) = -1 Then
@@ -699,7 +699,7 @@ Public Class STAT_Summ
                         'Выбираем коды предприятий территории, суммируем данные по разделу.
                         For j_ = 0 To s_Path_File.GetUpperBound(0)
                             s_WC = s_Path_File(j_)
-                            i_POSk = s_WC.LastIndexOf("\")
+                            i_POSk = s_WC.LastIndexOfAny("\/".ToCharArray)
                             s_WC = s_WC.Substring(i_POSk + 1)
                             i_POSk = s_WC.IndexOf(".")
 

@@ -249,7 +249,7 @@ Partial Public Class STAT_VV
         For k = 0 To a.GetUpperBound(0)
 
             s = a(k)
-            l = s.LastIndexOf("\")
+            l = s.LastIndexOfAny("\/".ToCharArray)
             s = s.Substring(l + 1)
 
             l = s.IndexOf(".")

@@ -249,7 +249,7 @@ Partial Public Class STAT_VV
             If a_File_Reg.Length > 0 Then
                 For iRow = 0 To a_File_Reg.Length - 1
                     s_File = a_File_Reg(iRow)
-                    s_File = s_File.Substring(s_File.LastIndexOf("\") + 1)
+                    s_File = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
                     a_File_Reg(iRow) = s_File
                 Next
 
@@ -646,7 +646,7 @@ Partial Public Class STAT_VV
                                         ss = a_Inf(iSt)
                                         ' The Substring keeps the leading backslash, so it
                                         ' joins straight onto the folder path.
-                                        ss2 = s_Dir_Files & ss.Substring(ss.LastIndexOf("\"))
+                                        ss2 = s_Dir_Files & ss.Substring(ss.LastIndexOfAny("\/".ToCharArray))
                                         Try
                                             ' Overwriting lets a repeated export replace the
                                             ' files from an earlier run.

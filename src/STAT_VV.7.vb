@@ -469,7 +469,7 @@ Partial Public Class STAT_VV
 
                         For i = 0 To a_.Length - 1
                             s_FFF = a_(i)
-                            s_FFF = s_FFF.Substring(s_FFF.LastIndexOf("\") + 1)
+                            s_FFF = s_FFF.Substring(s_FFF.LastIndexOfAny("\/".ToCharArray) + 1)
                             ' Archive folder names come from F_Dir_ARCH_I as "<DAT folder> - <seq>
                             ' (<time>)".
                             s_FFF = F_Str(s_FFF, "." & s_KOD & " - ", s_NN)

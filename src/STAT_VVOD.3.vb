@@ -27,7 +27,7 @@ Partial Public Class STAT_VVOD
                 s_New = ""
                 ll_Poz = 1
                 Do
-                    ll_Temp = InStr(ll_Poz, s_Str, "VV")
+                    ll_Temp = InStr(CInt(ll_Poz), s_Str, "VV")
                     If ll_Temp = 0 Then
                         s_New &= s_Str
                         Exit Do
@@ -304,7 +304,7 @@ Partial Public Class STAT_VVOD
             s_New = ""
             l_Poz = 1
             Do
-                lii = InStr(l_Poz, s_Str, "V")
+                lii = InStr(CInt(l_Poz), s_Str, "V")
                 If lii = 0 Then
                     s_New &= s_Str
                     Exit Do

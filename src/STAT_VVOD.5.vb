@@ -2,22 +2,6 @@ Partial Public Class STAT_VVOD
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Column indices of one link entry. a_Link_Fix is sized by N_LINK_FIX, so the other N_LINK_*
-    ''' values must not exceed it.
-    ''' </summary>
-    Private N_LINK As Integer, N_LINK_FFF As Integer, N_LINK_RR As Integer, _
-            N_LINK_YEAR As Integer, N_LINK_MOUNTH As Integer, _
-            N_POZ_BASE_PER As Integer, N_LINK_FIX As Integer
-    ''' <summary>
-    ''' Column indices of one formula descriptor. a_FF is sized by N_DD_ELEMENT, so it must be the
-    ''' largest of these.
-    ''' </summary>
-    Private N_DD_LEFT As Integer, N_DD_FFF As Integer, N_DD_RR As Integer, _
-            N_DD_YEAR As Integer, N_DD_MOUNTH As Integer, N_DD_COD As Integer, _
-            N_DD_STR As Integer, N_DD_GR As Integer, N_DD_ELEMENT As Integer
-
-
-    ''' <summary>
     ''' Every cell of a_Old is compared with a_DD, so a_DD needs at least as many rows and columns.
     ''' All differences go into one message, numbered from 1: a_Old(0,2) is shown as стр.1 гр.3.
     ''' </summary>

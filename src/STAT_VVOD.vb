@@ -11,6 +11,10 @@ Partial Public Class STAT_VVOD
     Dim g_a_Calc As Object() = Nothing        ' - Расчетные значения
     Dim g_a_N_Str As String() = Nothing       ' - Наименования строк
     Dim g_YYYYMM As String = ""               ' - Дата версии (YYYY+MM)
+    ''' <summary>
+    ''' Column indices of one link entry. a_Link_Fix is sized by N_LINK_FIX, so the other N_LINK_*
+    ''' values must not exceed it.
+    ''' </summary>
     Dim N_LINK As Int32 = 0                   ' - Ссылки на формат 0.0 таблицы [3]
     Dim N_LINK_FFF As Int32 = 1
     Dim N_LINK_RR As Int32 = 2
@@ -21,6 +25,10 @@ Partial Public Class STAT_VVOD
     Dim N_POZ_BASE_PER As Int32 = 5
     '_ Расчет эфф искл фикс пенс по ПЛАТ рессорам - только для декабря
     Dim N_LINK_FIX As Int32 = 6
+    ''' <summary>
+    ''' Column indices of one formula descriptor. a_FF is sized by N_DD_ELEMENT, so it must be the
+    ''' largest of these.
+    ''' </summary>
     Dim N_DD_LEFT As Int32 = 0                ' - Наименования строк для таблицы DD
     Dim N_DD_FFF As Int32 = 1
     Dim N_DD_RR As Int32 = 2

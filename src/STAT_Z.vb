@@ -1031,7 +1031,7 @@ ByRef a_Link() As String, ByVal s_FFF As String, ByVal s_RR As String) As Boolea
         ' Recursively list subdirectories.
         For Each subdir As String In IO.Directory.GetDirectories(s_Dir)
             s_Full = subdir
-            i_Poz = s_Full.LastIndexOf("\")
+            i_Poz = s_Full.LastIndexOfAny("\/".ToCharArray)
             s_Ext = Mid(s_Full, i_Poz + 2)
             new_node = New TreeNode
             new_node.Text = " >> " & s_Ext
@@ -1050,7 +1050,7 @@ ByRef a_Link() As String, ByVal s_FFF As String, ByVal s_RR As String) As Boolea
                 s_Ext = Mid$(s_Full, i_Poz + 1)
                 s_Ext = s_Ext.ToUpper
                 If s_Ext = ".PSP" Then
-                    i_Poz = s_Full.LastIndexOf("\")
+                    i_Poz = s_Full.LastIndexOfAny("\/".ToCharArray)
                     s_Ext = Mid$(s_Full, i_Poz + 2)
                     s_Ext = Mid$(s_Ext, 1, s_Ext.Length - 4)
                     new_node = New TreeNode
@@ -1485,7 +1485,7 @@ ByRef a_Link() As String, ByVal s_FFF As String, ByVal s_RR As String) As Boolea
         a = IO.Directory.GetFiles(ss, "*.STOP")
         If a.Length > 0 Then
             ss = a(0)
-            Max_Period = ss.Substring(ss.LastIndexOf("\") + 1)
+            Max_Period = ss.Substring(ss.LastIndexOfAny("\/".ToCharArray) + 1)
             Max_Period = Max_Period.Substring(0, Max_Period.IndexOf("."))
         End If
     End Function

@@ -36,7 +36,7 @@ Public Class Stat_Copy
             If a_Dir.Length > 0 Then
                 For i = 0 To a_Dir.GetUpperBound(0)
                     s_Item = a_Dir(i)
-                    s_Item_Dir = s_Item.Substring(s_Item.LastIndexOf("\") + 1)
+                    s_Item_Dir = s_Item.Substring(s_Item.LastIndexOfAny("\/".ToCharArray) + 1)
                     ' Folder entries carry the four-character prefix " >> ". Copy_Move recognises
                     ' folders by ">>" and strips exactly four characters. It also removes entries
                     ' by rebuilding this same text.
@@ -48,7 +48,7 @@ Public Class Stat_Copy
             If a_Dir.Length > 0 Then
                 For i = 0 To a_Dir.GetUpperBound(0)
                     s_Item = a_Dir(i)
-                    s_Item_Dir = s_Item.Substring(s_Item.LastIndexOf("\") + 1)
+                    s_Item_Dir = s_Item.Substring(s_Item.LastIndexOfAny("\/".ToCharArray) + 1)
                     ' Cuts the four-character extension, so "A12.PSP" gives "A12". Copy_Move then
                     ' handles every file named "A12" with any extension.
                     s_Item_Dir = s_Item_Dir.Substring(0, s_Item_Dir.Length - 4)
@@ -127,7 +127,7 @@ Public Class Stat_Copy
 
         '*** Директорий
         For Each s_Item1 In System.IO.Directory.GetDirectories(s_Dir)
-            i = s_Item1.LastIndexOf("\")
+            i = s_Item1.LastIndexOfAny("\/".ToCharArray)
             ' Mid is 1-based, so i + 2 starts just after the last backslash: "C:\A\B" has i = 4
             ' and gives "B".
             s_Item2 = Mid(s_Item1, i + 2)

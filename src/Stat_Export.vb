@@ -214,7 +214,7 @@ Public Class Stat_Export
                             j = ss_Name.LastIndexOf(".")
                             If j >= 0 Then
                                 ss_Name = ss_Name.Substring(0, j)
-                                j = ss_Name.LastIndexOf("\")
+                                j = ss_Name.LastIndexOfAny("\/".ToCharArray)
                                 ss_Name = ss_Name.Substring(j + 1)
                                 yes = True
                                 ' Files differing only in extension produce a single node. A_ScanS
@@ -324,7 +324,7 @@ Public Class Stat_Export
         Do
 
             ss_Mm = N_Char(i)
-            j = ss.LastIndexOf("\")
+            j = ss.LastIndexOfAny("\/".ToCharArray)
             ss_In = ss.Substring(j + 1)
 
             ' The report name is the last path segment converted with CInt, so it must be numeric

@@ -205,6 +205,7 @@ Public Class Stat_Imp
         Dim ii_0 As Integer = 0    'пропуск в перевместной нумерации
         Dim [iS] As Integer
         Dim sPR As String
+        Dim io As Integer
 
         For i = 0 To aaa.GetUpperBound(0)
             ' Buffers and counters are reset per table, otherwise rows and numbering would carry

@@ -41,7 +41,7 @@ Public Class Stat_Imp_All_Period
                 ' Only the bare file name is kept. Imp_All_Period later joins the node text back
                 ' onto the IMPORT folder, so node text must stay a bare name. Names with no "_"
                 ' after the first character are not listed.
-                s_NN = s_NN.Substring(s_NN.LastIndexOf("\") + 1)
+                s_NN = s_NN.Substring(s_NN.LastIndexOfAny("\/".ToCharArray) + 1)
                 ' добавление 1 файла
                 If s_NN.IndexOf("_") > 0 Then
                     If b_DIAG Then

@@ -79,7 +79,7 @@ Public Class Stat_Import
                         ' GetFiles returns full paths; only the part after the last backslash is
                         ' shown and later joined back to g_Dir.
                         s_File = a_Files(i_k)
-                        i_Ind = s_File.LastIndexOf("\")
+                        i_Ind = s_File.LastIndexOfAny("\/".ToCharArray)
                         s_File = s_File.Substring(i_Ind + 1)
                         List_Box.Items.Add(s_File)
                     Next

@@ -101,7 +101,7 @@ Partial Public Class Stat_LoadDD
             End While
             ' The file is renamed by copying over any same-named file in the same folder and then
             ' deleting the original. The node's tag follows only if both succeed.
-            If b_Ren = True Then : Dim s_Dir As String = s_File.Substring(0, s_File.LastIndexOf("\")) : Dim s_F As String = s_Dir & "\" & s_Txt : Try : System.IO.File.Copy(s_File, s_F, True) : System.IO.File.Delete(s_File) : Tr.Tag = s_F
+            If b_Ren = True Then : Dim s_Dir As String = s_File.Substring(0, s_File.LastIndexOfAny("\/".ToCharArray)) : Dim s_F As String = s_Dir & "\" & s_Txt : Try : System.IO.File.Copy(s_File, s_F, True) : System.IO.File.Delete(s_File) : Tr.Tag = s_F
                 Catch ex As Exception : MsgBox("Ошибка при переименовании файла !!!", MsgBoxStyle.Critical, s_File) : End Try
             End If
         End If

@@ -394,7 +394,7 @@ Partial Public Class Stat_LoadDD
         If Check_Box.Checked() Then
             If File.Exists(s_File) Then
                 s_Name = s_File
-                i_Pos = s_Name.LastIndexOf("\") : s_Path = s_Name.Substring(0, i_Pos) : s_Dir = s_Name.Substring(0, i_Pos) : s_Name = s_Name.Substring(i_Pos + 1)
+                i_Pos = s_Name.LastIndexOfAny("\/".ToCharArray) : s_Path = s_Name.Substring(0, i_Pos) : s_Dir = s_Name.Substring(0, i_Pos) : s_Name = s_Name.Substring(i_Pos + 1)
                 i_Pos = s_Name.IndexOf("_") : s_FFFFF = "" : s_Folder = F_Str(s_Name, "_", s_FFFFF) : i_Pos = s_FFFFF.IndexOf("_") : s_Name = s_FFFFF
                 ' The file goes to <source dir>\ARCHIVE\<first four characters of the last name
                 ' field>\<YYMM>.

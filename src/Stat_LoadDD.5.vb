@@ -260,7 +260,7 @@ Partial Public Class Stat_LoadDD
             If Not Return_Err Then
                 Dim i_Ud_ As Integer
 
-                i_Ud_ = s_File_Path.LastIndexOf("\")
+                i_Ud_ = s_File_Path.LastIndexOfAny("\/".ToCharArray)
                 s_File_Path = s_File_Path.Substring(i_Ud_ + 1)
 
                 i_Ud_ = s_File_Path.IndexOf("_")
@@ -564,7 +564,7 @@ Partial Public Class Stat_LoadDD
                         i_Val = CInt(s_Dig)
                         ' Section numbers beyond the loaded matrices are skipped.
                         If i_Val <= a_DD.GetUpperBound(0) + 1 Then
-                            x = s_Val.LastIndexOf("\")
+                            x = s_Val.LastIndexOfAny("\/".ToCharArray)
                             If x > 0 Then
                                 s_Dig = s_Val.Substring(x + 1)
                                 Dim A_Val_ As String = Nothing

@@ -19,7 +19,7 @@ Partial Public Class Stat_LoadDD
         s = s_File
         If IO.File.Exists(s_File) Then
             If Not Bad Then
-                i1 = s.LastIndexOf("\")
+                i1 = s.LastIndexOfAny("\/".ToCharArray)
                 s = s.Substring(i1 + 1)
                 i1 = s.IndexOf("_")
                 s_YYMM = ""

@@ -212,7 +212,7 @@ Partial Public Class Stat_LoadDD
                 For i = 0 To a_Files_Podr.GetUpperBound(0)
                     s_Name = a_Files_Podr(i)
                     ' With no backslash, LastIndexOf gives -1, so the whole string is used.
-                    s_Name_Form = s_Name.Substring(s_Name.LastIndexOf("\") + 1)
+                    s_Name_Form = s_Name.Substring(s_Name.LastIndexOfAny("\/".ToCharArray) + 1)
                     ' s_Name_File keeps the full file name for error text, since the F_Str calls
                     ' below work on s_Name_Form.
                     s_Name_File = s_Name_Form

@@ -15,7 +15,7 @@ Module Stat_Log
 
         If IO.Directory.Exists(ss_Dir) Then
             For Each ss_Form In IO.Directory.GetDirectories(ss_Dir)
-                i_Start = ss_Form.LastIndexOf("\")
+                i_Start = ss_Form.LastIndexOfAny("\/".ToCharArray)
                 ' Mid is 1-based, so +2 starts just after the last backslash and leaves the bare
                 ' folder name.
                 ss_Form1 = Mid(ss_Form, i_Start + 2)

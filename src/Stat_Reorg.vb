@@ -48,7 +48,7 @@ Public Class Stat_Reorg
             If A_File.Length > 0 Then
                 For ii = 0 To A_File.GetUpperBound(0)
                     S_Form = A_File(ii)
-                    Sf = S_Form.Substring(S_Form.LastIndexOf("\") + 1)
+                    Sf = S_Form.Substring(S_Form.LastIndexOfAny("\/".ToCharArray) + 1)
                     ' Drops the four characters of ".PSP".
                     Sf = Sf.Substring(0, Sf.Length - 4)
                     .Items.Add(Sf)
@@ -218,7 +218,7 @@ Public Class Stat_Reorg
             For ii = 0 To a_Del.GetUpperBound(0)
                 s_Oldfile = a_Del(ii)
                 ' LastIndexOf keeps the backslash, giving s_Dir + "\name".
-                s_File = s_Dir + s_Oldfile.Substring(s_Oldfile.LastIndexOf("\"))
+                s_File = s_Dir + s_Oldfile.Substring(s_Oldfile.LastIndexOfAny("\/".ToCharArray))
                 Try
                     IO.File.Copy(s_Oldfile, s_File)
                 Catch exErr As Exception
@@ -264,7 +264,7 @@ Public Class Stat_Reorg
 
         If Not Err_All Then
             ' For example, node folder "C:\Q\SALES" gives "...\ARCHIVE\SALES." followed by F_Now.
-            Dir_Prg_From = Dir_Prg_From + Dir_Node.Substring(Dir_Node.LastIndexOf("\")) + "." + STAT_Calc.F_Now
+            Dir_Prg_From = Dir_Prg_From + Dir_Node.Substring(Dir_Node.LastIndexOfAny("\/".ToCharArray)) + "." + STAT_Calc.F_Now
             Try
                 IO.Directory.CreateDirectory(Dir_Prg_From)
             Catch exErr As Exception
@@ -280,7 +280,7 @@ Public Class Stat_Reorg
                 If A_File_Del.Length > 0 Then
                     For ii = 0 To A_File_Del.GetUpperBound(0)
                         StrText = A_File_Del(ii)
-                        NewText = StrText.Substring(StrText.LastIndexOf("\"))
+                        NewText = StrText.Substring(StrText.LastIndexOfAny("\/".ToCharArray))
                         NewText = Dir_Prg_From + NewText
                         Try
                             ' Copy followed by Delete keeps the original whenever the copy fails.

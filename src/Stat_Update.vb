@@ -87,7 +87,7 @@ Public Class Stat_Update
                 Dim i_Dir As Integer
                 For Each s_Dir_Form In System.IO.Directory.GetDirectories(s_Dir)
                     ' Mid is 1-based, so +2 skips the backslash and takes the folder name.
-                    i_Pzs = s_Dir_Form.LastIndexOf("\") : s_AD2 = Mid(s_Dir_Form, i_Pzs + 2)
+                    i_Pzs = s_Dir_Form.LastIndexOfAny("\/".ToCharArray) : s_AD2 = Mid(s_Dir_Form, i_Pzs + 2)
                     ' Folders for which Node_Exist returns True are not added again.
                     If Not STAT_Cod.Node_Exist(o_Node, s_Dir_Form) Then
                         O_Node2 = New System.Windows.Forms.TreeNode : O_Node2.Text = " >> " & s_AD2
@@ -188,7 +188,7 @@ Public Class Stat_Update
         Dim s_Dir As String = CType(o_Node.Tag, String)
         ' The Tag holds the full path; only the last folder name goes through the package-name
         ' checks. The root's Tag ends in "\", so it yields an empty name and fails IsNumeric.
-        s_Dir = s_Dir.Substring(s_Dir.LastIndexOf("\") + 1)
+        s_Dir = s_Dir.Substring(s_Dir.LastIndexOfAny("\/".ToCharArray) + 1)
         ' --------------------------------------------------------
         Dim s_AD1 As String
         Dim s_AD2 As String
