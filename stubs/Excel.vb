@@ -485,9 +485,13 @@ Public Class ExcelRange
                 End Select
             Next
         Next
-        For Each m As CellRangeAddress In Ws.Sh.MergedRegions
+        For Each m As CellRangeAddress In Ws.Sh.MergedRegions.ToList()
             If m.FirstRow >= R1 AndAlso m.LastRow <= R2 AndAlso m.FirstColumn >= C1 AndAlso m.LastColumn <= C2 Then
-                dst.Sh.AddMergedRegion(New CellRangeAddress(m.FirstRow + dr, m.LastRow + dr, m.FirstColumn + dc, m.LastColumn + dc))
+                Dim n As New CellRangeAddress(m.FirstRow + dr, m.LastRow + dr, m.FirstColumn + dc, m.LastColumn + dc)
+                For i As Integer = dst.Sh.NumMergedRegions - 1 To 0 Step -1
+                    If dst.Sh.GetMergedRegion(i).Intersects(n) Then dst.Sh.RemoveMergedRegion(i)
+                Next
+                dst.Sh.AddMergedRegion(n)
             End If
         Next
     End Sub
