@@ -520,7 +520,7 @@ Public Class STAT_Otchet
 
     End Function
 
-    Private Function F_Otchet_DOC(ByVal a_DD() As Object, ByVal s_File_Shb As String, ByVal s_File_New As String) As Boolean
+    Private Function F_Otchet_DOC(ByVal a_DD() As Object, ByVal s_File_Shb As String, ByVal s_File_New As String, ByVal s_Cod As String, ByVal s_MM As String, ByVal s_YYYY As String) As Boolean
         F_Otchet_DOC = False
         Dim a_DD_Dat() As Object
         Dim a_DD_RR() As Object
@@ -551,8 +551,9 @@ Public Class STAT_Otchet
             o_Word.Visible = True
             o_Doc = o_Word.Documents.Open(s_File_New)
 
-            F_Otch_Per(o_Doc)
-            F_Podr(o_Doc)
+            ' The period and unit are those of the report exported, not the main window's.
+            F_Replace_(o_Doc.Range, "отчетный_период", Name_Mes(CInt(s_MM)) & " " & s_YYYY)
+            F_Replace_(o_Doc.Range, "наименование_региона", Name_Reg(STAT.g_A_Reg, s_Cod))
 
             o_Range = o_Doc.Range
 
@@ -979,7 +980,7 @@ Public Class STAT_Otchet
 
                 If System.IO.File.Exists(s_FILE_DOC) Then
                     s_FILE_New = s_Dir & "\" & s_Cod & "_" & s_FFF & "_" & s_YYMM & ".DOC"
-                    F_Otchet_DOC(a_DD, s_FILE_DOC, s_FILE_New)
+                    F_Otchet_DOC(a_DD, s_FILE_DOC, s_FILE_New, s_Cod, s_YYMM.Substring(2, 2), s_YYYY)
                 Else
                     ' Поиск файлов HTML
                     F_A_HTM(a_Sheet_S, s_FFF, s_BASE)
@@ -1182,7 +1183,7 @@ Public Class STAT_Otchet
         For i_Cnv = 0 To a_Cnv.GetUpperBound(0)
             a_LR = a_Cnv(i_Cnv)
             For i_P = 0 To a_LR.GetUpperBound(0)
-                If a_LR(i_P).ToString().ToUpper() = ss Then
+                If Array.IndexOf(a_LR(i_P), ss) >= 0 Then
                     In_A_Cnv = True
                     Exit For
                 End If
