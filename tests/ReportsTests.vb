@@ -8,7 +8,7 @@ Imports WindowsApplication1
 Public Class ReportsTests
     ''' <summary>Opens Отчеты → Все, selects the period node, then the form node (its units are
     ''' listed), then the unit named, if any, and exports the selection as a double click does.</summary>
-    Private Shared Sub ExportAll(s_Form As String, Optional s_Unit As String = Nothing)
+    Private Shared Sub ExportAll(s_Period As String, s_Form As String, Optional s_Unit As String = Nothing)
         TestEnv.RunUi(Sub()
                           Dim main As STAT = TestEnv.StartStat()
                           ' The export runs after the timer tick that hands the dialog over, so that the
@@ -16,7 +16,7 @@ Public Class ReportsTests
                           TestEnv.OnShown("STAT_Otchet", Sub(f) f.BeginInvoke(Sub()
                                                              Dim o As STAT_Otchet = DirectCast(f, STAT_Otchet)
                                                              Dim t As TreeView = o.Tree_View
-                                                             t.SelectedNode = t.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "2024 12")
+                                                             t.SelectedNode = t.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = s_Period)
                                                              t.SelectedNode = t.SelectedNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text.StartsWith(s_Form))
                                                              If s_Unit IsNot Nothing Then t.SelectedNode = t.SelectedNode.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = s_Unit)
                                                              o.F_Otchet(t.SelectedNode.Tag)
@@ -39,7 +39,7 @@ Public Class ReportsTests
         Dim dir = TestEnv.Prepare("reports")
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
         File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]" & vbCrLf, "[STAT_WIN]" & vbCrLf & "XLS_ZERO" & vbCrLf & "XLS_PROTECT" & vbCrLf))
-        ExportAll("002")
+        ExportAll("2024 12", "002")
         Assert.Equal({"Отчеты выгружены !!!!"}, TestEnv.Messages.Select(Function(m) m.Substring(m.IndexOf(": ") + 2)).ToArray())
         Dim sh = Sheet(Path.Combine(dir, "EXPORT", "1_002_2412 - Центральный район.XLS"))
         Assert.Equal("Форма 002. Выпуск продукции за декабрь 2024", sh.GetRow(0).GetCell(0).StringCellValue)
@@ -54,13 +54,15 @@ Public Class ReportsTests
         Assert.Equal(11.0, sh.GetRow(5).GetCell(1).NumericCellValue)
     End Sub
 
-    ''' <summary>Form 001, one unit: the .DOC template (a text file to the Word stand-in).</summary>
+    ''' <summary>Form 001, one unit: the .DOC template (a text file to the Word stand-in), for a
+    ''' period other than the main window's (January 2025 data, base period 2024 12).</summary>
     <Fact>
     Public Sub DocTemplateIsFilledForAUnit()
         Dim dir = TestEnv.Prepare("reports")
-        ExportAll("001", "Всего по области")
-        Dim s = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "99_001_2412.DOC"))
-        Assert.Contains("Отчетный период: декабрь 2024" & vbCrLf & "Подразделение: Всего по области" & vbCrLf, s)
+        TestEnv.CopyTree(Path.Combine(dir, "DAT", "DAT_2412.001"), Path.Combine(dir, "DAT", "DAT_2501.001"))
+        ExportAll("2025 01", "001", "Всего по области")
+        Dim s = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "99_001_2501.DOC"))
+        Assert.Contains("Отчетный период: январь 2025" & vbCrLf & "Подразделение: Всего по области" & vbCrLf, s)
         Assert.Contains("1" & vbTab & "320" & vbTab & "80" & vbTab & "5" & vbCrLf, s)
         Assert.Contains("2" & vbTab & "12" & vbTab & "14" & vbCrLf, s)
         Assert.DoesNotContain("\", s)
@@ -70,7 +72,7 @@ Public Class ReportsTests
     <Fact>
     Public Sub HtmTemplateIsFilledForAUnit()
         Dim dir = TestEnv.Prepare("reports")
-        ExportAll("003", "Центральный район")
+        ExportAll("2024 12", "003", "Центральный район")
         Dim s = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "003_2412 - Центральный район - КАДРЫ.HTM"))
         Assert.Contains("<tr><td>1</td><td>5</td><td>2</td></tr>", s)
         Assert.Contains("<tr><td>2</td><td>1</td><td>0</td></tr>", s)
