@@ -993,6 +993,8 @@ ByRef a_Link() As String, ByVal s_FFF As String, ByVal s_RR As String) As Boolea
         If IO.File.Exists(s_File) Then
 
             F_Tree = Parameter_Local(a_Cnf, a, "DIR_PASP", IO.File.ReadAllText(s_File, System.Text.Encoding.Default).ToUpper & vbCrLf)
+            ' Folders without a drive (":\") pass no line of Parameter_Local: the configuration's list is used then.
+            If IsNothing(a) Then F_Tree = Parameter_A_Cnf(a_Cnf, a, "DIR_PASP")
         Else
             F_Tree = True
         End If
