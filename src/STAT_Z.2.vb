@@ -20,7 +20,7 @@ Partial Public Class STAT_Z
     End Function
     ''' <summary>
     ''' Looks up the block "STR&lt;s_STR&gt;" in the old-structure table and returns, in s_Pok_New,
-    ''' the right side of its line "&lt;s_GR&gt;=...". A right side containing '+', '*' or '/' is
+    ''' the right side of its line "&lt;s_GR&gt;=...". A right side containing '+', '-', '*' or '/' is
     ''' wrapped in parentheses so it can be substituted into a larger formula. The block ends at the
     ''' first line without '='. Returns False when the block is missing or empty.
     ''' </summary>
@@ -51,7 +51,7 @@ Partial Public Class STAT_Z
             If s_Pok_New = s_GR Then
                 s_Pok_New = s.Substring(s.IndexOf("=") + 1)
                 If s_Pok_New.IndexOf("+") > 0 Or _
-                    s_Pok_New.IndexOf("") Or _
+                    s_Pok_New.IndexOf("-") > 0 Or _
                     s_Pok_New.IndexOf("*") > 0 Or _
                     s_Pok_New.IndexOf("/") > 0 Then
                     s_Pok_New = "(" & s_Pok_New & ")"
@@ -246,7 +246,7 @@ Partial Public Class STAT_Z
         Dim aa() As String
         Dim sss As String
         Name_Pok_ = ""
-        bbb = Found_BasePer(a_Form, STAT.Text_YYYY.Text, STAT.Text_YYYY.Text.Substring(2), s_FFF, s_Period)
+        bbb = Found_BasePer(a_Form, STAT.Text_YYYY.Text, N_Char(CType(STAT.Text_MM.Text, Integer)), s_FFF, s_Period)
         If Not bbb Then Exit Function
         s_Dir_YYYY = STAT.g_Dir_Form & "\" & _
         s_Period.Substring(0, 4) & "_" & s_Period.Substring(4) & "." & s_FFF

@@ -40,7 +40,7 @@ Partial Public Class STAT_Z
         sSHB = aa_New_FFFRR(1)
         s_YYYY = STAT.Text_YYYY.Text
         sYY = CStr(Val(STAT.Text_YYYY.Text) - 1)
-        s_MM = STAT.Text_MM.Text
+        s_MM = N_Char(CType(STAT.Text_MM.Text, Integer))
         s_Form_Period_Now = ""
         s_Form_Period_Before = ""
         s_OLD_New = ""
@@ -156,7 +156,7 @@ Partial Public Class STAT_Z
         Dim s_AA As String = ""
         Dim aa() As Integer = Nothing
         s_YYYY = STAT.Text_YYYY.Text
-        s_MM = STAT.Text_MM.Text
+        s_MM = N_Char(CType(STAT.Text_MM.Text, Integer))
         s_Line_New = File.ReadAllText(s_File, System.Text.Encoding.Default)
 
         V_FFFRR_Old = False

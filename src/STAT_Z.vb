@@ -326,7 +326,7 @@ Partial Public Class STAT_Z
         For i_Cod_Form = ii - 1 To 0 Step -1
             Dim s As String = List_Box.Items(i_Cod_Form)
             a = s.Split(" ")
-            If a(0).ToUpper = "ФОРМА" Then
+            If Mid$(s, 1, 1) <> " " Then
                 Exit For
             End If
         Next
@@ -933,16 +933,15 @@ ByRef a_Link() As String, ByVal s_FFF As String, ByVal s_RR As String) As Boolea
 
     ''' <summary>
     ''' For a code already in a_Menu, replaces the base period and sections when s_Base_Per is
-    ''' later; the name in a(3) stays. Otherwise a new four-element entry is appended.
+    ''' later; the name in a(3) stays. A code not yet in a_Menu gets a new four-element entry.
     ''' </summary>
     Private Function Mod_A_Menu(ByRef a_Menu() As Object, ByVal s_FFF As String, ByVal s_Base_Per As String, ByVal s_YYYYMM As String, _
     ByRef a_RR() As Object, ByVal s_FormName As String) As Boolean
         Dim b_Found As Boolean = False
         For i = 0 To a_Menu.GetUpperBound(0)
             Dim a() As Object = a_Menu(i)
-            If a(0) = s_FFF And s_Base_Per > a(1) Then
-                a(1) = s_Base_Per
-                a(2) = a_RR
+            If a(0) = s_FFF Then
+                If s_Base_Per > a(1) Then a(1) = s_Base_Per : a(2) = a_RR
                 b_Found = True
                 Exit For
             End If

@@ -1,58 +1,161 @@
 Imports System.Reflection
+Imports System.Text.RegularExpressions
 Imports WindowsApplication1
 
+''' <summary>
+''' Интерактивный запрос (STAT_Z) on the data of tests/data/stz: form 001 catalogued for 2023-12 and
+''' 2024-12, DAT files of regions 1 and 2 for both years.
+''' </summary>
 Public Class STZTests
-    Private Shared Sub Handler(f As Object, name As String, ParamArray args() As Object)
-        f.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, args)
+    Private Shared Sub Handler(z As STAT_Z, name As String, ParamArray args() As Object)
+        GetType(STAT_Z).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(z, args)
+    End Sub
+
+    ''' <summary>Shows STAT_Z (its Load builds the form tree) and opens section 1 of form 001.</summary>
+    Private Shared Function OpenSection() As STAT_Z
+        Dim z As STAT_Z = WindowsApplication1.My.MyProject.Forms.STAT_Z
+        z.Show()
+        z.Tree_View.SelectedNode = z.Tree_View.Nodes(0).Nodes(0)
+        Handler(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+        Return z
+    End Function
+
+    Private Shared Sub ClickCell(z As STAT_Z, row As Integer, col As Integer)
+        z.Data_GridView.CurrentCell = z.Data_GridView.Rows(row).Cells(col)
+        Handler(z, "Data_GridView_CellClick1", z.Data_GridView, New DataGridViewCellEventArgs(col, row))
+    End Sub
+
+    ''' <summary>Picks line number n for the ".." of the last template line (share, rank, index).</summary>
+    Private Shared Sub ChooseLine(z As STAT_Z, n As Integer)
+        z.List_Box.SelectedIndex = z.List_Box.Items.Count - 1
+        Handler(z, "List_Box_MouseClick", z.List_Box, Nothing)
+        z.Numeric_UpDown.Value = n
+    End Sub
+
+    Private Shared Function Lines(path As String) As String()
+        Return TestEnv.ReadText(path).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    <Fact>
+    Public Sub SaveWritesQueryForPickedCellWithPriorYearAndGrowth()
+        Dim dir = TestEnv.Prepare("stz")
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          z.Menu_Formul_APPG.PerformClick()
+                          z.Menu_Formul_TMP.PerformClick()
+                          ClickCell(z, 0, 1)
+                          z.Btn_Save.PerformClick()
+                          Assert.Equal(" >> .\PASP", z.Tree_View.Nodes(0).Text)
+                          TestEnv.OnShown("Form", Sub(f)
+                                                      f.Controls.OfType(Of TextBox)().First().Text = "Занятые"
+                                                      CType(f.AcceptButton, Button).PerformClick()
+                                                  End Sub)
+                          z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
+                          Handler(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+                          Assert.Equal({"1: 001 01", "2: 001 01 -1", "DAT", "1= 1\1\2", "2= 2\1\2",
+                                        "3= 100*(1\1\2 - 2\1\2)/2\1\2", "DEC", "3 2"},
+                                       Lines(Path.Combine(dir, "PASP", "Занятые.PSP")))
+                          Assert.Contains(">Форма 001 раздел 01 стр.1 гр.2<", TestEnv.ReadText(Path.Combine(dir, "PASP", "Занятые.HTM")))
+                          Assert.Equal("Сохранить", z.Btn_Save.Text)
+                      End Sub)
     End Sub
 
     <Fact>
-    Public Sub Explore()
+    Public Sub RunShowsComputedValues()
         Dim dir = TestEnv.Prepare("stz")
         TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          z.Menu_Formul_APPG.PerformClick()
+                          z.Menu_Formul_TMP.PerformClick()
+                          ClickCell(z, 0, 1)
+                          z.Btn_Calc.PerformClick()
+                          Dim html = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Matches(New Regex("Центральный район.*?>20<.*?>16<.*?>25,00<.*?Северный район.*?>10<.*?>8<.*?>25,00<", RegexOptions.Singleline), html)
+                      End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Formulas of derived lines (prior year, growth, share also after a custom line) and the
+    ''' prior-year remap through an .OLD table whose right side is a difference.
+    ''' </summary>
+    <Fact>
+    Public Sub DerivedLinesAndPriorYearRemap()
+        Dim dir = TestEnv.Prepare("stz")
+        File.WriteAllText(Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.OLD"),
+                          "STR1" & vbCrLf & "1= 00101\1\1" & vbCrLf & "2= 00101\1\2 - 00101\1\3" & vbCrLf & "3= 00101\1\3" & vbCrLf)
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          ClickCell(z, 0, 0)
+                          z.Menu_Formul_APPG.PerformClick()
+                          z.Menu_Formul_TMP.PerformClick()
+                          z.Menu_Formul_UDVES.PerformClick()
+                          ClickCell(z, 0, 1)
+                          ChooseLine(z, 1)
+                          z.Menu_Formul_APPG.PerformClick()
+                          z.Menu_Formul_TMP.PerformClick()
+                          z.Menu_Formul_CalcName.Text = "доля"
+                          z.Menu_Formul_CalcFormul.Text = "00101\1\2/00101\1\1"
+                          z.Menu_Formul_CalcDec.Text = "1"
+                          z.Menu_Formul_CalcAdd.PerformClick()
+                          ChooseLine(z, 1)
+                          z.Btn_Calc.PerformClick()
+                          Assert.Equal({"00199: 001 01 -1", "1: 001 01", "DAT", "1= 1\1\1", "2= 1\1\2",
+                                        "3= (00199\1\2-00199\1\3)",
+                                        "4= 100*(1\1\2 - (00199\1\2-00199\1\3))/(00199\1\2-00199\1\3)",
+                                        "5= 100*g2/g1", "6= 1\1\2/1\1\1", "7= 100*g6/g1",
+                                        "DEC", "4 2", "5 1", "6  1", "7 1"},
+                                       Lines(Path.Combine(dir, "EXPORT", "1.PSP")))
+                      End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Base periods: a form catalogued twice shows once, with its latest base period; a month
+    ''' typed without its zero picks the same base period as the padded one, both for the
+    ''' prior-year remap and for the indicator names.
+    ''' </summary>
+    <Fact>
+    Public Sub BasePeriodOfTheReportMonth()
+        Dim dir = TestEnv.Prepare("stz")
+        File.WriteAllText(Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.OLD"),
+                          "STR1" & vbCrLf & "1= 00101\1\1" & vbCrLf & "2= 00101\1\1" & vbCrLf & "3= 00101\1\1" & vbCrLf)
+        TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
+                          Array.Sort(main.g_A_Form, Function(a, b) String.Compare(b(main.i_FORM_BASE_PER), a(main.i_FORM_BASE_PER)))
                           Dim z As STAT_Z = WindowsApplication1.My.MyProject.Forms.STAT_Z
                           z.Show()
-                          Try
-                              For Each n As TreeNode In z.Tree_View.Nodes
-                                  Console.WriteLine("node " & n.Text & " tag=" & n.Tag)
-                                  For Each c As TreeNode In n.Nodes
-                                      Console.WriteLine("  " & c.Text & " tag=" & c.Tag)
-                                  Next
-                              Next
-                              z.Tree_View.SelectedNode = z.Tree_View.Nodes(0).Nodes(0)
-                              Handler(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
-                              Console.WriteLine("lbl " & z.Lbl.Text & " rows " & z.Data_GridView.RowCount & " cols " & z.Data_GridView.ColumnCount)
-                              z.Menu_Formul_APPG.PerformClick()
-                              z.Menu_Formul_TMP.PerformClick()
-                              z.Data_GridView.CurrentCell = z.Data_GridView.Rows(0).Cells(1)
-                              Handler(z, "Data_GridView_CellClick1", z.Data_GridView, New DataGridViewCellEventArgs(1, 0))
-                              For Each s In z.List_Box.Items
-                                  Console.WriteLine("list " & s)
-                              Next
-                              z.Btn_Save.PerformClick()
-                              For Each n As TreeNode In z.Tree_View.Nodes
-                                  Console.WriteLine("save node " & n.Text & " tag=" & n.Tag)
-                              Next
-                              TestEnv.OnShown("Form", Sub(ib)
-                                                          ib.Controls.OfType(Of TextBox)().First().Text = "Проба"
-                                                          CType(ib.AcceptButton, Button).PerformClick()
-                                                      End Sub)
-                              z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
-                              Handler(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
-                              For Each pf In Directory.GetFiles(Path.Combine(dir, "PASP"))
-                                  Console.WriteLine("file " & pf)
-                                  Console.WriteLine(File.ReadAllText(pf, System.Text.Encoding.Default))
-                              Next
-                              z.Btn_Calc.PerformClick()
-                              For Each pf In Directory.GetFiles(Path.Combine(dir, "EXPORT"))
-                                  Console.WriteLine("file " & pf)
-                                  Console.WriteLine(File.ReadAllText(pf, System.Text.Encoding.Default))
-                              Next
-                          Catch ex As Exception
-                              Console.WriteLine(ex.ToString())
-                          End Try
-                          Console.WriteLine(String.Join(" | ", TestEnv.Messages))
+                          Assert.Equal({"001 ( настройки для формы : 202412 ) - ЧИСЛЕННОСТЬ И ЗАНЯТОСТЬ"},
+                                       z.Tree_View.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+                          z.Close()
+                      End Sub)
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          main.Text_MM.Text = "6"
+                          Dim z = OpenSection()
+                          Assert.Equal("001 1 202312", z.Lbl.Text)
+                          z.Check_Box.Checked = True
+                          z.Menu_Formul_APPG.PerformClick()
+                          ClickCell(z, 0, 1)
+                          z.Btn_Calc.PerformClick()
+                          Assert.Contains("2= 2\1\2", Lines(Path.Combine(dir, "EXPORT", "1.PSP")))
+                          Assert.Contains(">мужчины занятые<", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "1.HTM")))
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ShareWithoutChosenLineIsNotSaved()
+        Dim dir = TestEnv.Prepare("stz")
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          z.Menu_Formul_UDVES.PerformClick()
+                          ClickCell(z, 0, 1)
+                          z.Btn_Save.PerformClick()
+                          Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Не указан номер графы"))
+                          Assert.Equal("Сохранить", z.Btn_Save.Text)
+                          Assert.False(z.Btn_Save.Enabled)
                       End Sub)
     End Sub
 End Class
