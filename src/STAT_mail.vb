@@ -456,7 +456,7 @@ Public Class STAT_mail
                 ' inside g_Dir. A path outside it is thrown as an IOException and reported like
                 ' any other copy error.
                 If Not Path.GetFullPath(g_Dir & "\" & s_File_New).StartsWith( _
-                        Path.GetFullPath(g_Dir).TrimEnd("\"c) & "\", StringComparison.OrdinalIgnoreCase) Then
+                        Path.GetFullPath(g_Dir).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
                     Throw New IOException(s_File_New)
                 End If
                 o_Att.SaveAsFile(g_Dir & "\" & s_File_New)
