@@ -17,12 +17,16 @@ End Class
 Public Class WordDocument
     Public ReadOnly FullName As String
     Public Text As String
+    Private ReadOnly Bom() As Byte
     Friend Shared Clipboard As String = ""
     Private ReadOnly Win As WordWindow
 
     Public Sub New(ByVal s_Path As String)
         FullName = s_Path
-        Text = File.ReadAllText(s_Path, System.Text.Encoding.Default)
+        Dim a() As Byte = File.ReadAllBytes(s_Path)
+        Dim pre() As Byte = System.Text.Encoding.Default.GetPreamble()
+        Bom = If(pre.Length > 0 AndAlso a.Take(pre.Length).SequenceEqual(pre), pre, New Byte() {})
+        Text = System.Text.Encoding.Default.GetString(a, Bom.Length, a.Length - Bom.Length)
         Win = New WordWindow(Me)
     End Sub
 
@@ -46,7 +50,8 @@ Public Class WordDocument
     End Property
 
     Public Sub Save()
-        File.WriteAllText(FullName, Text, System.Text.Encoding.Default)
+        ' Written back as read: in the system code page, with a byte-order mark only if it had one.
+        File.WriteAllBytes(FullName, Bom.Concat(System.Text.Encoding.Default.GetBytes(Text)).ToArray())
     End Sub
 
     ''' <summary>Start and end (with its line break) of each line of the text.</summary>
