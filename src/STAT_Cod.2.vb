@@ -832,7 +832,7 @@ Partial Module STAT_Cod
 
 
         ' Определяем файл Задания 
-        s_NN = s_Dir.Substring(s_Dir.LastIndexOf("\") + 1)
+        s_NN = s_Dir.Substring(s_Dir.LastIndexOfAny("\/".ToCharArray) + 1)
         ' The job file is named after the folder: "D:\Rep\Q1" gives "D:\Rep\Q1\Q1.LINK".
         Dim s_File As String = s_Dir & "\" & s_NN & ".LINK"
 

@@ -152,14 +152,14 @@ Partial Module STAT_Cod
                          "Переименование запроса.", INPUT)
         ' InputBox returns an empty string on Cancel, so nothing is renamed.
         If INPUT.Length > 0 Then
-            FILE_PASP_NEW = FILE_PASP_OLD.Substring(0, FILE_PASP_OLD.LastIndexOf("\") + 1) & INPUT
+            FILE_PASP_NEW = FILE_PASP_OLD.Substring(0, FILE_PASP_OLD.LastIndexOfAny("\/".ToCharArray) + 1) & INPUT
             ' Only a clashing .PSP name is refused here. A clash on a companion file surfaces as a
             ' move error.
             If IO.File.Exists(FILE_PASP_NEW & ".PSP") Then
                 MsgBox("Запрос с таким именем существует !!!", MsgBoxStyle.Critical, "Внимание !!!")
                 GoTo END_Function
             End If
-            If FILE_PASP_OLD.Substring(FILE_PASP_OLD.Length - 5) = ".LINK" Then
+            If FILE_PASP_OLD.Substring(FILE_PASP_OLD.Length - 5).ToUpper = ".LINK" Then
                 Try
                     IO.File.Move(FILE_PASP_OLD, FILE_PASP_NEW & ".LINK")
                     TREE_NODE.Text = INPUT
@@ -172,8 +172,8 @@ Partial Module STAT_Cod
                 GoTo END_Function
             End If
             Try
-                ' The .PSP file moves first. Its .HTM and .XLS companions with the same base name
-                ' follow it only if this move succeeds.
+                ' The .PSP file moves first. Its .HTM, .XLS and .DOC companions with the same base
+                ' name follow it only if this move succeeds.
                 IO.File.Move(FILE_PASP_OLD, FILE_PASP_NEW & ".PSP")
             Catch ex As Exception
                 MenuRename = True
@@ -211,6 +211,16 @@ Partial Module STAT_Cod
                         GoTo END_Function
                     End Try
                 End If
+            End If
+            FILE_PASP_OLD = FILE_PASP_OLD.Substring(0, FILE_PASP_OLD.Length - 4) & ".DOC"
+            If IO.File.Exists(FILE_PASP_OLD) Then
+                Try
+                    IO.File.Move(FILE_PASP_OLD, FILE_PASP_NEW & ".DOC")
+                Catch ex As Exception
+                    MenuRename = True
+                    MsgBox(FILE_PASP_OLD, MsgBoxStyle.Critical, "Ошибка при переименовании файла !!!")
+                    GoTo END_Function
+                End Try
             End If
             TREE_NODE.Text = INPUT
             TREE_NODE.Tag = FILE_PASP_NEW & ".PSP"
@@ -575,9 +585,9 @@ end_F_A_Cnf:
         FFFF = Left(s_Txt, 4)
         sMM = Mid(s_Txt, 6, 2)
         sFFF = Right(s_Txt, 3)
-        ' Directory.GetFiles gives no guaranteed order, so the order of rows in a_RR follows
-        ' whatever the file system returns.
-        A_File = Directory.GetFiles(s_Dir)
+        ' Directory.GetFiles gives no guaranteed order, so the names are sorted: the rows of a_RR
+        ' follow the section numbers.
+        A_File = Directory.GetFiles(s_Dir) : Array.Sort(A_File)
         For i = 0 To A_File.Length - 1
             FILE_INI = A_File(i)
             FILE_INI = FILE_INI.ToUpper

@@ -72,8 +72,8 @@ Partial Module STAT_Cod
         s_Scan_File = s_File.Substring(0, i_Poz)
         i = s_File.LastIndexOfAny("\/".ToCharArray)
         s_Print = Mid(s_File, i + 2)
-        ' Drops the last four characters, the length of ".PSP".
-        s_Print = Mid(s_Print, 1, s_Print.Length - 4)
+        ' Drops the extension: ".PSP" or ".LINK".
+        s_Print = Mid(s_Print, 1, s_Print.Length - s_Ext.Length)
 
         If Not IsNothing(o_Node) Then
             If Not Node_Exist(o_Node, s_File) Then

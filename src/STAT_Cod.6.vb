@@ -700,7 +700,7 @@ Partial Module STAT_Cod
 
             s_Form = IO.File.ReadAllText(s_File, System.Text.Encoding.Default)
 
-            s_Pasp_Dir = s_File.Substring(0, s_File.LastIndexOf("\"))
+            s_Pasp_Dir = s_File.Substring(0, s_File.LastIndexOfAny("\/".ToCharArray))
 
             ' Generation runs only when the template text contains "\?\" after its first
             ' character. The HTM template is preferred over the XLS one.

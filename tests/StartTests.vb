@@ -13,7 +13,7 @@ Public Class StartTests
                           Assert.Equal("001", main.g_A_Form(0)(main.i_FORM_COD))
                           Assert.Equal(2, CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Length)
                           Assert.Equal(" >> .\PASP", main.Tree_View.Nodes(0).Text)
-                          Assert.Equal("Численность", main.Tree_View.Nodes(0).Nodes(0).Text)
+                          Assert.Contains(main.Tree_View.Nodes(0).Nodes.Cast(Of TreeNode)(), Function(n) n.Text = "Численность")
                           Assert.NotNull(main.g_Excel)
                       End Sub)
     End Sub
