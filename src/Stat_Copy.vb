@@ -40,7 +40,7 @@ Public Class Stat_Copy
                     ' Folder entries carry the four-character prefix " >> ". Copy_Move recognises
                     ' folders by ">>" and strips exactly four characters. It also removes entries
                     ' by rebuilding this same text.
-                    s_Item_Dir = " >> " & s_Item_Dir.ToUpper.Trim()
+                    s_Item_Dir = " >> " & s_Item_Dir.Trim()
                     .Items.Add(s_Item_Dir)
                 Next
             End If

@@ -345,7 +345,11 @@ Public Class Stat_Reorg
                     Dim str_Temp As String = CType(ItemX, String)
                     str_Temp = str_Temp.Substring(str_Temp.IndexOf(":") + 1).Trim
 
-                    If str.IndexOf(str_Temp + ".") > 0 Then
+                    ' A numbered name "_   2  NAME" counts as NAME, as Mod_Right reads it; a name that
+                    ' merely ends in NAME does not.
+                    Dim s_Arch As String = str.Substring(str.LastIndexOfAny("\/".ToCharArray) + 1)
+                    If s_Arch.StartsWith(s_First) Then s_Arch = s_Arch.Substring(1).Trim : STAT_Cod.NN(s_Arch, s_Arch)
+                    If s_Arch.Trim.StartsWith(str_Temp + ".") Then
 
                         s_ExtI = str.Substring(str.LastIndexOf("."))
                         s_File = CType(ItemX, String)
