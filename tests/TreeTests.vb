@@ -92,6 +92,20 @@ Public Class TreeTests
     End Sub
 
     <Fact>
+    Public Sub EditingTheDocumentOpensItsTemplateInWordOrExcel()
+        Dim dir = TestEnv.Prepare("tree")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Dim folder = Open(main, Child(main.Tree_View.Nodes(0), " >> Свод"))
+                          Pick(main, Child(folder, "Итого"))
+                          main.Menu_EditDoc.PerformClick()
+                          File.Delete(Path.Combine(dir, "PASP", "Свод", "Итого.DOC"))
+                          main.Menu_EditDoc.PerformClick()
+                      End Sub)
+        Assert.Empty(TestEnv.Messages)
+    End Sub
+
+    <Fact>
     Public Sub RenamingMovesTheQueryWithItsTemplatesAndBatchTasks()
         Dim dir = TestEnv.Prepare("tree")
         Dim svod = Path.Combine(dir, "PASP", "Свод")
