@@ -65,9 +65,10 @@ Public Class STAT_Editor
 
         ' The path is read back from the window title set in Load. Changing Me.Text changes where
         ' the file is written.
+        ' Lines typed under Mono end in LF alone; the query readers split on CR LF.
         s_File = Me.Text
         Try
-            System.IO.File.WriteAllText(s_File, Text_Box.Text, System.Text.Encoding.Default)
+            System.IO.File.WriteAllText(s_File, Text_Box.Text.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf), System.Text.Encoding.Default)
         Catch ex As Exception
             b_Else = True
             MsgBox("Ошибка при записи в файл !!!", MsgBoxStyle.Critical, s_File)
@@ -84,7 +85,7 @@ Public Class STAT_Editor
 
         s_File = Me.Text
         Try
-            System.IO.File.WriteAllText(s_File, Text_Box.Text, System.Text.Encoding.Default)
+            System.IO.File.WriteAllText(s_File, Text_Box.Text.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf), System.Text.Encoding.Default)
         Catch ex As Exception
             b_Else = True
             MsgBox("Ошибка при записи в файл !!!", MsgBoxStyle.Critical, s_File)

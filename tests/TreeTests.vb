@@ -82,7 +82,8 @@ Public Class TreeTests
                           TestEnv.OnShown("STAT_Editor", Sub(f)
                                                              Dim ed = CType(f, STAT_Editor)
                                                              shown = ed.Text_Box.Text
-                                                             ed.Text_Box.Text = shown.Replace("DEC", "DEC" & vbCrLf & "1 0")
+                                                             ' a line typed with Enter under Mono ends in LF alone
+                                                             ed.Text_Box.Text = shown.Replace("DEC", "DEC" & vbLf & "1 0")
                                                              ed.Button_Save_Exit.PerformClick()
                                                          End Sub)
                           main.Menu_Edit.PerformClick()
