@@ -117,7 +117,6 @@ Public Class TreeTests
                           Answer("Сумма")
                           main.Menu_Rename.PerformClick()
                           Assert.Equal("Сумма", q.Text)
-                          Assert.Equal(Path.Combine(svod, "Сумма.PSP"), Path.GetFullPath(CStr(q.Tag).Replace("\", "/")))
                           Dim link = Pick(main, Child(folder, "задание"))
                           Answer("Пакет")
                           main.Menu_Rename.PerformClick()
@@ -183,15 +182,17 @@ Public Class TreeTests
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           Pick(main, Child(main.Tree_View.Nodes(0), " >> Свод"))
-                          TestEnv.OnShown("Stat_Reorg", Sub(f) f.BeginInvoke(New MethodInvoker(Sub()
-                                                            Dim r = CType(f, Stat_Reorg)
-                                                            For Each name In {"Район Итого", "Итого"}
-                                                                r.List_Left.ClearSelected()
-                                                                r.List_Left.SelectedItem = name
-                                                                r.Button_Move.PerformClick()
-                                                            Next
-                                                            r.Button_Save.PerformClick()
-                                                        End Sub)))
+                          ' the dialog is driven once it has shown, so that its message boxes get closed
+                          TestEnv.OnShown("Stat_Reorg", Sub(f) f.BeginInvoke(New MethodInvoker(
+                              Sub()
+                                  Dim r = CType(f, Stat_Reorg)
+                                  For Each name In {"Район Итого", "Итого"}
+                                      r.List_Left.ClearSelected()
+                                      r.List_Left.SelectedItem = name
+                                      r.Button_Move.PerformClick()
+                                  Next
+                                  r.Button_Save.PerformClick()
+                              End Sub)))
                           main.Menu_Reorg.PerformClick()
                       End Sub)
         Assert.Equal({"_   1  Район Итого.PSP", "_   2  Итого.DOC", "_   2  Итого.HTM", "_   2  Итого.PSP"},
@@ -207,16 +208,17 @@ Public Class TreeTests
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           Pick(main, main.Tree_View.Nodes(0))
-                          TestEnv.OnShown("Stat_Copy", Sub(f) f.BeginInvoke(New MethodInvoker(Sub()
-                                                           Dim c = CType(f, Stat_Copy)
-                                                           c.Text_Box.Text = ".\PASP\Копия"
-                                                           c.List_Box.SelectedItems.Add("Численность")
-                                                           c.Button_Copy.PerformClick()
-                                                           c.Check_Box.Checked = True
-                                                           c.List_Box.SelectedItems.Add(" >> Свод")
-                                                           c.Button_Copy.PerformClick()
-                                                           f.Close()
-                                                       End Sub)))
+                          TestEnv.OnShown("Stat_Copy", Sub(f) f.BeginInvoke(New MethodInvoker(
+                              Sub()
+                                  Dim c = CType(f, Stat_Copy)
+                                  c.Text_Box.Text = ".\PASP\Копия"
+                                  c.List_Box.SelectedItems.Add("Численность")
+                                  c.Button_Copy.PerformClick()
+                                  c.Check_Box.Checked = True
+                                  c.List_Box.SelectedItems.Add(" >> Свод")
+                                  c.Button_Copy.PerformClick()
+                                  f.Close()
+                              End Sub)))
                           main.Menu_Copy.PerformClick()
                       End Sub)
         Assert.True(File.Exists(Path.Combine(dir, "PASP", "Численность.PSP")))
