@@ -301,6 +301,7 @@ Public Class STAT
     End Sub
 
     Private Sub Menu_Imp_All_Period_Click(sender As System.Object, e As System.EventArgs) Handles Menu_Imp_All_Period.Click
+        Stat_Imp_All_Period.b_DIAG = False
         Stat_Imp_All_Period.ShowDialog()
     End Sub
 
@@ -382,7 +383,7 @@ Public Class STAT
     End Sub
 
     Private Sub Menu_Load_allTXT_Click(sender As System.Object, e As System.EventArgs) Handles Menu_Load_allTXT.Click
-        ' b_DIAG is set True here and is not set back in this class.
+        ' b_DIAG is set True here; Menu_Imp_All_Period_Click sets it back.
         Stat_Imp_All_Period.b_DIAG = True
         Stat_Imp_All_Period.ShowDialog()
     End Sub

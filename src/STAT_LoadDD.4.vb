@@ -495,7 +495,7 @@ Partial Public Class Stat_LoadDD
         ElseIf keys.ToUpper = "R" Then
             '-----------------------------------
             s_Cat = F_Dir(STAT.g_A_CNF, "IMPORT")
-            s_File = s_File.Substring(s_File.LastIndexOf("\") + 1)
+            s_File = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
             s_New = InputBox("Введите новое имя :", s_File, s_File)
             s_New = s_New.Trim
             ' InputBox returns an empty string on Cancel, so Cancel and a blank name both leave

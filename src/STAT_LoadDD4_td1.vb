@@ -254,10 +254,11 @@ Partial Public Class Stat_LoadDD
 
         ' .......................... Название диапазона 
         For jj = 0 To aa.GetUpperBound(0)
-            ' Only lines whose first character is s_Par define ranges. Every line must be
-            ' non-empty here, since Substring(0, 1) needs one character.
+            ' Only lines whose first character is s_Par define ranges, SUMM_S( / SUMM_G( control
+            ' lines excepted. Every line must be non-empty here, since Substring(0, 1) needs one
+            ' character.
             s_Diap = aa(jj)
-            If s_Diap.Substring(0, 1) = s_Par Then
+            If s_Diap.Substring(0, 1) = s_Par AndAlso Not s_Diap.StartsWith("SUMM_") Then
                 STAT_Cod.F_A_Diap(s_Diap, aa_Diap)
             End If
         Next
@@ -305,13 +306,13 @@ Partial Public Class Stat_LoadDD
         '-- Очистка
         '-- если автоввод по показателям, то не ставить
         If s_Par = "S" Then
-            ' Range-definition lines and empty lines are removed, and the rest is rejoined with
-            ' line breaks into a_Txt(i_Txt).
+            ' Range-definition lines and empty lines are removed (SUMM_ control lines stay), and
+            ' the rest is rejoined with line breaks into a_Txt(i_Txt).
             s_Txt = ""
             For jj = 0 To aa.GetUpperBound(0)
                 s_Diap = aa(jj)
                 If s_Diap.Length > 0 Then
-                    If s_Diap.Substring(0, 1) <> "S" Then s_Txt = s_Txt & s_Diap & ControlChars.NewLine
+                    If s_Diap.Substring(0, 1) <> "S" OrElse s_Diap.StartsWith("SUMM_") Then s_Txt = s_Txt & s_Diap & ControlChars.NewLine
                 End If
             Next
 

@@ -9,8 +9,8 @@ Public Class Stat_Imp_All_Period
     ''' </summary>
     Public b_DIAG As Boolean = False
     ''' <summary>
-    ''' This field is separate from the locals named s_NN. Load fills it through NN, and F_TREE_OLD
-    ''' later passes it to Log_PERIOD1.
+    ''' This field is separate from the locals named s_NN. Load and Imp_All_Period (for the opened
+    ''' file) fill it through NN, and F_TREE_OLD later passes it to Log_PERIOD1.
     ''' </summary>
     Dim s_NN As String = ""
 
@@ -46,7 +46,7 @@ Public Class Stat_Imp_All_Period
                 If s_NN.IndexOf("_") > 0 Then
                     If b_DIAG Then
                         ' The field is set here, not the local. After the loop it holds the value
-                        ' for the last listed file.
+                        ' for the last listed file; Imp_All_Period sets it for the opened one.
                         Me.s_NN = NN(s_NN, s_NN_Ins)
                         If IsNumeric(Me.s_NN) Then
                             ' A file whose s_NN_Ins is 6 characters or shorter is neither listed
@@ -782,12 +782,14 @@ Public Class Stat_Imp_All_Period
             s_FileName = F_Dir(STAT.g_A_CNF, "IMPORT") + "\" + s_FileName
             If System.IO.File.Exists(s_FileName) Then
                 s = System.IO.File.ReadAllText(s_FileName, System.Text.Encoding.Default)
+                ' The unit whose reports the diagnostic reload checks is the one of this file.
+                s_NN = NN(Tree_View.SelectedNode.Text, "")
 
                 ' добавление файла в Дерево
                 F_TREE_OLD(s_FileName, o_Node)
-                ' Archiving runs whatever F_TREE_OLD returned. The ARCHIVE subfolder must already
-                ' exist, otherwise Move throws and Result is True.
+                ' Archiving runs whatever F_TREE_OLD returned, into IMPORT\ARCHIVE (made if missing).
                 If Check_Box.Checked Then
+                    System.IO.Directory.CreateDirectory(F_Dir(STAT.g_A_CNF, "IMPORT") + "\ARCHIVE")
                     If System.IO.File.Exists(s_FileName_Archive) Then
                         Try
                             ' File.Move fails when the target exists, so an older copy is deleted

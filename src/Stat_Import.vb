@@ -134,7 +134,7 @@ Public Class Stat_Import
             '
             s_File = a_Files(i_k)
             '
-            i_Ind = s_File.LastIndexOf("\")
+            i_Ind = s_File.LastIndexOfAny("\/".ToCharArray)
             s_File = s_File.Substring(i_Ind + 1)
             '
             i_Ind = s_File.IndexOf("_")

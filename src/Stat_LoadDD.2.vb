@@ -200,7 +200,9 @@ Partial Public Class Stat_LoadDD
     Private Function Mod_S_Log(ByVal a_Str_Alt As Object, ByRef a_Inf() As Object, ByRef s_Left As String, ByRef s_Sign As String, ByRef s_Right As String, ByRef a_Cnf() As Object, ByRef a_Form() As Object, ByRef a_DD() As Object, ByVal s_Cod As String, ByVal s_YYMM As String, ByVal a_Sel() As Object, ByVal s_File_SLOG As String, ByVal i_RR As Integer) As Boolean
 
         Dim s_T As String = s_Left & s_Sign & s_Right
-        If s_Left.IndexOf("\") >= 0 Then : Mod_S_Log = Mod_Formul(a_Str_Alt, s_Left, s_T, a_Inf, a_Cnf, a_Form, a_DD, s_Cod, s_YYMM, a_Sel, s_File_SLOG, i_RR)
+        ' Both sides are always substituted, so a_Inf holds one entry per side even when the
+        ' left side has no reference (a SUMM_S( / SUMM_G( call, a number).
+        If s_Left.Length > 0 Then : Mod_S_Log = Mod_Formul(a_Str_Alt, s_Left, s_T, a_Inf, a_Cnf, a_Form, a_DD, s_Cod, s_YYMM, a_Sel, s_File_SLOG, i_RR)
         End If
         ' The right side is substituted whenever the left side is non-empty, whether or not it
         ' contains "\".

@@ -122,7 +122,7 @@ Partial Public Class Stat_LoadDD
         ' At least one file with extension s_RR must exist in the DAT folder. Only the first one
         ' found is used.
         s_File_Form = A_FileXLS(0)
-        s_FileExp = s_File_Form.Substring(s_File_Form.LastIndexOf("\") + 1)
+        s_FileExp = s_File_Form.Substring(s_File_Form.LastIndexOfAny("\/".ToCharArray) + 1)
         s_Temp = ""
         s_FileExp = F_Str(s_FileExp, ".", s_Temp)
         Return_Err = Txt_F_DD(s_File_Form, a_DD, s_FileExp, s_FFF, s_YYMM)
@@ -200,10 +200,10 @@ Partial Public Class Stat_LoadDD
 
 
         s_FileP = s_File + "+"
-        s_Temp = s_FileP.Substring(s_FileP.LastIndexOf("\") + 1)
+        s_Temp = s_FileP.Substring(s_FileP.LastIndexOfAny("\/".ToCharArray) + 1)
 
-        s_File_Form = s_FileP.Substring(0, s_FileP.LastIndexOf("\"))
-        s_File_Form = s_File_Form.Substring(0, s_File_Form.LastIndexOf("\") + 1) + s_Temp
+        s_File_Form = s_FileP.Substring(0, s_FileP.LastIndexOfAny("\/".ToCharArray))
+        s_File_Form = s_File_Form.Substring(0, s_File_Form.LastIndexOfAny("\/".ToCharArray) + 1) + s_Temp
         If IO.File.Exists(s_File_Form) Or IO.File.Exists(s_FileP) Then
             If IO.File.Exists(s_FileP) Then
                 s_Temp = IO.File.ReadAllText(s_FileP, System.Text.Encoding.Default).ToUpper
@@ -499,13 +499,15 @@ Partial Public Class Stat_LoadDD
         Next
 
 
-        ' Data are stored only when all sections passed. a_True then gets one flag per catalogued
-        ' section.
+        ' Data are stored only when all sections passed (the replaced data go to ARCHIVE). a_True
+        ' then gets one flag per catalogued section.
         If Not Err_True Then Err_True = Write_DD_All(a_DD, s_FFF, s_YYMM, s_Cod)
         If Not Err_True Then
             ReDim a_True(a_Id.GetUpperBound(0))
             Err_True = XLS_V_Log(s_Mail_Adr, a_Cnf, a_Form, a_DD, s_FFF,
                                  s_BasePer, s_Cod, s_YYMM, s_File_SLOG, a_True, s_Temp)
+            ' Write_DD_All's interim files go, so that XLS_Write_DD does not archive them.
+            If Not Err_True Then For i_D As Integer = 0 To a_DD.GetUpperBound(0) : IO.File.Delete(STAT.g_Dir_Dat & "\DAT_" & s_YYMM & "." & s_FFF & "\" & s_Cod & "." & N_Char(i_D + 1)) : Next
         End If
         Return Err_True
 

@@ -353,7 +353,7 @@ Partial Public Class Stat_LoadDD
         a_Txt = Nothing
         Txt_Split(a_Txt, s_Txt, vbNewLine)
         If a_Txt.Length > 0 Then
-            s_File = s_File.Substring(s_File.LastIndexOf("\") + 1)
+            s_File = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
             For i = 0 To a_Txt.Length - 1
                 '--- отдельная строка
                 sT1 = a_Txt(i).Trim

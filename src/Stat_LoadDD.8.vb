@@ -195,9 +195,11 @@ Partial Public Class Stat_LoadDD
         If s_Zag.Length > 2 Then
             s_Per = s_Zag.Substring(3, 2)
         End If
-        s_Form = STAT_Cod.F_Str(STAT_VV.Combo_FFF.Text.Trim, "-", s1).ToString.Trim
-        s_YY_PP = STAT_VV.Txt_YYYY.Text.Trim
-        s_MM_PP = STAT_Cod.N_Char(CInt(STAT_VV.Txt_MM.Text))
+        ' The form is the one of the entry's data folder (a_Sel(2) ends in DAT_YYMM.FFF), the
+        ' period the one set on STAT (STAT_VV copies it), so loading works without STAT_VV.
+        s_Form = Microsoft.VisualBasic.Right(CStr(a_Sel(2)), 3)
+        s_YY_PP = STAT.Text_YYYY.Text.Trim
+        s_MM_PP = STAT_Cod.N_Char(CInt(STAT.Text_MM.Text))
         b_Find = STAT_Cod.Found_BasePer(STAT.g_A_Form, s_YY_PP, s_MM_PP, s_Form, s_YYYY_PP)
         If b_Find Then
             ' s_YYYY_PP holds the base period as year followed by month. The first four characters

@@ -373,7 +373,7 @@ Partial Public Class Stat_LoadDD
         Dim s_Name As String
         Dim s_File As String = aa(2)
 
-        s_Name = s_File.Substring(s_File.LastIndexOf("\") + 1)
+        s_Name = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
         o_Node_Podr.Text = aa(1) & " - " & s_Name
         ' Tag holds the full path, while Text holds only the department and the file name.
         o_Node_Podr.Tag = aa(2)
@@ -422,6 +422,9 @@ Partial Public Class Stat_LoadDD
             ' One file is written per page, named <s_Cod>.<page> inside DAT_<s_YYMM>.<s_FFF>.
             s_File = s_Dir & "\" & s_Cod & "." & s_Nom
             Try
+                ' The data being replaced go to ARCHIVE first: this file is only the interim copy the
+                ' logic control reads, and XLS_V_DD removes it before XLS_Write_DD writes the marked one.
+                If IO.File.Exists(s_File) Then IO.Directory.CreateDirectory(s_Dir & "\ARCHIVE") : IO.File.Move(s_File, s_Dir & "\ARCHIVE\" & s_Cod & "." & s_Nom & " - " & Now.ToString.Replace(":", "_"))
                 ' Encoding.Default writes in the system ANSI code page.
                 IO.File.WriteAllText(s_File, s_Txt, System.Text.Encoding.Default)
             Catch ex As Exception

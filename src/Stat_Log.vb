@@ -602,9 +602,9 @@ Module Stat_Log
                 i = CInt(ss_MM) - i_Year
                 If i <= 0 Then
                     ' A month before January borrows a year. With s_YYMM "1503" and "-1-5": 3-5 =
-                    ' -2 gives month 12-2+1 = 11, and the lookup goes two years back, so the
-                    ' period is "1311".
-                    i = 12 + i + 1
+                    ' -2 gives month 12-2 = 10, and the lookup goes two years back, so the
+                    ' period is "1310".
+                    i = 12 + i
                     i_Last += 1
                 End If
                 ss_MM = N_Char(i)

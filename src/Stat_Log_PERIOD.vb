@@ -298,6 +298,8 @@ Public Class Stat_Log_PERIOD
         Dim ss_Files() As String = Nothing
 
         s_Node = Tree_View.SelectedNode
+        ' A form node checks its unit: the unit code is read from the unit node's text.
+        If Not IsNothing(s_Node) AndAlso Not IsNothing(s_Node.Parent) Then s_Node = s_Node.Parent
 
         ' An empty argument starts a new log and shows it at the end; a given log file is written
         ' to but not shown.

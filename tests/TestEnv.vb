@@ -95,3 +95,29 @@ Public Module TestEnv
         Return File.ReadAllText(path, System.Text.Encoding.Default)
     End Function
 End Module
+
+''' <summary>Helpers for the load/import tests: private handlers of the dialogs called by name.</summary>
+Public Module TestCalls
+    ''' <summary>What the action given to WhenShown threw (the dialog's loop would swallow it).</summary>
+    Public Failure As Exception
+    ''' <summary>Calls a method of obj that is not public (an event handler, Load_File...).</summary>
+    Public Function CallPrivate(obj As Object, name As String, ParamArray args() As Object) As Object
+        Dim m = obj.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
+        Return m.Invoke(obj, args)
+    End Function
+
+    ''' <summary>Like OnShown, but runs action once the dialog's message loop has started (so that
+    ''' the message boxes it raises are closed as they come), then closes the dialog.</summary>
+    Public Sub WhenShown(typeName As String, action As Action(Of Form))
+        Failure = Nothing
+        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(Sub()
+                                                           Try
+                                                               action(f)
+                                                           Catch ex As Exception
+                                                               Failure = ex
+                                                           Finally
+                                                               f.Close()
+                                                           End Try
+                                                       End Sub))
+    End Sub
+End Module
