@@ -160,7 +160,7 @@ Partial Public Class Stat_LoadDD
             Next
 
 
-            If a_Podr.Length > 0 Then
+            If Not IsNothing(a_Podr) Then
                 Array.Sort(a_Podr)
 
                 For ii = 0 To a_Podr.Length - 1
@@ -177,7 +177,8 @@ Partial Public Class Stat_LoadDD
                         s_Per = a_Podr(ii)
                     End If
 
-                    a_Names = System.IO.Directory.GetFiles(s_Dir, s_Per & "_*" & s_Ext)
+                    ' Only the files of the period ss_Per are listed under the key.
+                    a_Names = System.IO.Directory.GetFiles(s_Dir, s_Per & "_*" & ss_Per & "*" & s_Ext)
                     Array.Sort(a_Names)
 
                     For jj = 0 To a_Names.GetUpperBound(0)

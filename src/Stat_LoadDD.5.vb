@@ -325,7 +325,8 @@ Partial Public Class Stat_LoadDD
             s_Form_Path = F_Dir(a_Cnf, "FORM")
             Dim bb_True As Boolean = F_A_FilesCnv(aFiles, s_Form_Path, a_Cnf, s_FFF, s_BasePer)
 
-            ' With no conversion files nothing is loaded and no error is returned.
+            ' With no conversion files nothing is loaded, and the load counts as failed (F_A_FilesCnv
+            ' has said why).
             If aFiles.Length > 0 Then
                 Return_Err = F_A_Cnv(aFiles, a_TXX, bb_True)
                 If Not Return_Err Then
@@ -363,6 +364,8 @@ Partial Public Class Stat_LoadDD
                     End If
                 End If
 
+            Else
+                Return_Err = True
             End If
         Else
             MsgBox("Форма не каталогизирована для данного отчетного периода !!!", MsgBoxStyle.Critical, s_FFF)
@@ -392,13 +395,11 @@ Partial Public Class Stat_LoadDD
         Dim A_DD_Str_Check() As String
         Dim A_DD_Gr_Check() As String
         Dim Err_True As Boolean
-        Dim NN As Integer
         Dim A_Temp As String
         Dim s_Str As String
         Dim a_Id() As Object = Nothing
         Dim s_Temp As String = ""
 
-        If b_New Then NN = 1 Else NN = 0
         ' a_Id stays Nothing if no catalogue entry matches form and base period. XLS_Load_ calls
         ' here only after Found_BasePer succeeded.
         For ll = 0 To a_Form.GetUpperBound(0)
@@ -424,9 +425,9 @@ Partial Public Class Stat_LoadDD
             Dim a_DD_Gr() As Object = CType(a_DDv(0), Object())
             A_DD_Str_Check = a_Id(j)(1)
             A_DD_Gr_Check = a_Id(j)(2)
-            ' In the new format a section holds one more row than the catalogue lists, for the
-            ' identifier row. For example, 10 catalogued rows need 11 entries (upper bound 10).
-            Dim b_Str As Integer = A_DD_Str_Check.GetUpperBound(0) + NN
+            ' In the new format too a section holds the catalogued rows: XLS_F_DD keeps the
+            ' identifier row and column apart, in a_Id_Gr and a_Id_Str.
+            Dim b_Str As Integer = A_DD_Str_Check.GetUpperBound(0)
             Dim b_Gr As Integer = A_DD_Gr_Check.GetUpperBound(0)
             ' A column count mismatch is reported in preference to a row count mismatch.
             If Not (a_DD_Gr.GetUpperBound(0) = b_Gr) Or Not (a_DDv.GetUpperBound(0) = b_Str) Then

@@ -150,4 +150,37 @@ Public Class LoadTests
         Assert.StartsWith("PR_++" & vbCrLf & "! 0000 001 01 24 12 2", Dat(dir, "2412", "2.01"))
         Assert.StartsWith("PR_??" & vbCrLf & "! 0000 001 02 24 12 2", Dat(dir, "2412", "2.02"))
     End Sub
+    <Fact>
+    Public Sub ExcelLoadOldMap()
+        ' Загрузка EXCEL-документов through 001_CNV.1: cell references only, one group a section.
+        Dim dir = TestEnv.Prepare("load")
+        Menu("Menu_Load_XLS_Click", "Stat_LoadDD", Sub(f) Assert.EndsWith("ЗАГРУЖЕН !!!", Open(CType(f, Stat_LoadDD).Tree_View, "1_001_2412.XLS").Text))
+        Assert.Equal("PR_++" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 20 30" & vbCrLf & "2 1 2 3" & vbCrLf & "3 11 22 33" & vbCrLf, Dat(dir, "2412", "1.01"))
+        Assert.StartsWith("PR_??" & vbCrLf & "! 0000 001 02 24 12 1" & vbCrLf & "1 5 6" & vbCrLf & "2 7 8", Dat(dir, "2412", "1.02"))
+    End Sub
+
+    <Fact>
+    Public Sub ExcelLoadNewMap()
+        ' 001_1.CNV (sheet 1): each group starts with the column ids, each row with its row id.
+        Dim dir = TestEnv.Prepare("load")
+        File.Delete(Path.Combine(dir, "FORM", "2024_12.001", "001_CNV.1"))
+        Menu("Menu_Load_XLS_Click", "Stat_LoadDD", Sub(f) Assert.EndsWith("ЗАГРУЖЕН !!!", Open(CType(f, Stat_LoadDD).Tree_View, "1_001_2412.XLS").Text))
+        Assert.Equal("PR_++" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 20 30" & vbCrLf & "2 1 2 3" & vbCrLf & "3 11 22 33" & vbCrLf, Dat(dir, "2412", "1.01"))
+    End Sub
+    <Fact>
+    Public Sub ExcelGroupedByUnits()
+        ' Сгруппировать по подразделениям: a unit's node lists its files of the period only.
+        Dim dir = TestEnv.Prepare("load")
+        File.Copy(Path.Combine(dir, "IMPORT", "1_001_2412.XLS"), Path.Combine(dir, "IMPORT", "1_001_2411.XLS"))
+        Menu("СгруппироватьПоПодразделениямToolStripMenuItem_Click", "Stat_LoadDD",
+             Sub(f)
+                 Dim t = CType(f, Stat_LoadDD).Tree_View
+                 Assert.Equal("001_2412 [1]", t.Nodes(0).Text)
+                 Assert.Equal({"1_001_2412.XLS"}, t.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+                 t.SelectedNode = t.Nodes(0)
+                 CallPrivate(f, "Tree_View_DoubleClick", t, EventArgs.Empty)
+                 Assert.EndsWith("ЗАГРУЖЕН !!!", t.Nodes(0).Nodes(0).Text)
+             End Sub)
+        Assert.StartsWith("PR_++" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 20 30", Dat(dir, "2412", "1.01"))
+    End Sub
 End Class
