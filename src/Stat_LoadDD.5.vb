@@ -501,10 +501,10 @@ Partial Public Class Stat_LoadDD
 
 
         ' Data are stored only when all sections passed (the replaced data go to ARCHIVE). a_True
-        ' then gets one flag per catalogued section.
+        ' then gets one flag per loaded section, as XLS_Write_DD reads it.
         If Not Err_True Then Err_True = Write_DD_All(a_DD, s_FFF, s_YYMM, s_Cod)
         If Not Err_True Then
-            ReDim a_True(a_Id.GetUpperBound(0))
+            ReDim a_True(a_DD.GetUpperBound(0))
             Err_True = XLS_V_Log(s_Mail_Adr, a_Cnf, a_Form, a_DD, s_FFF,
                                  s_BasePer, s_Cod, s_YYMM, s_File_SLOG, a_True, s_Temp)
             ' Write_DD_All's interim files go, so that XLS_Write_DD does not archive them.

@@ -54,7 +54,8 @@ Public Class LoadTests
     <Fact>
     Public Sub LogicControlRules()
         ' Unit 3 breaks every rule of the LOG: a comparison, a link to section 02, to the year before
-        ' and to December of the year before (-0-12), a row range, SUMM_S, SUMM_G and an IF.
+        ' and to December of the year before (-0-12), a row range, SUMM_S, SUMM_G and an IF; its file
+        ' carries a third section, which form 001 does not have.
         Dim dir = TestEnv.Prepare("load")
         Menu("Menu_Load_1_Click", "Stat_LoadDD", Sub(f) Open(CType(f, Stat_LoadDD).Tree_View, "3_001_2412"))
         Assert.StartsWith("PR_??" & vbCrLf & "! 0000 001 01 24 12 3" & vbCrLf & "1 10 20 5", Dat(dir, "2412", "3.01"))
@@ -65,6 +66,8 @@ Public Class LoadTests
             Assert.Contains(part, log)
         Next
         Assert.DoesNotContain("ВНИМАНИЕ", log)
+        ' A section beyond the catalogue (03) is written too, unchecked.
+        Assert.StartsWith("PR_??" & vbCrLf & "! 0000 001 03 24 12 3", Dat(dir, "2412", "3.03"))
     End Sub
 
     <Fact>
