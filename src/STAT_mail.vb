@@ -245,7 +245,7 @@ Public Class STAT_mail
         flag_Error = False
         s_Att_Z = ""
         '
-        s_YYMM = Text_YYYY.Text.Substring(2, 2) & Text_MM.Text
+        s_YYMM = Text_YYYY.Text.Substring(2, 2) & N_Char(Text_MM.Text)
         For i = 1 To o_Item.Attachments.Count
             o_Att = o_Item.Attachments.Item(i)
             s_Att = o_Att.FileName.ToLower
@@ -609,7 +609,7 @@ Public Class STAT_mail
         Dim o_Node_File As TreeNode
         Dim ss, s_File_New, s_Ext, s_FilePath, s_Mail As String
         '
-        s_Mail = o_Mail_Item.recipients(1).address
+        s_Mail = o_Mail_Item.SenderEmailAddress
         For i = 0 To o_Node.Nodes.Count - 1
             o_Node_File = o_Node.Nodes.Item(i)
             ss = o_Node_File.Text

@@ -2,7 +2,8 @@
 ' only the members the program calls. The mailbox is a folder on disk: the first line of the
 ' [DIR_MAIL] section of STAT_WIN.INI in the current folder, or MAIL in the current folder without
 ' it. Each default folder is a subfolder (INBOX, DELETED, SENT), each mail a folder in it holding
-' its attachment files and MAIL.TXT: "Subject: ...", "To: address; address", a blank line, the body.
+' its attachment files and MAIL.TXT: "Subject: ...", "To: address; address", "From: address", a
+' blank line, the body.
 <ComVisible(True), ProgId("Outlook.Application")>
 Public Class OutlookApplication
     Public Function GetNamespace(ByVal Type As String) As OutlookNameSpace
@@ -86,6 +87,7 @@ Public Class OutlookMailItem
     Private Dir As String
     Public Property Subject As String = ""
     Public Property [To] As String = ""
+    Public Property SenderEmailAddress As String = ""
     Public Property HTMLBody As String = ""
     Public ReadOnly Property Attachments As OutlookAttachments
 
@@ -103,6 +105,7 @@ Public Class OutlookMailItem
                     Select Case a(i).Substring(0, k).Trim.ToUpper
                         Case "SUBJECT" : Subject = a(i).Substring(k + 1).Trim
                         Case "TO" : [To] = a(i).Substring(k + 1).Trim
+                        Case "FROM" : SenderEmailAddress = a(i).Substring(k + 1).Trim
                     End Select
                 End If
                 i += 1
@@ -116,13 +119,6 @@ Public Class OutlookMailItem
         Next
     End Sub
 
-    ''' <summary>The addresses of the To line, split at ";".</summary>
-    Public ReadOnly Property Recipients As OutlookRecipients
-        Get
-            Return New OutlookRecipients([To].Split(";"c).Select(Function(s) s.Trim).Where(Function(s) s.Length > 0).ToList())
-        End Get
-    End Property
-
     ''' <summary>Moves the mail's folder into the given folder.</summary>
     Public Function Move(ByVal DestFldr As OutlookFolder) As OutlookMailItem
         Dim s_New As String = Path.Combine(DestFldr.Dir, Path.GetFileName(Dir))
@@ -134,7 +130,7 @@ Public Class OutlookMailItem
     ''' <summary>Writes the mail (MAIL.TXT with subject, addresses and body, and the attached
     ''' files) as a new folder in SENT.</summary>
     Public Sub Send()
-        If Recipients.Count = 0 Then Throw New InvalidOperationException("Нет адресата")
+        If [To].Trim.Length = 0 Then Throw New InvalidOperationException("Нет адресата")
         Dim s_Sent As String = New OutlookNameSpace().GetDefaultFolder(5).Dir
         Dim s_Name As String = Now.ToString("yyyyMMdd_HHmmss")
         Dim n As Integer = 1
@@ -148,30 +144,6 @@ Public Class OutlookMailItem
             Attachments(i).SaveAsFile(Path.Combine(Dir, Attachments(i).FileName))
         Next
     End Sub
-End Class
-
-Public Class OutlookRecipients
-    Private ReadOnly Addresses As List(Of String)
-
-    Friend Sub New(ByVal a As List(Of String))
-        Addresses = a
-    End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return Addresses.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As OutlookRecipient
-        Get
-            Return New OutlookRecipient With {.Address = Addresses(Index - 1)}
-        End Get
-    End Property
-End Class
-
-Public Class OutlookRecipient
-    Public Property Address As String
 End Class
 
 Public Class OutlookAttachments
