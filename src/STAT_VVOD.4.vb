@@ -320,8 +320,8 @@ Partial Public Class STAT_VVOD
 
         For l_Ll = 0 To l_Len
 
-            '---- Позиция разделителя (всегда есть)
-            i_Stroka = InStr(aa(l_Ll), ":") : If i_Stroka <= 0 Then Continue For
+            '---- Позиция разделителя (всегда есть); formula lines ("=") may hold ":" in IF(cond:value)
+            i_Stroka = InStr(aa(l_Ll), ":") : If i_Stroka <= 0 OrElse InStr(aa(l_Ll), "=") > 0 Then Continue For
 
             '-----Подготовка строки для анализа
             s_Info = aa(l_Ll) : b_fix = Del_SubStr(s_Info, "FIX")

@@ -158,9 +158,9 @@ Partial Public Class STAT_VVOD
                                 d_Val = 0
                                 For j = 0 To i_Col - 1
                                     Try
-                                        ' The sum only tells whether the row holds anything. Rows
-                                        ' summing to 0, such as "0 0" or "5 -5", are not written.
-                                        d_Val = d_Val + a_L(j)
+                                        ' The sum of magnitudes only tells whether the row holds
+                                        ' anything. Rows of zeros, such as "0 0", are not written.
+                                        d_Val = d_Val + Math.Abs(CDbl(a_L(j)))
                                     Catch ex As Exception
                                         b_Err = True
                                         MsgBox("Нечисловое данное !!!" & vbCrLf & vbCrLf & s_File, MsgBoxStyle.Critical, "строка = " & v & ", графа = " & j + 1)

@@ -476,7 +476,7 @@ Partial Public Class STAT_VVOD
             End If
         End If
         If System.IO.File.Exists(s_Temp) Then
-            Load_DD = F_A_Calc(g_a_DD, g_a_Calc, System.IO.File.ReadAllText(s_File_Dd_Calc, System.Text.Encoding.Default).ToUpper, s_YYYY, s_MM, _
+            Load_DD = F_A_Calc(g_a_DD, g_a_Calc, System.IO.File.ReadAllText(s_Temp, System.Text.Encoding.Default).ToUpper, s_YYYY, s_MM, _
                                s_FFF, N_Char(i_RR), str_i, STAT.g_A_Form)
             v_N_Str = g_a_N_Str
         End If

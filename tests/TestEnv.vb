@@ -95,3 +95,24 @@ Public Module TestEnv
         Return File.ReadAllText(path, System.Text.Encoding.Default)
     End Function
 End Module
+
+''' <summary>Helpers for the data-entry tests (tests/EntryTests.vb).</summary>
+Public Module EntryEnv
+    ''' <summary>Calls a form's own (private) event handler or function by name.</summary>
+    Public Function CallPrivate(target As Object, name As String, ParamArray args() As Object) As Object
+        Return target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(target, args)
+    End Function
+
+    ''' <summary>Like TestEnv.OnShown, but the action runs after the timer tick, so message boxes it raises get closed.</summary>
+    Public Sub WhenShown(typeName As String, action As Action(Of Form))
+        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(New MethodInvoker(Sub() action(f))))
+    End Sub
+
+    ''' <summary>Types text into a grid cell the way the user does: begin edit, text, end edit.</summary>
+    Public Sub TypeCell(grid As DataGridView, row As Integer, col As Integer, text As String)
+        grid.CurrentCell = grid.Rows(row).Cells(col)
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = text
+        grid.EndEdit()
+    End Sub
+End Module

@@ -1,0 +1,49 @@
+Imports WindowsApplication1
+
+''' <summary>ВВОД ДАННЫХ: STAT_VV (status grid), STAT_VVOD (one table), its menus, Form_vv_1_gr (tests/data/entry).</summary>
+Public Class EntryTests
+    Private Shared Function OpenVV() As STAT_VV
+        TestEnv.StartStat()
+        Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+        vv.Show()
+        Application.DoEvents()
+        vv.Combo_FFF.Text = "001"
+        Application.DoEvents()
+        Return vv
+    End Function
+
+    <Fact>
+    Public Sub Explore()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          File.AppendAllText("/tmp/elog", "start" & vbLf)
+                          Dim vv = OpenVV()
+                          File.AppendAllText("/tmp/elog", "opened" & vbLf)
+                          For Each r As DataGridViewRow In vv.Data_Grid.Rows
+                              log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
+                          Next
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(0).Cells(2)
+                          EntryEnv.WhenShown("STAT_VVOD", Sub(f)
+                                                           Dim d = CType(f, STAT_VVOD)
+                                                           log.Add(f.Text)
+                                                           File.AppendAllText("/tmp/elog", "vvod " & f.Text & vbLf)
+                                                           EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
+                                                           EntryEnv.TypeCell(d.Data_DD, 1, 0, "5")
+                                                           EntryEnv.TypeCell(d.Data_DD, 0, 2, "2,5")
+                                                           For Each r As DataGridViewRow In d.Data_DD.Rows
+                                                               log.Add(String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value & "/" & c.Style.BackColor.Name)))
+                                                           Next
+                                                           File.AppendAllText("/tmp/elog", String.Join(vbLf, log) & vbLf)
+                                                           d.Menu_ExitWrite.PerformClick()
+                                                           File.AppendAllText("/tmp/elog", "clicked" & vbLf)
+                                                       End Sub)
+                          EntryEnv.CallPrivate(vv, "Data_Grid_DoubleClick", vv, EventArgs.Empty)
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        For Each f In Directory.GetFiles(Path.Combine(dir, "DAT"), "*", SearchOption.AllDirectories)
+            log.Add(f & vbLf & File.ReadAllText(f))
+        Next
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+End Class
