@@ -148,7 +148,8 @@ Public Class Form_CheckList
         Dim i_0, j_0 As Integer
         Dim s_Head_Mass, s_Full_Row, s_No_Zero, s_Err As String
 
-        s_Head_Mass = "! 0000 " & s_FFF & " " & s_RR & " " & s_YY & " " & s_MM & " " & s_Cod & vbCrLf
+        ' The status line comes first, as STAT_VVOD writes it, so STAT_VV shows "?" for the new file.
+        s_Head_Mass = "PR_? " & vbCrLf & "! 0000 " & s_FFF & " " & s_RR & " " & s_YY & " " & s_MM & " " & s_Cod & vbCrLf
         s_Full_Row = ""
         For i_0 = 1 To i_Dey_All
             s_Full_Row = i_0

@@ -306,6 +306,8 @@ Public Class Form_vv_1_gr
                 s_Rez = s_Rez & vbCrLf
                 STAT_Cod.Del_All(s_Rez)
                 STAT_Cod.Txt_Split(r_Row, s_Rez, vbCrLf)
+                ' A row missing from the file gives an empty value.
+                s_Rez = ""
 
                 If r_Row.Length > 0 Then
                     For i_st = 0 To r_Row.Length - 1

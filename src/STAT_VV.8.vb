@@ -251,7 +251,8 @@ Partial Public Class STAT_VV
                 Menu_Log.Enabled = 1 : Menu_Del.Enabled = 1
             End If : Menu_A.Enabled = 1 : V_A_Summ(My.Forms.STAT.g_A_CNF) : Menu_Exp.Enabled = 1 : If File.Exists(s_Print_Dir + "\" + s_FFF + "_" + s_Base_Data.Substring(2) + ".XLS") Then menu_EXCEL.Enabled = 1 Else menu_EXCEL.Enabled = 0
             If File.Exists(s_Print_Dir + "\" + s_FFF + "_" + s_Base_Data.Substring(2) + ".DOC") Then Menu_WORD.Enabled = 1 Else Menu_WORD.Enabled = 0
-            .CurrentCell = .Rows(0).Cells(2) : .Focus()
+            If .Rows.Count > 0 Then .CurrentCell = .Rows(0).Cells(2)
+            .Focus()
         End With : Return ff_Err_Shif
     End Function
     Private Sub Data_Grid_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Data_Grid.SelectionChanged

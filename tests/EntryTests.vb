@@ -13,6 +13,59 @@ Public Class EntryTests
     End Function
 
     <Fact>
+    Public Sub Explore3()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim str1 = Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.STR")
+        Dim t = File.ReadAllBytes(str1) : File.Delete(str1) : File.WriteAllBytes(str1, t)
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          log.Add(String.Join(",", CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Select(Function(r) r(0) & "/" & r(1) & "/" & r(2))))
+                          EntryEnv.WhenShown("Form_vv_1_gr", Sub(f)
+                                                                 Dim g = CType(f, Form_vv_1_gr)
+                                                                 g.Combo_FFF.Text = "001"
+                                                                 g.Text_RR.Text = "1"
+                                                                 g.Text_GR.Text = "2"
+                                                                 g.Button_Load.PerformClick()
+                                                                 log.Add(g.Text)
+                                                                 For Each r As DataGridViewRow In g.Data_Grid.Rows
+                                                                     log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
+                                                                 Next
+                                                                 EntryEnv.TypeCell(g.Data_Grid, 0, 0, "7")
+                                                                 EntryEnv.TypeCell(g.Data_Grid, 2, 1, "9")
+                                                                 EntryEnv.WhenShown("Form_CheckList", Sub(c)
+                                                                                                          Dim cl = CType(c, Form_CheckList)
+                                                                                                          cl.Checked_List.SetItemChecked(3, False)
+                                                                                                          cl.Button1.PerformClick()
+                                                                                                      End Sub)
+                                                                 g.menu_СохранитьИВыйти.PerformClick()
+                                                             End Sub)
+                          main.ПоОднойГрафеДляВсехПодразделенийToolStripMenuItem.PerformClick()
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        For Each f In Directory.GetFiles(Path.Combine(dir, "DAT"), "*", SearchOption.AllDirectories)
+            log.Add(f & vbLf & File.ReadAllText(f))
+        Next
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+
+    <Fact>
+    Public Sub Explore2()
+        Dim dir = TestEnv.Prepare("entry")
+        For Each c In {"1", "3", "99"}
+            File.Copy(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01"), Path.Combine(dir, "DAT", "DAT_2412.001", c & ".01"))
+        Next
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Menu_TypeAbsent.PerformClick()
+                          log.Add(vv.Data_Grid.Rows.Count)
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+
+    <Fact>
     Public Sub Explore()
         Dim dir = TestEnv.Prepare("entry")
         Dim log As New List(Of String)
