@@ -21,7 +21,7 @@ Public Class EntryTests
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           log.Add(String.Join(",", CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Select(Function(r) r(0) & "/" & r(1) & "/" & r(2))))
-                          EntryEnv.WhenShown("Form_vv_1_gr", Sub(f)
+                          TestCalls.WhenShown("Form_vv_1_gr", Sub(f)
                                                                  Dim g = CType(f, Form_vv_1_gr)
                                                                  g.Combo_FFF.Text = "001"
                                                                  g.Text_RR.Text = "1"
@@ -33,7 +33,7 @@ Public Class EntryTests
                                                                  Next
                                                                  EntryEnv.TypeCell(g.Data_Grid, 0, 0, "7")
                                                                  EntryEnv.TypeCell(g.Data_Grid, 2, 1, "9")
-                                                                 EntryEnv.WhenShown("Form_CheckList", Sub(c)
+                                                                 TestCalls.WhenShown("Form_CheckList", Sub(c)
                                                                                                           Dim cl = CType(c, Form_CheckList)
                                                                                                           cl.Checked_List.SetItemChecked(3, False)
                                                                                                           cl.Button1.PerformClick()
@@ -77,7 +77,7 @@ Public Class EntryTests
                               log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
                           Next
                           vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(0).Cells(2)
-                          EntryEnv.WhenShown("STAT_VVOD", Sub(f)
+                          TestCalls.WhenShown("STAT_VVOD", Sub(f)
                                                            Dim d = CType(f, STAT_VVOD)
                                                            log.Add(f.Text)
                                                            File.AppendAllText("/tmp/elog", "vvod " & f.Text & vbLf)
@@ -91,7 +91,7 @@ Public Class EntryTests
                                                            d.Menu_ExitWrite.PerformClick()
                                                            File.AppendAllText("/tmp/elog", "clicked" & vbLf)
                                                        End Sub)
-                          EntryEnv.CallPrivate(vv, "Data_Grid_DoubleClick", vv, EventArgs.Empty)
+                          TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv, EventArgs.Empty)
                       End Sub)
         log.AddRange(TestEnv.Messages)
         For Each f In Directory.GetFiles(Path.Combine(dir, "DAT"), "*", SearchOption.AllDirectories)

@@ -96,18 +96,34 @@ Public Module TestEnv
     End Function
 End Module
 
-''' <summary>Helpers for the data-entry tests (tests/EntryTests.vb).</summary>
-Public Module EntryEnv
-    ''' <summary>Calls a form's own (private) event handler or function by name.</summary>
-    Public Function CallPrivate(target As Object, name As String, ParamArray args() As Object) As Object
-        Return target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(target, args)
+''' <summary>Helpers for the load/import tests: private handlers of the dialogs called by name.</summary>
+Public Module TestCalls
+    ''' <summary>What the action given to WhenShown threw (the dialog's loop would swallow it).</summary>
+    Public Failure As Exception
+    ''' <summary>Calls a method of obj that is not public (an event handler, Load_File...).</summary>
+    Public Function CallPrivate(obj As Object, name As String, ParamArray args() As Object) As Object
+        Dim m = obj.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
+        Return m.Invoke(obj, args)
     End Function
 
-    ''' <summary>Like TestEnv.OnShown, but the action runs after the timer tick, so message boxes it raises get closed.</summary>
+    ''' <summary>Like OnShown, but runs action once the dialog's message loop has started (so that
+    ''' the message boxes it raises are closed as they come), then closes the dialog.</summary>
     Public Sub WhenShown(typeName As String, action As Action(Of Form))
-        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(New MethodInvoker(Sub() action(f))))
+        Failure = Nothing
+        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(Sub()
+                                                           Try
+                                                               action(f)
+                                                           Catch ex As Exception
+                                                               Failure = ex
+                                                           Finally
+                                                               f.Close()
+                                                           End Try
+                                                       End Sub))
     End Sub
+End Module
 
+''' <summary>Helpers for the data-entry tests (tests/EntryTests.vb).</summary>
+Public Module EntryEnv
     ''' <summary>Types text into a grid cell the way the user does: begin edit, text, end edit.</summary>
     Public Sub TypeCell(grid As DataGridView, row As Integer, col As Integer, text As String)
         grid.CurrentCell = grid.Rows(row).Cells(col)
