@@ -124,11 +124,6 @@ End Module
 
 ''' <summary>Helpers for the data-entry tests (tests/EntryTests.vb).</summary>
 Public Module EntryEnv
-    ''' <summary>Like TestEnv.OnShown, but the action runs after the timer tick, so message boxes it raises get closed.</summary>
-    Public Sub WhenShown(typeName As String, action As Action(Of Form))
-        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(New MethodInvoker(Sub() action(f))))
-    End Sub
-
     ''' <summary>Types text into a grid cell the way the user does: begin edit, text, end edit.</summary>
     Public Sub TypeCell(grid As DataGridView, row As Integer, col As Integer, text As String)
         grid.CurrentCell = grid.Rows(row).Cells(col)
