@@ -263,7 +263,7 @@ Public Class Stat_Log_PERIOD
 
                         If l_Return = False Then
                             'Загружаем его в функцию проверки, предварительно создав ему необходимую структуру 
-                            l_Return = Stat_LoadDD.TXT_Load_("", s_File, g_aa_Form, STAT.g_A_CNF, s_Cod, s_Kod, s_MM, t_Node, s_File_SLOG)
+                            l_Return = Stat_LoadDD.TXT_Load_(Nothing, s_File, g_aa_Form, STAT.g_A_CNF, s_Cod, s_Kod, s_MM, t_Node, s_File_SLOG)
                         End If
                     End If
                 End If

@@ -81,4 +81,25 @@ Public Class Entry2Tests
         Next
         File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
     End Sub
+    <Fact>
+    Public Sub ExplorePeriod()
+        Dim dir = TestEnv.Prepare("load")
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & "MAIL_ a@b.c" & vbCrLf & "MAIL_OUT"))
+        Dim f1 = Path.Combine(dir, "DAT", "DAT_2412.001", "2.01")
+        File.WriteAllText(f1, File.ReadAllText(f1).Replace("3 11", "3 12"))
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          TestCalls.WhenShown("Stat_Log_PERIOD", Sub(f)
+                                                                     Dim t = CType(f, Stat_Log_PERIOD).Tree_View
+                                                                     t.SelectedNode = t.Nodes(0).Nodes(0)
+                                                                     TestCalls.CallPrivate(f, "Tree_View_NodeMouseDoubleClick", t, Nothing)
+                                                                 End Sub)
+                          TestCalls.CallPrivate(main, "Menu_LOG_PERIOD_Click", main, EventArgs.Empty)
+                      End Sub)
+        log.Add(File.ReadAllText(f1))
+        log.AddRange(TestEnv.Messages)
+        File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
+    End Sub
 End Class
