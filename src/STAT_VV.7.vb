@@ -430,8 +430,8 @@ Partial Public Class STAT_VV
         Dim s_NN As String = ""
         s_now = Now
         s_KOD = ""
-        s_YYYY = STAT.Text_YYYY.Text.Trim.Substring(2)
-        s_MM = STAT.Text_MM.Text.Trim
+        s_YYYY = Me.Txt_YYYY.Text.Trim.Substring(2)
+        s_MM = Me.Txt_MM.Text.Trim
         s_dir = STAT.g_Dir_Dat
         s_DAT = ""
 

@@ -57,6 +57,12 @@ Public Class Entry2Tests
                                                                                  t.Button1.PerformClick()
                                                                              End Sub)
                                           TestCalls.CallPrivate(vv, "Menu_Log_Vib_Click", vv, EventArgs.Empty)
+                                      Case "edit"
+                                          Dim f3 = Path.Combine(dir, "DAT", "DAT_2412.001", "3.01")
+                                          File.WriteAllText(f3, File.ReadAllText(f3).Replace("1 40 30 1", "1 41 30 1"))
+                                      Case "edit5"
+                                          Dim f3 = Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")
+                                          File.WriteAllText(f3, File.ReadAllText(f3).Replace("3 91 1 1", "3 90 1 1"))
                                       Case "period"
                                           vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
                                           For Each r As DataGridViewRow In vv.Data_Grid.Rows
