@@ -107,9 +107,10 @@ Partial Public Class STAT_VV
 
         End If
 
-        ' The report menu is enabled when at least one of its two items is enabled. With an
-        ' empty s_BasePer both keep their previous state.
-        If menu_HTM.Enabled = False And menu_EXCEL.Enabled = False Then
+        ' The report menu is enabled when at least one of its two items is enabled, or the form
+        ' has a .DOC template in place of the .XLS one (В файл WORD). With an empty s_BasePer both
+        ' keep their previous state.
+        If menu_HTM.Enabled = False And menu_EXCEL.Enabled = False And Not File.Exists(s_Dir_CNF & "\" & s_FFF & "_" & Mid(s_BasePer, 3, 4) & ".DOC") Then
             Menu_Otchet.Enabled = False
         Else
             Menu_Otchet.Enabled = True
