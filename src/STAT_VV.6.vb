@@ -152,7 +152,7 @@ LABEL_EXP_088:
 
     Private Sub Menu_ExpPodrALL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Menu_ExpPodrALL.Click
         Dim s_File_EXP As String
-        Dim S_wild As String = STAT.g_A_Reg(0)(0)
+        Dim S_wild As String = g_vv_a_REG(0)(0)
         Dim s_Dir As String
         Dim i As Integer = 0
         Dim s_TXT As String = ""
@@ -160,8 +160,8 @@ LABEL_EXP_088:
         Dim S_NumRow As String = ""
         Dim s_YYMM As String
 
-        Dim s_YY As String = STAT.Text_YYYY.Text
-        Dim s_MM As String = STAT.Text_MM.Text
+        Dim s_YY As String = Txt_YYYY.Text
+        Dim s_MM As String = Txt_MM.Text
         ' Substring(2) keeps the year from its third character on, so a four-digit year gives two
         ' digits.
         s_YYMM = s_YY.Substring(2) + Stat_Cod.N_Char(s_MM)

@@ -54,7 +54,7 @@ Partial Public Class STAT_VV
                 Menu_ExpPodrALL.Enabled = True
             End If
         End With
-        Call VV_A_Reg(g_vv_a_REG, s_Cod, s_NameReg)
+        g_vv_a_REG = Nothing : Call VV_A_Reg(g_vv_a_REG, s_Cod, s_NameReg)
         ' This runs after the single-form check above, so visibility depends only on the number of
         ' regions, whatever the enabled state is.
         If g_vv_a_REG.GetUpperBound(0) = 0 Then
@@ -104,12 +104,12 @@ Partial Public Class STAT_VV
         a_Vib = Nothing
         For L = 0 To a_Form.GetUpperBound(0)
             s_NameReg = a_Form(L)
-            ' If no entry has a numeric code, s_Cod keeps the text from the last entry, and that
-            ' text is still added as the code below.
+            ' If no entry has a numeric code, s_Cod keeps the text from the last entry, which is
+            ' not taken for a code below.
             s_Cod = F_Str(s_NameReg, "-", s_NameReg).ToString.Trim
             If s_Cod.Length > 0 AndAlso IsNumeric(s_Cod) Then Exit For
         Next
-        If s_Cod.Length > 0 Then
+        If s_Cod.Length > 0 AndAlso IsNumeric(s_Cod) Then
             ReDim a_Vib(1)
             a_Vib(0) = s_Cod
             a_Vib(1) = s_NameReg

@@ -110,4 +110,33 @@ Public Class Entry2Tests
         log.AddRange(TestEnv.Messages)
         File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
     End Sub
+    <Fact>
+    Public Sub ExploreSingle()
+        Dim dir = TestEnv.Prepare("entry2")
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & (Environment.GetEnvironmentVariable("E2INI") & "").Replace(";", vbCrLf)))
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & Environment.GetEnvironmentVariable("E2END")))
+        Dim log As New List(Of String)
+        Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
+        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01"), "PR_!!" & vbCrLf & "! 0000 001 01 25 01 2" & vbCrLf & "1 80 0 1" & vbCrLf & "2 10 1 0" & vbCrLf & "3 91 1 1" & vbCrLf)
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          For k = 1 To 2
+                              TestCalls.WhenShown("STAT_VV", Sub(f)
+                                                                 Dim vv = CType(f, STAT_VV)
+                                                                 log.Add("hdr " & String.Join(",", vv.Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.HeaderCell.Value)))
+                                                                 log.Add("rows " & vv.Data_Grid.Rows.Count & " exp " & vv.Menu_ExpPodrALL.Available & " " & vv.Menu_ExpPodrALL.Enabled & " reg " & main.g_A_Reg.Length)
+                                                                 If Environment.GetEnvironmentVariable("E2PER") = "1" Then vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
+                                                                 TestCalls.CallPrivate(vv, "Menu_ExpPodrALL_Click", vv, EventArgs.Empty)
+                                                             End Sub)
+                              main.menu_ВВОД_ДАННЫХ.PerformClick()
+                              If TestCalls.Failure IsNot Nothing Then log.Add("FAIL " & TestCalls.Failure.ToString())
+                          Next
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        For Each f In Directory.GetFiles(Path.Combine(dir, "EXPORT"), "*", SearchOption.AllDirectories)
+            log.Add(f & vbLf & File.ReadAllText(f))
+        Next
+        File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
+    End Sub
 End Class
