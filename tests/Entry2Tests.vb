@@ -65,6 +65,8 @@ Public Class Entry2Tests
                                           File.WriteAllText(f3, File.ReadAllText(f3).Replace("3 91 1 1", "3 90 1 1"))
                                       Case "row2"
                                           vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                                      Case "empty"
+                                          File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02"), "")
                                       Case "period"
                                           vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
                                           For Each r As DataGridViewRow In vv.Data_Grid.Rows
