@@ -218,7 +218,7 @@ Partial Public Class STAT_VV
                 s_Txt = F_Str(s_Ost, "=", s_Ost)
                 s_Txt = F_Str(s_Ost, Chr(13) & Chr(10), s_Ost)
                 s_YYYY_OLDDD = s_Txt.Trim
-                s_Txt = F_Str(s_Txt, "MM", s_Ost)
+                s_Txt = F_Str(File.ReadAllText(s_file_OLDDD).ToUpper, vbLf & "MM", s_Ost)
                 s_Txt = F_Str(s_Ost, "=", s_Ost)
                 s_Txt = F_Str(s_Ost, Chr(13) & Chr(10), s_Ost)
                 s_MM_OLDDD = s_Txt.Trim

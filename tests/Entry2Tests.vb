@@ -67,6 +67,11 @@ Public Class Entry2Tests
                                           vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
                                       Case "empty"
                                           File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02"), "")
+                                      Case "mmsame"
+                                          log.Add("old " & vv.F_PR_OldDD("2024", "12") & " " & vv.F_PR_OldDD("2025", "01"))
+                                      Case "mmfirst"
+                                          File.WriteAllText(ini, File.ReadAllText(ini).Replace("YYYY=2024" & vbCrLf & "MM=12", "MM=12" & vbCrLf & "YYYY=2024"))
+                                          log.Add("old " & vv.F_PR_OldDD("2024", "12") & " " & vv.F_PR_OldDD("2025", "01"))
                                       Case "period"
                                           vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
                                           For Each r As DataGridViewRow In vv.Data_Grid.Rows
