@@ -1,149 +1,218 @@
 Imports WindowsApplication1
+Imports System.Text.RegularExpressions
 
-''' <summary>ВВОД ДАННЫХ, STAT_VV's service menus (tests/data/entry2).</summary>
+''' <summary>ВВОД ДАННЫХ, the service menus of STAT_VV on tests/data/entry2: units 2 and 3 of 2412
+''' (unit 2 with both sections), unit 2 of 2501 breaking the sum rule of section 01 (90 &lt;&gt; 91).</summary>
 Public Class Entry2Tests
-    Private Shared Function OpenVV() As STAT_VV
-        TestEnv.StartStat()
-        Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
-        vv.Show()
-        Application.DoEvents()
-        vv.Combo_FFF.Text = "001"
-        Application.DoEvents()
-        Return vv
+    ''' <summary>Prepares the data, with lines added to [STAT_WIN].</summary>
+    Private Shared Function Prepare(Optional keys As String = "") As String
+        Dim dir = TestEnv.Prepare("entry2")
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & keys))
+        Return dir
     End Function
 
-    Private Shared Sub Dump(log As List(Of String), g As DataGridView)
-        For Each r As DataGridViewRow In g.Rows
-            log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value & "/" & c.Style.BackColor.Name)))
-        Next
+    Private Shared Function Dat(dir As String, yymm As String, name As String) As String
+        Return TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_" & yymm & ".001", name))
+    End Function
+
+    ''' <summary>Opens ВВОД ДАННЫХ from the main window on form 001 (in January 2025 when asked), ticks
+    ''' the units named and runs body on the window.</summary>
+    Private Shared Sub InVV(body As Action(Of STAT_VV), Optional jan As Boolean = False, Optional ticked As String = "")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          TestCalls.WhenShown("STAT_VV", Sub(f)
+                                                             Dim vv = CType(f, STAT_VV)
+                                                             If jan Then vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1"
+                                                             vv.Combo_FFF.Text = "001"
+                                                             For Each r As DataGridViewRow In vv.Data_Grid.Rows
+                                                                 r.Cells(0).Value = ticked.Split(","c).Contains(CStr(r.HeaderCell.Value))
+                                                             Next
+                                                             body(vv)
+                                                         End Sub)
+                          main.menu_ВВОД_ДАННЫХ.PerformClick()
+                      End Sub)
+        If TestCalls.Failure IsNot Nothing Then Throw New Exception(TestCalls.Failure.Message & " | " & String.Join(" | ", TestEnv.Messages), TestCalls.Failure)
+    End Sub
+
+    Private Shared Function TempLog(dir As String) As String
+        Return TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "LOG_2_001-*.HTM").Single())
+    End Function
+
+    <Fact>
+    Public Sub LogicOfAllFormsChecksTheWindowsPeriod()
+        ' The window shows January 2025 while the main window stays in December 2024.
+        Dim dir = Prepare()
+        InVV(Sub(vv)
+                 TestCalls.WhenShown("Form_LOG_ALL", Sub(f) CType(f, Form_LOG_ALL).Button_LOG_ALL.PerformClick())
+                 vv.Menu_LOG_ALL.PerformClick()
+             End Sub, jan:=True, ticked:="2")
+        Assert.Contains("90 <> 91", TempLog(dir))
+        Assert.StartsWith("PR_??" & vbCrLf & "! 0000 001 01 25 01 2", Dat(dir, "2501", "2.01"))
+        Assert.Equal("PR_!!" & vbCrLf & "! 0000 001 02 24 12 2" & vbCrLf & "1 5 6" & vbCrLf & "2 7 8" & vbCrLf, Dat(dir, "2412", "2.02"))
     End Sub
 
     <Fact>
-    Public Sub Explore()
-        Dim dir = TestEnv.Prepare("entry2")
-        Dim log As New List(Of String)
-        Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
-        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01"), "PR_!!" & vbCrLf & "! 0000 001 01 25 01 2" & vbCrLf & "1 80 0 1" & vbCrLf & "2 10 1 0" & vbCrLf & "3 91 1 1" & vbCrLf)
-        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & (Environment.GetEnvironmentVariable("E2INI") & "").Replace(";", vbCrLf)))
-        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.02"), "PR_!!" & vbCrLf & "! 0000 001 02 25 01 2" & vbCrLf & "1 5 6" & vbCrLf & "2 7 8" & vbCrLf)
-        Dim steps = Environment.GetEnvironmentVariable("E2STEPS")
-        TestEnv.RunUi(Sub()
-                          Dim vv = OpenVV()
-                          Dump(log, vv.Data_Grid)
-                          log.Add("mail " & (WindowsApplication1.My.MyProject.Forms.STAT.g_Mail Is Nothing) & " " & STAT_Cod.In_A_Cnf(WindowsApplication1.My.MyProject.Forms.STAT.g_A_CNF, "MAIL_OUT", "STAT_WIN"))
-                          For Each m In {vv.Menu_Log_Vib, vv.Menu_LOG_ALL, vv.Menu_Summ, vv.Menu_SummV, vv.Menu_Arch, vv.Menu_Arch_V, vv.menu_Восстановление, vv.Menu_ReadOnly, vv.Menu_Write, vv.menu_Удалить, vv.menu_УдалениеАрх, vv.Menu_Spr_YYYYMM, vv.Menu_Print, vv.Menu_V_Dec, vv.Menu_ExpPodrALL, vv.Menu_Exp, vv.Menu_Otchet}
-                              log.Add(m.Name & " enabled=" & m.Enabled & " visible=" & m.Available)
-                          Next
-                          For Each r As DataGridViewRow In vv.Data_Grid.Rows
-                              r.Cells(0).Value = (Environment.GetEnvironmentVariable("E2TICK") & "").Contains(r.HeaderCell.Value)
-                          Next
-                          For Each s In steps.Split(","c)
-                              TestEnv.Messages.Add("--- " & s)
-                              Try
-                                  Select Case s
-                                      Case "logall"
-                                          TestCalls.WhenShown("Form_LOG_ALL", Sub(f)
-                                                                                 TestCalls.CallPrivate(f, "Button_LOG_ALL_Click", f, EventArgs.Empty)
-                                                                             End Sub)
-                                          TestCalls.CallPrivate(vv, "Menu_LOG_ALL_Click", vv, EventArgs.Empty)
-                                      Case "vib"
-                                          TestCalls.WhenShown("form_Log_Vib", Sub(f)
-                                                                                 Dim t = CType(f, form_Log_Vib)
-                                                                                 For Each n As TreeNode In t.Tree_View.Nodes
-                                                                                     log.Add("node " & n.Text & " " & n.Nodes.Count)
-                                                                                     n.Checked = True
-                                                                                 Next
-                                                                                 t.Button1.PerformClick()
-                                                                             End Sub)
-                                          TestCalls.CallPrivate(vv, "Menu_Log_Vib_Click", vv, EventArgs.Empty)
-                                      Case "edit"
-                                          Dim f3 = Path.Combine(dir, "DAT", "DAT_2412.001", "3.01")
-                                          File.WriteAllText(f3, File.ReadAllText(f3).Replace("1 40 30 1", "1 41 30 1"))
-                                      Case "edit5"
-                                          Dim f3 = Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")
-                                          File.WriteAllText(f3, File.ReadAllText(f3).Replace("3 91 1 1", "3 90 1 1"))
-                                      Case "row2"
-                                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
-                                      Case "empty"
-                                          File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02"), "")
-                                      Case "mmsame"
-                                          log.Add("old " & vv.F_PR_OldDD("2024", "12") & " " & vv.F_PR_OldDD("2025", "01"))
-                                      Case "mmfirst"
-                                          File.WriteAllText(ini, File.ReadAllText(ini).Replace("YYYY=2024" & vbCrLf & "MM=12", "MM=12" & vbCrLf & "YYYY=2024"))
-                                          log.Add("old " & vv.F_PR_OldDD("2024", "12") & " " & vv.F_PR_OldDD("2025", "01"))
-                                      Case "period"
-                                          vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
-                                          For Each r As DataGridViewRow In vv.Data_Grid.Rows
-                                              r.Cells(0).Value = (Environment.GetEnvironmentVariable("E2TICK") & "").Contains(r.HeaderCell.Value)
-                                          Next
-                                      Case Else
-                                          Dim name = s
-                                          Dim mi = vv.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
-                                          mi.Invoke(vv, {vv, EventArgs.Empty})
-                                  End Select
-                              Catch ex As Exception
-                                  log.Add("EXC " & s & ": " & ex.ToString())
-                              End Try
-                              If TestCalls.Failure IsNot Nothing Then log.Add("FAIL " & TestCalls.Failure.ToString()) : TestCalls.Failure = Nothing
-                              Application.DoEvents()
-                              Dump(log, vv.Data_Grid)
-                          Next
-                      End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories)
-            If f.Contains("/DAT/") OrElse f.Contains("/TEMP/") OrElse f.Contains("/EXPORT/") OrElse f.Contains("/MAIL/") Then log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
+    Public Sub SelectiveLogicControl()
+        ' January 2025 in the window, December 2024 (no data folder) in the main window; unit 3's
+        ' section 02 is an empty file; protocols go by mail (MAIL_OUT) only where there is an address.
+        Dim dir = Prepare("MAIL_OUT" & vbCrLf & "center@stat.ru")
+        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "3.01"), Dat(dir, "2412", "3.01").Replace("24 12", "25 01"))
+        Directory.Delete(Path.Combine(dir, "DAT", "DAT_2412.001"), True)
+        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "3.02"), "")
+        InVV(Sub(vv)
+                 TestCalls.WhenShown("form_Log_Vib", Sub(f)
+                                                         Dim v = CType(f, form_Log_Vib)
+                                                         Assert.Equal("Раздел 01", v.Tree_View.Nodes.Cast(Of TreeNode).Single().Text)
+                                                         v.Tree_View.Nodes(0).Checked = True
+                                                         v.Button1.PerformClick()
+                                                     End Sub)
+                 vv.Menu_Log_Vib.PerformClick()
+             End Sub, jan:=True, ticked:="2,3")
+        Assert.Contains("001 2501", TempLog(dir))
+        Assert.Contains("90 <> 91", TempLog(dir))
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Разрушены данные") AndAlso m.Contains("3.02"))
+        Assert.False(Directory.Exists(Path.Combine(dir, "MAIL", "SENT")))
+        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.Contains("Ошибка при отправлении"))
     End Sub
+
     <Fact>
-    Public Sub ExplorePeriod()
-        Dim dir = TestEnv.Prepare("load")
-        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & "MAIL_ a@b.c" & vbCrLf & "MAIL_OUT"))
-        Dim f1 = Path.Combine(dir, "DAT", "DAT_2412.001", "2.01")
-        File.WriteAllText(f1, File.ReadAllText(f1).Replace("3 11", "3 12"))
-        Dim log As New List(Of String)
-        TestEnv.RunUi(Sub()
-                          Dim main = TestEnv.StartStat()
-                          TestCalls.WhenShown("Stat_Log_PERIOD", Sub(f)
-                                                                     Dim t = CType(f, Stat_Log_PERIOD).Tree_View
-                                                                     t.SelectedNode = t.Nodes(0).Nodes(0)
-                                                                     TestCalls.CallPrivate(f, "Tree_View_NodeMouseDoubleClick", t, Nothing)
-                                                                 End Sub)
-                          TestCalls.CallPrivate(main, "Menu_LOG_PERIOD_Click", main, EventArgs.Empty)
-                      End Sub)
-        log.Add(File.ReadAllText(f1))
-        log.AddRange(TestEnv.Messages)
-        File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
+    Public Sub SumsAreWrittenAndChecked()
+        Dim dir = Prepare()
+        InVV(Sub(vv)
+                 vv.Menu_Summ.PerformClick()
+                 Dim f3 = Path.Combine(dir, "DAT", "DAT_2412.001", "3.01")
+                 File.WriteAllText(f3, File.ReadAllText(f3).Replace("1 40 30 1", "1 41 30 1"))
+                 vv.Menu_SummV.PerformClick()
+             End Sub)
+        Assert.EndsWith("! 0000 001 01 24 12 99" & vbCrLf & "1 120 30 2" & vbCrLf & "2 20 2 0" & vbCrLf & "3 90 1 1" & vbCrLf, Dat(dir, "2412", "99.01"))
+        Dim check = TestEnv.ReadText(Path.Combine(dir, "TEMP", "1.HTM"))
+        Assert.Contains("Раздел 01 !!! неверная сумма", check)
+        Assert.Contains("<td>121 / 120</td>", check)
+        Assert.Contains("Раздел 02 - просуммированное значение идентично", check)
     End Sub
+
     <Fact>
-    Public Sub ExploreSingle()
-        Dim dir = TestEnv.Prepare("entry2")
+    Public Sub ArchiveCompareRestoreAndRemoveArchives()
+        ' In January 2025 (the window's period, not the main window's).
+        Dim dir = Prepare()
+        Dim f2 = Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")
+        Dim archive = Path.Combine(dir, "DAT", "_ARCHIVE")
+        InVV(Sub(vv)
+                 vv.Menu_Arch.PerformClick()
+                 File.WriteAllText(f2, File.ReadAllText(f2).Replace("3 91 1 1", "3 90 1 1"))
+                 vv.Menu_Arch_V.PerformClick()
+                 Assert.Equal(Drawing.Color.Red, vv.Data_Grid.Rows(1).Cells(2).Style.BackColor)
+                 Assert.Equal(Drawing.Color.Green, vv.Data_Grid.Rows(1).Cells(3).Style.BackColor)
+                 Assert.Contains("<td>90/91</td>", TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "001*.HTM").Single()))
+                 vv.menu_Восстановление.PerformClick()
+                 Assert.Contains("3 91 1 1", File.ReadAllText(f2))
+                 Assert.Contains("3 90 1 1", File.ReadAllText(Path.Combine(Directory.GetDirectories(archive, "DAT_2501.001 - 002 *").Single(), "2.01")))
+                 vv.menu_УдалениеАрх.PerformClick()
+             End Sub, jan:=True)
+        Assert.Empty(Directory.GetDirectories(archive))
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Данные восстановлены"))
+    End Sub
+
+    <Fact>
+    Public Sub ProtectedTablesAreNotDeleted()
+        Dim dir = Prepare()
+        Dim f2 = Path.Combine(dir, "DAT", "DAT_2412.001", "2.01")
+        InVV(Sub(vv)
+                 vv.Menu_ReadOnly.PerformClick()
+                 Assert.True(File.GetAttributes(f2).HasFlag(FileAttributes.ReadOnly))
+                 vv.menu_Удалить.PerformClick()
+                 Assert.True(File.Exists(f2))
+                 vv.Menu_Write.PerformClick()
+                 vv.menu_Удалить.PerformClick()
+             End Sub, ticked:="2")
+        Assert.False(File.Exists(f2))
+        Assert.False(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02")))
+        Assert.True(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "3.01")))
+        Assert.Equal({"Количество таблиц = 2: Защита установлена !!!" & vbCrLf & vbCrLf & "Количество отчетов = 1",
+                      "WindowsApplication1: Не помечена ни одна запись !!!",
+                      "Количество таблиц = 2: Защита снята !!!" & vbCrLf & vbCrLf & "Количество отчетов = 1",
+                      "Количество таблиц = 2: Удалено отчетов = 1"}, TestEnv.Messages.Where(Function(m) m.Contains("!!!") OrElse m.Contains("=")).Take(4))
+    End Sub
+
+    <Fact>
+    Public Sub ReferenceAndItsPrint()
+        ' STAT_WIN.INI with the month before the year (the window compares it with its own period).
+        Dim dir = Prepare()
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & (Environment.GetEnvironmentVariable("E2INI") & "").Replace(";", vbCrLf)))
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & Environment.GetEnvironmentVariable("E2END")))
-        Dim log As New List(Of String)
-        Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
-        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01"), "PR_!!" & vbCrLf & "! 0000 001 01 25 01 2" & vbCrLf & "1 80 0 1" & vbCrLf & "2 10 1 0" & vbCrLf & "3 91 1 1" & vbCrLf)
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("YYYY=2024" & vbCrLf & "MM=12", "MM=12" & vbCrLf & "YYYY=2024"))
+        InVV(Sub(vv)
+                 Assert.Equal(4, vv.Data_Grid.Rows.Count)
+                 ' Справка is enabled when there are several forms.
+                 TestCalls.CallPrivate(vv, "Menu_Spr_YYYYMM_Click", vv, EventArgs.Empty)
+                 vv.Menu_Print.PerformClick()
+             End Sub)
+        Dim unit2 = "'>2</td>\s*<td[^>]*>Северный район</td>\s*<td[^>]*>"
+        Assert.Matches(unit2 & "!!!</td>", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "SPR_202412.HTM")))
+        Assert.Matches(unit2 & "!!</td>\s*<td[^>]*>!!</td>", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "SPR.htm")))
+    End Sub
+
+    <Fact>
+    Public Sub NonIntegerDataAreListed()
+        Dim dir = Prepare()
+        Dim f3 = Path.Combine(dir, "DAT", "DAT_2412.001", "3.01")
+        File.WriteAllText(f3, File.ReadAllText(f3).Replace("1 40 30 1", "1 40,5 30 1"))
+        InVV(Sub(vv) vv.Menu_V_Dec.PerformClick())
+        Assert.Contains("ОБНАРУЖЕНЫ НЕЦЕЛОЧИСЛЕННЫЕ ДАННЫЕ !!!: Южный район : раздел 01" & vbCrLf, TestEnv.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub ExportAllFormsOfTheUnit()
+        ' A numbered entry in [STAT_WIN] makes the window one unit's, also when opened again.
+        Dim dir = Prepare("2 - Северный район")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           For k = 1 To 2
                               TestCalls.WhenShown("STAT_VV", Sub(f)
                                                                  Dim vv = CType(f, STAT_VV)
-                                                                 log.Add("hdr " & String.Join(",", vv.Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.HeaderCell.Value)))
-                                                                 log.Add("rows " & vv.Data_Grid.Rows.Count & " exp " & vv.Menu_ExpPodrALL.Available & " " & vv.Menu_ExpPodrALL.Enabled & " reg " & main.g_A_Reg.Length)
-                                                                 If Environment.GetEnvironmentVariable("E2PER") = "1" Then vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
+                                                                 Assert.Equal("2", vv.Data_Grid.Rows.Cast(Of DataGridViewRow).Single().HeaderCell.Value)
+                                                                 Assert.True(vv.Menu_ExpPodrALL.Available)
+                                                                 vv.Txt_YYYY.Text = "2025" : vv.Txt_MM.Text = "1" : vv.Combo_FFF.Text = "001"
+                                                                 ' Enabled when there are several forms.
                                                                  TestCalls.CallPrivate(vv, "Menu_ExpPodrALL_Click", vv, EventArgs.Empty)
                                                              End Sub)
                               main.menu_ВВОД_ДАННЫХ.PerformClick()
-                              If TestCalls.Failure IsNot Nothing Then log.Add("FAIL " & TestCalls.Failure.ToString())
+                              If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
                           Next
                       End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(Path.Combine(dir, "EXPORT"), "*", SearchOption.AllDirectories)
-            log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/e2log", String.Join(vbLf, log))
+        Assert.Equal("! 0000 001 01 25 01 2" & vbCrLf & "1 80 0 1" & vbCrLf & "2 10 1 0" & vbCrLf & "3 91 1 1" & vbCrLf & vbCrLf &
+                     "! 0000 001 02 25 01 2" & vbCrLf & "1 5 6" & vbCrLf & "2 7 8" & vbCrLf & vbCrLf,
+                     TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_202501.TXT")))
+        ' An entry with a dash but no number ends [STAT_WIN]: no unit of its own, all units shown.
+        dir = Prepare()
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & "stat-center@mail.ru"))
+        InVV(Sub(vv) Assert.Equal({"1", "2", "3", "99"}, vv.Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.HeaderCell.Value))))
+    End Sub
+
+    <Fact>
+    Public Sub ExportIsMailed()
+        Dim dir = Prepare("MAIL_OUT" & vbCrLf & "center@stat.ru")
+        InVV(Sub(vv)
+                 vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                 vv.Menu_Exp.PerformClick()
+             End Sub)
+        Dim sent = Directory.GetDirectories(Path.Combine(dir, "MAIL", "SENT")).Single()
+        Assert.Contains("To: CENTER@STAT.RU", TestEnv.ReadText(Path.Combine(sent, "MAIL.TXT")))
+        Assert.Equal(TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.TXT")), TestEnv.ReadText(Path.Combine(sent, "2_001_2412.TXT")))
+    End Sub
+
+    <Fact>
+    Public Sub ReportIntoTheDocTemplate()
+        ' Form 001 has only a .DOC template (FORM\001_2412.DOC).
+        Dim dir = Prepare()
+        InVV(Sub(vv)
+                 Assert.True(vv.Menu_Otchet.Enabled)
+                 vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                 vv.Menu_WORD.PerformClick()
+             End Sub)
+        Dim doc = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.DOC"))
+        Assert.Contains("Подразделение: Северный район", doc)
+        Assert.Contains("3" & vbTab & "90" & vbTab & "1" & vbTab & "1", doc)
     End Sub
 End Class
