@@ -13,6 +13,28 @@ Public Class EntryTests
     End Function
 
     <Fact>
+    Public Sub Explore4()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.Data_Grid.Rows(2).Cells(0).Value = True
+                          vv.Menu_Log.PerformClick()
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                          vv.Menu_Exp.PerformClick()
+                          For Each r As DataGridViewRow In vv.Data_Grid.Rows
+                              log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
+                          Next
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("EXPORT") Or x.Contains("TEMP"))
+            log.Add(f & vbLf & File.ReadAllText(f))
+        Next
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+
+    <Fact>
     Public Sub Explore3()
         Dim dir = TestEnv.Prepare("entry")
         Dim str1 = Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.STR")
