@@ -260,8 +260,9 @@ Public Class Stat_Str
         Dim i_G, i_H As Integer
         Dim s_File, s_Arch, s_MM, s_Head As String
         Dim s_Str As String = STAT_VV.Txt_Str.Text.Trim
-        s_MM = N_Char(CInt(STAT.Text_MM.Text.Trim))
-        Dim s_YY As String = N_Char_(CInt(STAT.Text_YYYY.Text.Trim), 4)
+        ' The header names the period of the folder written, STAT_VV's.
+        s_MM = N_Char(CInt(STAT_VV.Txt_MM.Text.Trim))
+        Dim s_YY As String = N_Char_(CInt(STAT_VV.Txt_YYYY.Text.Trim), 4)
         s_YY = s_YY.Substring(2)
         i_UB0 = a_DD.GetUpperBound(0)
         i_UB1 = a_DD.GetUpperBound(1)

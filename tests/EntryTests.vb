@@ -13,6 +13,64 @@ Public Class EntryTests
     End Function
 
     <Fact>
+    Public Sub Explore6()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          log.Add("summ " & vv.Menu_S.Enabled & vv.Menu_Summ.Enabled & vv.Menu_SummV.Enabled)
+                          vv.Menu_Summ.PerformClick()
+                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
+                          vv.Menu_SummV.PerformClick()
+                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
+                          vv.Menu_Arch.PerformClick()
+                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
+                          File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02"), "PR_!!" & vbCrLf & "! 0000 001 02 24 12 2" & vbCrLf & "1 5 7" & vbCrLf & "2 7 8" & vbCrLf)
+                          vv.Menu_Arch_V.PerformClick()
+                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.menu_Восстановление.PerformClick()
+                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("DAT") Or x.Contains("TEMP") Or x.Contains("ARCH"))
+            log.Add(f & vbLf & File.ReadAllText(f))
+        Next
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+
+    <Fact>
+    Public Sub Explore5()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+                          vv.Show()
+                          vv.Txt_YYYY.Text = "2025"
+                          vv.Txt_MM.Text = "1"
+                          vv.Menu_VVOD_Str.PerformClick()
+                          vv.Combo_FFF.Text = vv.Combo_FFF.Items(0)
+                          vv.Txt_RR.Text = "1"
+                          vv.Txt_Str.Text = "2"
+                          TestCalls.WhenShown("Stat_Str", Sub(f)
+                                                              Dim g = CType(f, Stat_Str)
+                                                              log.Add(g.Text & " / " & g.Label_RR.Text & " / " & g.Label_Str.Text)
+                                                              EntryEnv.TypeCell(g.Data_Grid, 0, 2, "4")
+                                                              EntryEnv.TypeCell(g.Data_Grid, 0, 4, "6")
+                                                              g.Data_Grid.Rows(0).Cells(0).Value = True
+                                                              g.Button_Save.PerformClick()
+                                                          End Sub)
+                          vv.Button_Str.PerformClick()
+                      End Sub)
+        log.AddRange(TestEnv.Messages)
+        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("DAT_25"))
+            log.Add(f & vbLf & File.ReadAllText(f))
+        Next
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+
+    <Fact>
     Public Sub Explore4()
         Dim dir = TestEnv.Prepare("entry")
         Dim log As New List(Of String)
