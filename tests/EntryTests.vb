@@ -1,48 +1,182 @@
 Imports WindowsApplication1
+Imports System.Drawing
 
-''' <summary>ВВОД ДАННЫХ: STAT_VV (status grid), STAT_VVOD (one table), its menus, Form_vv_1_gr (tests/data/entry).</summary>
+''' <summary>ВВОД ДАННЫХ (tests/data/entry): STAT_VV's status grid and menus, STAT_VVOD for one table
+''' (section 01 has .CALC with a link to section 02 and an IF, .Dec, .ZERO and .LOG), Stat_Str and
+''' Form_vv_1_gr. Units 1, 2, 3 and 99 (= 1 + 2 + 3), period 2024 12.</summary>
 Public Class EntryTests
+    ''' <summary>STAT_VV (ВВОД ДАННЫХ) shown over the main window, form 001 chosen.</summary>
     Private Shared Function OpenVV() As STAT_VV
         TestEnv.StartStat()
         Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
         vv.Show()
         Application.DoEvents()
         vv.Combo_FFF.Text = "001"
-        Application.DoEvents()
         Return vv
     End Function
 
-    <Fact>
-    Public Sub Explore6()
-        Dim dir = TestEnv.Prepare("entry")
-        Dim log As New List(Of String)
-        TestEnv.RunUi(Sub()
-                          Dim vv = OpenVV()
-                          log.Add("summ " & vv.Menu_S.Enabled & vv.Menu_Summ.Enabled & vv.Menu_SummV.Enabled)
-                          vv.Menu_Summ.PerformClick()
-                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
-                          vv.Menu_SummV.PerformClick()
-                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
-                          vv.Menu_Arch.PerformClick()
-                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
-                          File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02"), "PR_!!" & vbCrLf & "! 0000 001 02 24 12 2" & vbCrLf & "1 5 7" & vbCrLf & "2 7 8" & vbCrLf)
-                          vv.Menu_Arch_V.PerformClick()
-                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
-                          vv.menu_Восстановление.PerformClick()
-                          log.Add(String.Join(",", TestEnv.Messages)) : TestEnv.Messages.Clear()
-                      End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("DAT") Or x.Contains("TEMP") Or x.Contains("ARCH"))
-            log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    Private Shared Function Marks(vv As STAT_VV) As String()
+        Return vv.Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.HeaderCell.Value & ":" & r.Cells(2).Value & "|" & r.Cells(3).Value)).ToArray()
+    End Function
+
+    Private Shared Function Row(g As DataGridView, i As Integer) As String
+        Return String.Join(" ", g.Rows(i).Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value))
+    End Function
+
+    Private Shared Function Dat(dir As String, name As String) As String
+        Return TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2412.001", name))
+    End Function
+
+    ''' <summary>Opens STAT_VVOD with Enter on the unit's row, column of section 1; body drives it.</summary>
+    Private Shared Sub EnterTable(vv As STAT_VV, unitRow As Integer, body As Action(Of STAT_VVOD))
+        vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(unitRow).Cells(2)
+        TestCalls.WhenShown("STAT_VVOD", Sub(f) body(CType(f, STAT_VVOD)))
+        TestCalls.CallPrivate(vv, "Data_Grid_KeyDown", vv.Data_Grid, New KeyEventArgs(Keys.Enter))
+        If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
     End Sub
 
     <Fact>
-    Public Sub Explore5()
+    Public Sub StatusGridShowsMarksAndAbsentUnits()
         Dim dir = TestEnv.Prepare("entry")
-        Dim log As New List(Of String)
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          Assert.Equal({"1:|!!", "2:!!|!!", "3:!!|", "99:|"}, Marks(vv))
+                          vv.Menu_TypeAbsent.PerformClick()
+                          Assert.Equal({"99:|"}, Marks(vv))
+                          ' Once every unit has reported, Отсутствующие shows an empty grid.
+                          File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "99.02"), "нет отметки" & vbCrLf)
+                          vv.Menu_TypeAbsent.PerformClick()
+                          Assert.Equal(0, vv.Data_Grid.Rows.Count)
+                          vv.Menu_TypeAll.PerformClick()
+                          Assert.Equal("99:|---", Marks(vv).Last())
+                      End Sub)
+    End Sub
+
+    ''' <summary>A new table: typed cells, row 3 computed by .CALC, saved with PR_ and header, copied to ARCHIVE.</summary>
+    <Fact>
+    Public Sub TableIsEnteredComputedAndSaved()
+        Dim dir = TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          EnterTable(vv, 0, Sub(d)
+                                                EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
+                                                EntryEnv.TypeCell(d.Data_DD, 1, 0, "5")
+                                                EntryEnv.TypeCell(d.Data_DD, 1, 1, "1")
+                                                EntryEnv.TypeCell(d.Data_DD, 0, 2, "2,5")
+                                                Assert.Equal("15 5 2,5", Row(d.Data_DD, 2))
+                                                d.Menu_ExitWrite.PerformClick()
+                                            End Sub)
+                          Assert.Equal("1:?|!!", Marks(vv)(0))
+                      End Sub)
+        Dim saved = "PR_? " & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 0 2,5" & vbCrLf & "2 5 1 0" & vbCrLf & "3 15 5 2,5" & vbCrLf
+        Assert.Equal(saved, Dat(dir, "1.01"))
+        Assert.Equal(saved, TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "DAT", "DAT_2412.001", "ARCHIVE"), "1.01 - *").Single()))
+        Assert.Empty(TestEnv.Messages)
+    End Sub
+
+    ''' <summary>Unit 2's saved table: decimals cut to .Dec, a row summing to zero, a .ZERO cell, and
+    ''' row 3 = rows 1 + 2 (column 2 adds section 02's cell through link 2, column 3 is an IF).</summary>
+    <Fact>
+    Public Sub EntryRulesDecimalsZeroCellsAndFormulas()
+        TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          EnterTable(vv, 1, Sub(d)
+                                                Dim g = d.Data_DD
+                                                Assert.Equal({"80 0 1,2", "3 -3 0,0", "83 2 1,2"}, {Row(g, 0), Row(g, 1), Row(g, 2)})
+                                                Assert.Equal(Color.Yellow, g.Rows(1).Cells(2).Style.ForeColor)
+                                                EntryEnv.TypeCell(g, 1, 2, "1")
+                                                Assert.Equal(Color.Red, g.Rows(1).Cells(2).Style.BackColor)
+                                                Assert.Equal("2,2", g.Rows(2).Cells(2).Value)
+                                                EntryEnv.TypeCell(g, 0, 2, "0")
+                                                EntryEnv.TypeCell(g, 0, 0, "100")
+                                                Assert.Equal("103 2 0", Row(g, 2))
+                                                Assert.True(g.Rows(2).Cells(0).ReadOnly)
+                                                d.Menu_Exit_NotWrite.PerformClick()
+                                            End Sub)
+                      End Sub)
+        Assert.Empty(TestEnv.Messages)
+    End Sub
+
+    ''' <summary>A letter typed into a cell is refused; once corrected the table saves.</summary>
+    <Fact>
+    Public Sub NonNumericCellIsRefused()
+        Dim dir = TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          EnterTable(vv, 0, Sub(d)
+                                                EntryEnv.TypeCell(d.Data_DD, 0, 0, "1о")
+                                                Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Нечисловое данное"))
+                                                EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
+                                                d.Menu_ExitWrite.PerformClick()
+                                            End Sub)
+                      End Sub)
+        Assert.Contains("1 10 0 0" & vbCrLf, Dat(dir, "1.01"))
+    End Sub
+
+    <Fact>
+    Public Sub LogicControlMarksTheTickedUnits()
+        Dim dir = TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.Data_Grid.Rows(2).Cells(0).Value = True
+                          vv.Menu_Log.PerformClick()
+                          Assert.Equal({"2:++|??", "3:??|?0"}, Marks(vv).Skip(1).Take(2).ToArray())
+                      End Sub)
+        Assert.StartsWith("PR_++", Dat(dir, "2.01"))
+        Assert.StartsWith("PR_??", Dat(dir, "3.01"))
+        Dim report = TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "LOG_3_001-*.HTM").Single())
+        Assert.Contains("0  <> 40 + 10", report)
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesTheUnitsSections()
+        Dim dir = TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                          vv.Menu_Exp.PerformClick()
+                      End Sub)
+        Assert.Equal("! 0000 001 01 24 12 2" & vbCrLf & "1 80 0 1,25" & vbCrLf & "2 3 -3 0" & vbCrLf & "3 83 2 1,2",
+                     TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.TXT")).Split({vbCrLf & vbCrLf}, StringSplitOptions.None)(0))
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Экспорт данных завершен"))
+    End Sub
+
+    <Fact>
+    Public Sub SummationAndItsCheck()
+        Dim dir = TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Menu_Summ.PerformClick()
+                          vv.Menu_SummV.PerformClick()
+                      End Sub)
+        Assert.EndsWith("1 120 30 2,25" & vbCrLf & "2 13 -2 0" & vbCrLf & "3 83 2 1,2" & vbCrLf, Dat(dir, "99.01"))
+        Assert.Contains("Раздел 01 - просуммированное значение идентично", TestEnv.ReadText(Path.Combine(dir, "TEMP", "1.HTM")))
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveCompareAndRestore()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim live = Path.Combine(dir, "DAT", "DAT_2412.001", "2.02")
+        Dim before = File.ReadAllText(live)
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Menu_Arch.PerformClick()
+                          File.WriteAllText(live, before.Replace("1 5 6", "1 5 7"))
+                          vv.Menu_Arch_V.PerformClick()
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.menu_Восстановление.PerformClick()
+                      End Sub)
+        Assert.Contains("<td>7/6</td>", TestEnv.ReadText(Path.Combine(dir, "TEMP", "001 - ЧИСЛЕННОСТЬ И ЗАНЯТОСТЬ.HTM")))
+        Assert.Equal(before, File.ReadAllText(live))
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Данные восстановлены"))
+    End Sub
+
+    ''' <summary>One row for all units, in STAT_VV's own period (2025 01), not the main window's.</summary>
+    <Fact>
+    Public Sub OneRowForAllUnits()
+        Dim dir = TestEnv.Prepare("entry")
         TestEnv.RunUi(Sub()
                           TestEnv.StartStat()
                           Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
@@ -55,128 +189,47 @@ Public Class EntryTests
                           vv.Txt_Str.Text = "2"
                           TestCalls.WhenShown("Stat_Str", Sub(f)
                                                               Dim g = CType(f, Stat_Str)
-                                                              log.Add(g.Text & " / " & g.Label_RR.Text & " / " & g.Label_Str.Text)
+                                                              Assert.Equal("Cтрока 2 // Строка вторая", g.Label_Str.Text)
                                                               EntryEnv.TypeCell(g.Data_Grid, 0, 2, "4")
                                                               EntryEnv.TypeCell(g.Data_Grid, 0, 4, "6")
                                                               g.Data_Grid.Rows(0).Cells(0).Value = True
                                                               g.Button_Save.PerformClick()
                                                           End Sub)
                           vv.Button_Str.PerformClick()
+                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
                       End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("DAT_25"))
-            log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+        Assert.Equal("PR_? " & vbCrLf & "! 0000 001 01 25 01 1" & vbCrLf & "1 0 0 0" & vbCrLf & "2 4 0 6" & vbCrLf & "3 0 0 0" & vbCrLf,
+                     TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "1.01")))
     End Sub
 
+    ''' <summary>J40: column 2 of section 01 for all units; a unit whose file lacks the row shows it empty;
+    ''' Сохранить и выйти writes the ticked units (a new file gets a PR_ line).</summary>
     <Fact>
-    Public Sub Explore4()
+    Public Sub OneColumnForAllUnits()
         Dim dir = TestEnv.Prepare("entry")
-        Dim log As New List(Of String)
-        TestEnv.RunUi(Sub()
-                          Dim vv = OpenVV()
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
-                          vv.Data_Grid.Rows(2).Cells(0).Value = True
-                          vv.Menu_Log.PerformClick()
-                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
-                          vv.Menu_Exp.PerformClick()
-                          For Each r As DataGridViewRow In vv.Data_Grid.Rows
-                              log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
-                          Next
-                      End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("EXPORT") Or x.Contains("TEMP"))
-            log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
-    End Sub
-
-    <Fact>
-    Public Sub Explore3()
-        Dim dir = TestEnv.Prepare("entry")
-        Dim str1 = Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.STR")
-        Dim t = File.ReadAllBytes(str1) : File.Delete(str1) : File.WriteAllBytes(str1, t)
-        Dim log As New List(Of String)
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          log.Add(String.Join(",", CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Select(Function(r) r(0) & "/" & r(1) & "/" & r(2))))
                           TestCalls.WhenShown("Form_vv_1_gr", Sub(f)
-                                                                 Dim g = CType(f, Form_vv_1_gr)
-                                                                 g.Combo_FFF.Text = "001"
-                                                                 g.Text_RR.Text = "1"
-                                                                 g.Text_GR.Text = "2"
-                                                                 g.Button_Load.PerformClick()
-                                                                 log.Add(g.Text)
-                                                                 For Each r As DataGridViewRow In g.Data_Grid.Rows
-                                                                     log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
-                                                                 Next
-                                                                 EntryEnv.TypeCell(g.Data_Grid, 0, 0, "7")
-                                                                 EntryEnv.TypeCell(g.Data_Grid, 2, 1, "9")
-                                                                 TestCalls.WhenShown("Form_CheckList", Sub(c)
-                                                                                                          Dim cl = CType(c, Form_CheckList)
-                                                                                                          cl.Checked_List.SetItemChecked(3, False)
-                                                                                                          cl.Button1.PerformClick()
-                                                                                                      End Sub)
-                                                                 g.menu_СохранитьИВыйти.PerformClick()
-                                                             End Sub)
+                                                                  Dim g = CType(f, Form_vv_1_gr)
+                                                                  g.Combo_FFF.Text = "001"
+                                                                  g.Text_RR.Text = "1"
+                                                                  g.Text_GR.Text = "2"
+                                                                  g.Button_Load.PerformClick()
+                                                                  Assert.Equal({" 0 30 ", " -3 1 ", " 2  "}, {Row(g.Data_Grid, 0), Row(g.Data_Grid, 1), Row(g.Data_Grid, 2)})
+                                                                  EntryEnv.TypeCell(g.Data_Grid, 0, 0, "7")
+                                                                  EntryEnv.TypeCell(g.Data_Grid, 2, 1, "9")
+                                                                  TestCalls.WhenShown("Form_CheckList", Sub(c)
+                                                                                                            Dim cl = CType(c, Form_CheckList)
+                                                                                                            cl.Checked_List.SetItemChecked(3, False)
+                                                                                                            cl.Button1.PerformClick()
+                                                                                                        End Sub)
+                                                                  g.menu_СохранитьИВыйти.PerformClick()
+                                                              End Sub)
                           main.ПоОднойГрафеДляВсехПодразделенийToolStripMenuItem.PerformClick()
+                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
                       End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(Path.Combine(dir, "DAT"), "*", SearchOption.AllDirectories)
-            log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
-    End Sub
-
-    <Fact>
-    Public Sub Explore2()
-        Dim dir = TestEnv.Prepare("entry")
-        For Each c In {"1", "3", "99"}
-            File.Copy(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01"), Path.Combine(dir, "DAT", "DAT_2412.001", c & ".01"))
-        Next
-        Dim log As New List(Of String)
-        TestEnv.RunUi(Sub()
-                          Dim vv = OpenVV()
-                          vv.Menu_TypeAbsent.PerformClick()
-                          log.Add(vv.Data_Grid.Rows.Count)
-                      End Sub)
-        log.AddRange(TestEnv.Messages)
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
-    End Sub
-
-    <Fact>
-    Public Sub Explore()
-        Dim dir = TestEnv.Prepare("entry")
-        Dim log As New List(Of String)
-        TestEnv.RunUi(Sub()
-                          File.AppendAllText("/tmp/elog", "start" & vbLf)
-                          Dim vv = OpenVV()
-                          File.AppendAllText("/tmp/elog", "opened" & vbLf)
-                          For Each r As DataGridViewRow In vv.Data_Grid.Rows
-                              log.Add(r.HeaderCell.Value & ": " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value)))
-                          Next
-                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(0).Cells(2)
-                          TestCalls.WhenShown("STAT_VVOD", Sub(f)
-                                                           Dim d = CType(f, STAT_VVOD)
-                                                           log.Add(f.Text)
-                                                           File.AppendAllText("/tmp/elog", "vvod " & f.Text & vbLf)
-                                                           EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
-                                                           EntryEnv.TypeCell(d.Data_DD, 1, 0, "5")
-                                                           EntryEnv.TypeCell(d.Data_DD, 0, 2, "2,5")
-                                                           For Each r As DataGridViewRow In d.Data_DD.Rows
-                                                               log.Add(String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) "" & c.Value & "/" & c.Style.BackColor.Name)))
-                                                           Next
-                                                           File.AppendAllText("/tmp/elog", String.Join(vbLf, log) & vbLf)
-                                                           d.Menu_ExitWrite.PerformClick()
-                                                           File.AppendAllText("/tmp/elog", "clicked" & vbLf)
-                                                       End Sub)
-                          TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv, EventArgs.Empty)
-                      End Sub)
-        log.AddRange(TestEnv.Messages)
-        For Each f In Directory.GetFiles(Path.Combine(dir, "DAT"), "*", SearchOption.AllDirectories)
-            log.Add(f & vbLf & File.ReadAllText(f))
-        Next
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+        Assert.Equal("PR_?" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 0 7 0" & vbCrLf & "2 0 0 0" & vbCrLf & "3 0 0 0" & vbCrLf, Dat(dir, "1.01"))
+        Assert.Contains("3 83 9 1,2", Dat(dir, "2.01"))
+        Assert.False(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "99.01")))
     End Sub
 End Class
