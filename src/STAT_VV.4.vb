@@ -65,6 +65,8 @@ Partial Public Class STAT_VV
             Else
                 menu_EXCEL.Enabled = False
             End If
+            ' A .DOC template beside it reports through Word.
+            Menu_WORD.Enabled = File.Exists(s_Dir_CNF & "\" & s_FFF & "_" & s_BasePer.Substring(2, 4) & ".DOC")
 
             ' For s_BasePer "202403" the folder is "2024_03.<form>" and the list is
             ' "<form>_2403.TXT". s_BasePer needs at least 6 characters.
@@ -107,9 +109,9 @@ Partial Public Class STAT_VV
 
         End If
 
-        ' The report menu is enabled when at least one of its two items is enabled. With an
-        ' empty s_BasePer both keep their previous state.
-        If menu_HTM.Enabled = False And menu_EXCEL.Enabled = False Then
+        ' The report menu is enabled when at least one of its items is enabled. With an
+        ' empty s_BasePer they keep their previous state.
+        If menu_HTM.Enabled = False And menu_EXCEL.Enabled = False And Menu_WORD.Enabled = False Then
             Menu_Otchet.Enabled = False
         Else
             Menu_Otchet.Enabled = True

@@ -173,6 +173,19 @@ Public Class EntryTests
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Данные восстановлены"))
     End Sub
 
+    ''' <summary>Отчет for unit 2 through the form's .DOC template (the only one it has).</summary>
+    <Fact>
+    Public Sub ReportThroughTheDocTemplate()
+        Dim dir = TestEnv.Prepare("entry")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          Assert.True(vv.Menu_Otchet.Enabled)
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                          vv.Menu_WORD.PerformClick()
+                      End Sub)
+        Assert.Contains("Подразделение: Северный район", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.DOC")))
+    End Sub
+
     ''' <summary>One row for all units, in STAT_VV's own period (2025 01), not the main window's.</summary>
     <Fact>
     Public Sub OneRowForAllUnits()
