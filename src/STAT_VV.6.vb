@@ -152,7 +152,8 @@ LABEL_EXP_088:
 
     Private Sub Menu_ExpPodrALL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Menu_ExpPodrALL.Click
         Dim s_File_EXP As String
-        Dim S_wild As String = STAT.g_A_Reg(0)(0)
+        ' The file is named after the unit exported, as ADD_S_TXT reads it.
+        Dim S_wild As String = g_vv_a_REG(0)(0)
         Dim s_Dir As String
         Dim i As Integer = 0
         Dim s_TXT As String = ""

@@ -54,6 +54,8 @@ Partial Public Class STAT_VV
                 Menu_ExpPodrALL.Enabled = True
             End If
         End With
+        ' Cleared first: the dialog instance is reused, and VV_A_Reg appends to the list.
+        g_vv_a_REG = Nothing
         Call VV_A_Reg(g_vv_a_REG, s_Cod, s_NameReg)
         ' This runs after the single-form check above, so visibility depends only on the number of
         ' regions, whatever the enabled state is.
@@ -104,10 +106,10 @@ Partial Public Class STAT_VV
         a_Vib = Nothing
         For L = 0 To a_Form.GetUpperBound(0)
             s_NameReg = a_Form(L)
-            ' If no entry has a numeric code, s_Cod keeps the text from the last entry, and that
-            ' text is still added as the code below.
+            ' A non-numeric code is cleared, as in the second section, so text such as an address
+            ' with "-" is never taken for a unit.
             s_Cod = F_Str(s_NameReg, "-", s_NameReg).ToString.Trim
-            If s_Cod.Length > 0 AndAlso IsNumeric(s_Cod) Then Exit For
+            If s_Cod.Length > 0 AndAlso IsNumeric(s_Cod) Then Exit For Else s_Cod = ""
         Next
         If s_Cod.Length > 0 Then
             ReDim a_Vib(1)

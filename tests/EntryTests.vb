@@ -130,17 +130,54 @@ Public Class EntryTests
         Assert.Contains("0  <> 40 + 10", report)
     End Sub
 
+    Private Shared Sub AddToStatWin(dir As String, lines As String)
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & lines))
+    End Sub
+
+    ''' <summary>With MAIL_OUT the export is also mailed to the configured address (one with a "-",
+    ''' last in [STAT_WIN], which must not be taken for a unit code).</summary>
     <Fact>
-    Public Sub ExportWritesTheUnitsSections()
+    Public Sub ExportWritesTheUnitsSectionsAndMailsThem()
         Dim dir = TestEnv.Prepare("entry")
+        AddToStatWin(dir, "MAIL_OUT" & vbCrLf & "obl-stat@mail.ru")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
+                          Assert.Equal(4, vv.Data_Grid.Rows.Count)
                           vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
                           vv.Menu_Exp.PerformClick()
                       End Sub)
+        Dim exported = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.TXT"))
         Assert.Equal("! 0000 001 01 24 12 2" & vbCrLf & "1 80 0 1,25" & vbCrLf & "2 3 -3 0" & vbCrLf & "3 83 2 1,2",
-                     TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.TXT")).Split({vbCrLf & vbCrLf}, StringSplitOptions.None)(0))
+                     exported.Split({vbCrLf & vbCrLf}, StringSplitOptions.None)(0))
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Экспорт данных завершен"))
+        Dim sent = Directory.GetDirectories(Path.Combine(dir, "MAIL", "SENT")).Single()
+        Assert.Contains("To: OBL-STAT@MAIL.RU", TestEnv.ReadText(Path.Combine(sent, "MAIL.TXT")))
+        Assert.Equal(exported, TestEnv.ReadText(Path.Combine(sent, "2_001_2412.TXT")))
+    End Sub
+
+    ''' <summary>A unit named in [STAT_WIN] works alone; Экспорт ВСЕХ форм подразделения, offered
+    ''' again when ВВОД is opened a second time, writes its file under its own code.</summary>
+    <Fact>
+    Public Sub ExportOfAllFormsOfTheSingleUnit()
+        Dim dir = TestEnv.Prepare("entry")
+        AddToStatWin(dir, "2 - Северный район")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          For Each k In {1, 2}
+                              TestCalls.WhenShown("STAT_VV", Sub(f)
+                                                                 Dim vv = CType(f, STAT_VV)
+                                                                 vv.Combo_FFF.Text = "001"
+                                                                 Assert.Equal({"2:!!|!!"}, Marks(vv))
+                                                                 Assert.True(vv.Menu_ExpPodrALL.Visible)
+                                                                 ' Disabled with a single form in the list; its handler is what it runs.
+                                                                 If k = 2 Then TestCalls.CallPrivate(vv, "Menu_ExpPodrALL_Click", vv, EventArgs.Empty)
+                                                             End Sub)
+                              main.menu_ВВОД_ДАННЫХ.PerformClick()
+                              If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                          Next
+                      End Sub)
+        Assert.StartsWith("! 0000 001 01 24 12 2" & vbCrLf, TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_202412.TXT")))
     End Sub
 
     <Fact>
