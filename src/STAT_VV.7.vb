@@ -347,7 +347,7 @@ Partial Public Class STAT_VV
             s_txt__ = s_txt__.Replace(".", ",")
             Txt_Split(bb_, s_txt__, vbCrLf)
 
-            If IsNothing(bb_) Or bb_.Length = 0 Then
+            If IsNothing(bb_) OrElse bb_.Length = 0 Then
                 b_ = True
                 MsgBox("Разрушены данные !!!" & vbNewLine & vbNewLine & s_File, MsgBoxStyle.Critical, "ОШИБКА !!!")
             Else

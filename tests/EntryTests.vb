@@ -123,7 +123,12 @@ Public Class EntryTests
                           vv.Data_Grid.Rows(2).Cells(0).Value = True
                           vv.Menu_Log.PerformClick()
                           Assert.Equal({"2:++|??", "3:??|?0"}, Marks(vv).Skip(1).Take(2).ToArray())
+                          ' An emptied file is reported as destroyed.
+                          File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "3.02"), "")
+                          vv.Data_Grid.Rows(1).Cells(0).Value = False
+                          vv.Menu_Log.PerformClick()
                       End Sub)
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Разрушены данные") AndAlso m.EndsWith("3.02"))
         Assert.StartsWith("PR_++", Dat(dir, "2.01"))
         Assert.StartsWith("PR_??", Dat(dir, "3.01"))
         Dim report = TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "LOG_3_001-*.HTM").Single())
