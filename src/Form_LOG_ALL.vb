@@ -284,9 +284,10 @@ Public Class Form_LOG_ALL
         s_FFF = F_Str(Combo_Box.Text.Trim, "-", s_RRR).ToString.Trim 'Код формы - (код рег-ия)
         s_RRR = s_RRR.Trim 'Код региона
 
-        s = STAT.Text_YYYY.Text
+        ' The period of STAT_VV, from which Load_FFF built the grid.
+        s = STAT_VV.Txt_YYYY.Text
         s_YY = s.Substring(2, 2)
-        s_MM = N_Char(CInt(STAT.Text_MM.Text))
+        s_MM = N_Char(CInt(STAT_VV.Txt_MM.Text))
         ' XLS_Write_DD gets year and month back by splitting s_YYMM at position 2, so s_MM must be
         ' at least two characters.
         s_YYMM = s_YY + s_MM

@@ -135,6 +135,32 @@ Public Class EntryTests
         Assert.Contains("0  <> 40 + 10", report)
     End Sub
 
+    ''' <summary>Логика по всем формам in STAT_VV's own period (2025 01, the main window keeps 2024 12):
+    ''' the ticked unit's files of that period are checked and marked, 2024 12's are left alone.</summary>
+    <Fact>
+    Public Sub LogicOfAllFormsInTheDialogsPeriod()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
+        Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
+        For Each f In {"2.01", "2.02"}
+            File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", f), File.ReadAllText(Path.Combine(dat, f)).Replace(" 24 12 ", " 25 01 "))
+        Next
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+                          vv.Show()
+                          vv.Txt_YYYY.Text = "2025"
+                          vv.Txt_MM.Text = "1"
+                          vv.Combo_FFF.Text = "001"
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          TestCalls.WhenShown("Form_LOG_ALL", Sub(f) CType(f, Form_LOG_ALL).Button_LOG_ALL.PerformClick())
+                          vv.Menu_LOG_ALL.PerformClick()
+                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                      End Sub)
+        Assert.StartsWith("PR_++", TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")))
+        Assert.StartsWith("PR_!!", TestEnv.ReadText(Path.Combine(dat, "2.01")))
+    End Sub
+
     Private Shared Sub AddToStatWin(dir As String, lines As String)
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
         File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & lines))
