@@ -1,4 +1,5 @@
 Public Class form_Log_Vib
+    ' The period is STAT_VV's, whose grid the ticked units come from.
     Private Sub form_Log_Vib_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim b_Err As Boolean = False
         Dim b As Boolean = False
@@ -111,10 +112,10 @@ Public Class form_Log_Vib
 
         s_BasePer = ""
         '
-        s_YYYY = STAT.Text_YYYY.Text
+        s_YYYY = STAT_VV.Txt_YYYY.Text
         ' The year text must have at least 4 characters; "2024" gives "24".
         s_YY = s_YYYY.Substring(2, 2)
-        s_MM = STAT_Cod.N_Char(STAT.Text_MM.Text)
+        s_MM = STAT_Cod.N_Char(STAT_VV.Txt_MM.Text)
         s_YYMMDD = s_YY & s_MM
         '
         a_file = IO.Directory.GetFiles(IO.Directory.GetCurrentDirectory(), "*.LOG")
@@ -189,9 +190,9 @@ Public Class form_Log_Vib
         '
         s_File_SLOG = STAT_Cod.F_File_SLOG()
         '
-        s_YYYY = STAT.Text_YYYY.Text
+        s_YYYY = STAT_VV.Txt_YYYY.Text
         s_YY = s_YYYY.Substring(2, 2)
-        s_MM = STAT_Cod.N_Char(STAT.Text_MM.Text)
+        s_MM = STAT_Cod.N_Char(STAT_VV.Txt_MM.Text)
         s_YYMMDD = s_YY & s_MM
         '
         d4data = Nothing
@@ -244,7 +245,8 @@ Public Class form_Log_Vib
         b_Err = STAT_VV.F_A_DD(a_RR, a_XLS, s_FFF, a_RR.GetUpperBound(0) + 1,
       s_YYMM, s_COD)
         If b_Err = False Then
-            Stat_LoadDD.XLS_V_Log("", STAT.g_A_CNF, a_Form, a_XLS, s_FFF, s_BasePer, s_COD,
+            ' No address (Nothing): the protocol of an interactive check is not mailed.
+            Stat_LoadDD.XLS_V_Log(Nothing, STAT.g_A_CNF, a_Form, a_XLS, s_FFF, s_BasePer, s_COD,
                                  s_YYMM, s_File_SLOG, b_Col, System.IO.Directory.GetCurrentDirectory())
         End If
         Return b_Err
@@ -296,9 +298,9 @@ Public Class form_Log_Vib
         s_File_LOG = ""
         s_BasePer = ""
         '
-        s_YYYY = STAT.Text_YYYY.Text
+        s_YYYY = STAT_VV.Txt_YYYY.Text
         s_YY = s_YYYY.Substring(2, 2)
-        s_MM = STAT_Cod.N_Char(STAT.Text_MM.Text)
+        s_MM = STAT_Cod.N_Char(STAT_VV.Txt_MM.Text)
         s_YYMM = s_YY & s_MM
         '
         s_File = STAT_Cod.F_Dir(STAT.g_A_CNF, "FORM")

@@ -136,15 +136,16 @@ Public Class EntryTests
     End Sub
 
     ''' <summary>Логика по всем формам in STAT_VV's own period (2025 01, the main window keeps 2024 12):
-    ''' the ticked unit's files of that period are checked and marked, 2024 12's are left alone.</summary>
+    ''' the ticked unit's files of that period (total wrong) are checked and marked, 2024 12's are left alone.</summary>
     <Fact>
     Public Sub LogicOfAllFormsInTheDialogsPeriod()
         Dim dir = TestEnv.Prepare("entry")
         Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
         Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
         For Each f In {"2.01", "2.02"}
-            File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", f), File.ReadAllText(Path.Combine(dat, f)).Replace(" 24 12 ", " 25 01 "))
+            File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", f), File.ReadAllText(Path.Combine(dat, f)).Replace(" 24 12 ", " 25 01 ").Replace("3 83 ", "3 84 "))
         Next
+        AddToStatWin(dir, "MAIL_OUT")
         TestEnv.RunUi(Sub()
                           TestEnv.StartStat()
                           Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
@@ -157,8 +158,43 @@ Public Class EntryTests
                           vv.Menu_LOG_ALL.PerformClick()
                           If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
                       End Sub)
-        Assert.StartsWith("PR_++", TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")))
+        Assert.StartsWith("PR_??", TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")))
         Assert.StartsWith("PR_!!", TestEnv.ReadText(Path.Combine(dat, "2.01")))
+        ' With MAIL_OUT, an interactive check mails no protocol (there is no address).
+        Assert.Empty(TestEnv.Messages)
+    End Sub
+
+    ''' <summary>Выборочный логический контроль in STAT_VV's period (2025 01): the ticked block of
+    ''' section 01 is checked on that period's data, where unit 2's total is wrong.</summary>
+    <Fact>
+    Public Sub SelectedLogicBlocksInTheDialogsPeriod()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
+        Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
+        For Each f In {"2.01", "2.02"}
+            File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", f), File.ReadAllText(Path.Combine(dat, f)).Replace(" 24 12 ", " 25 01 ").Replace("3 83 ", "3 84 "))
+        Next
+        AddToStatWin(dir, "MAIL_OUT")
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+                          vv.Show()
+                          vv.Txt_YYYY.Text = "2025"
+                          vv.Txt_MM.Text = "1"
+                          vv.Combo_FFF.Text = "001"
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          TestCalls.WhenShown("form_Log_Vib", Sub(f)
+                                                                  Dim t = CType(f, form_Log_Vib)
+                                                                  t.Tree_View.Nodes(0).Nodes(0).Checked = True
+                                                                  t.Button1.PerformClick()
+                                                              End Sub)
+                          vv.Menu_Log_Vib.PerformClick()
+                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                      End Sub)
+        Assert.Contains("84  <> 80 + 3", TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "*.HTM").Single()))
+        ' MAIL_OUT mails a protocol only to the sender of loaded mail; here there is none.
+        Assert.False(Directory.Exists(Path.Combine(dir, "MAIL", "SENT")), String.Join("|", TestEnv.Messages))
+        Assert.Empty(TestEnv.Messages)
     End Sub
 
     Private Shared Sub AddToStatWin(dir As String, lines As String)
