@@ -239,8 +239,10 @@ Partial Public Class STAT_VVOD
                 If ss_mm.Substring(0, 1) = "-" Then
                     N_BOTTOM = Val(Mid(ss_mm, 2))
 
-                    ' The shift is not carried into the year: month 1 with "-1" gives "0".
+                    ' A shift before January carries into the year: month 1 with "-1" gives 12 of
+                    ' the year before.
                     N_TOP = Val(STAT_VV.Txt_MM.Text) - N_BOTTOM
+                    If N_TOP < 1 Then N_TOP = N_TOP + 12 : aa(ii)(N_LINK_YEAR) = "" & Val(aa(ii)(N_LINK_YEAR)) - 1
                     aa(ii)(N_LINK_MOUNTH) = LTrim(Str(N_TOP))
                 ElseIf ss_mm.Substring(0, 1) = "+" Then
                     N_BOTTOM = Val(Mid(ss_mm, 2))

@@ -96,6 +96,25 @@ Public Class EntryTests
                                             End Sub)
                       End Sub)
         Assert.Empty(TestEnv.Messages)
+        ' January: a new table of section 02 is first filled by .CALC+, whose link "YEAR -1" is
+        ' the month before, December of the year before.
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+                          vv.Show()
+                          vv.Txt_YYYY.Text = "2025"
+                          vv.Txt_MM.Text = "1"
+                          vv.Combo_FFF.Text = "001"
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(3)
+                          TestCalls.WhenShown("STAT_VVOD", Sub(f)
+                                                               Dim d = CType(f, STAT_VVOD)
+                                                               Assert.Equal(" |83 ", Row(d.Data_DD, 0) & "|" & Row(d.Data_DD, 1))
+                                                               d.Menu_Exit_NotWrite.PerformClick()
+                                                           End Sub)
+                          TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv.Data_Grid, EventArgs.Empty)
+                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                      End Sub)
+        Assert.Empty(TestEnv.Messages)
     End Sub
 
     ''' <summary>A letter typed into a cell is refused; once corrected the table saves.</summary>
