@@ -90,6 +90,8 @@ Partial Public Class STAT_VVOD
 
         s_MM_VV = Trim(a_Formul(N_DD_MOUNTH))
         s_Code_Str = a_Formul(N_DD_STR) : s_Code_Gr = a_Formul(N_DD_GR) : s_Element = a_Formul(N_DD_ELEMENT)
+        ' Row "I" is the row being computed.
+        If s_Code_Str = "I" Then s_Code_Str = i_Str
 
 
         ' A formula with no form refers to this table's own rows. Row and column codes are

@@ -108,7 +108,7 @@ Public Class EntryTests
                           vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(3)
                           TestCalls.WhenShown("STAT_VVOD", Sub(f)
                                                                Dim d = CType(f, STAT_VVOD)
-                                                               Assert.Equal(" |83 ", Row(d.Data_DD, 0) & "|" & Row(d.Data_DD, 1))
+                                                               Assert.Equal(" |83 166", Row(d.Data_DD, 0) & "|" & Row(d.Data_DD, 1))
                                                                d.Menu_Exit_NotWrite.PerformClick()
                                                            End Sub)
                           TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv.Data_Grid, EventArgs.Empty)
