@@ -554,9 +554,10 @@ collapse;table-layout:fixed;width:261pt'>
                 s = "" & Data_Grid.Rows(I_Row).HeaderCell.Value
                 s_Cod = "" & Data_Grid.Rows(I_Row).Cells(1).Value
 
-                ' The ">1<" and ">2<" placeholders take the row header value and cell 1.
-                s_Row = s_T2.Replace(">1<", ">" & s & "<")
-                s_Row = s_Row.Replace(">2<", ">" & s_Cod & "<")
+                ' The ">1<" and ">2<" placeholders take the row header value and cell 1; ">2<" goes
+                ' first, so that a unit coded 2 keeps its code.
+                s_Row = s_T2.Replace(">2<", ">" & s_Cod & "<")
+                s_Row = s_Row.Replace(">1<", ">" & s & "<")
 
                 s_Row = "<tr height=20 style='height:15.0pt'>" & s_Row
 

@@ -408,7 +408,8 @@ Err_:
 
                     ss = ss_ & i_Str + 1 & i_Gr + 1
 
-                    ss_Cell = .Rows(i_Str).Cells(i_Gr).Value.ToString.Trim()
+                    ' An empty cell compares as "" and is reported like any other mismatch.
+                    ss_Cell = ("" & .Rows(i_Str).Cells(i_Gr).Value).Trim()
 
                     If ss <> ss_Cell Then
                         MsgBox("Ошибка в данных тестовой загрузки !!!", MsgBoxStyle.Critical, "Должно = " & ss)

@@ -369,3 +369,53 @@ Public Class EntryTests
         Assert.False(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "99.01")))
     End Sub
 End Class
+Public Class EntryExplore
+    <Fact>
+    Public Sub Explore9()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & "ЗАЩИТА"))
+        Dim log As New List(Of String)
+        Dim step_ = Sub(n As String)
+                        log.Add(n & ": " & String.Join(" | ", TestEnv.Messages))
+                        TestEnv.Messages.Clear()
+                    End Sub
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+                          vv.Show()
+                          vv.Combo_FFF.Text = "001"
+                          log.Add("RW " & vv.Menu_RW.Enabled)
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.Menu_ReadOnly.PerformClick() : step_("readonly")
+                          log.Add(CStr(File.GetAttributes(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01"))))
+                          vv.Menu_Write.PerformClick() : step_("write")
+                          log.Add(CStr(File.GetAttributes(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01"))))
+                          vv.Menu_V_Dec.PerformClick() : step_("vdec")
+                          log.Add("spr " & vv.Menu_Spr_YYYYMM.Enabled)
+                          TestCalls.CallPrivate(vv, "Menu_Spr_YYYYMM_Click", vv, EventArgs.Empty) : step_("spr")
+                          vv.Menu_Print.PerformClick() : step_("print")
+                          vv.menu_HTM.PerformClick() : step_("htm")
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(0).Cells(2)
+                          TestCalls.WhenShown("STAT_VVOD", Sub(f)
+                                                               Dim d = CType(f, STAT_VVOD)
+                                                               log.Add("varch " & d.Menu_VArch.Enabled)
+                                                               d.Menu_Print.PerformClick() : step_("vvod print")
+                                                               d.Menu_TestDD.PerformClick() : step_("testdd")
+                                                               d.Menu_Zero.PerformClick() : step_("zero")
+                                                           End Sub)
+                          TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv.Data_Grid, EventArgs.Empty)
+                          If TestCalls.Failure IsNot Nothing Then log.Add("FAIL " & TestCalls.Failure.ToString)
+                          step_("vvod")
+                          vv.Data_Grid.Rows(1).Cells(0).Value = False
+                          vv.Data_Grid.Rows(2).Cells(0).Value = True
+                          vv.menu_Удалить.PerformClick() : step_("del")
+                          vv.menu_УдалениеАрх.PerformClick() : step_("delarch")
+                      End Sub)
+        step_("end")
+        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("EXPORT") Or x.Contains("TEMP"))
+            log.Add(f & vbLf & File.ReadAllText(f).Substring(0, 300))
+        Next
+        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
+    End Sub
+End Class
