@@ -49,7 +49,11 @@ Public Class EntryTests
                           Assert.Equal(0, vv.Data_Grid.Rows.Count)
                           vv.Menu_TypeAll.PerformClick()
                           Assert.Equal("99:|---", Marks(vv).Last())
+                          vv.Menu_Print.PerformClick()
                       End Sub)
+        ' Печать справки: the grid as a page, unit 2 under its code.
+        Dim page = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "SPR.htm"))
+        Assert.Contains("'height:15.0pt'>2</td>" & vbLf & "<td class=xl659907 style='border-left:none'>Северный район</td>", page.Replace(vbCr, ""))
     End Sub
 
     ''' <summary>A new table: typed cells, row 3 computed by .CALC, saved with PR_ and header, copied to ARCHIVE.</summary>
@@ -266,6 +270,24 @@ Public Class EntryTests
         Assert.StartsWith("! 0000 001 01 24 12 2" & vbCrLf, TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_202412.TXT")))
     End Sub
 
+    ''' <summary>Защита (configured by ЗАЩИТА) makes unit 2's tables read-only, so Удалить помеченные
+    ''' removes only unit 3's.</summary>
+    <Fact>
+    Public Sub ProtectedTablesSurviveDeletion()
+        Dim dir = TestEnv.Prepare("entry")
+        AddToStatWin(dir, "ЗАЩИТА")
+        TestEnv.RunUi(Sub()
+                          Dim vv = OpenVV()
+                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.Menu_ReadOnly.PerformClick()
+                          vv.Data_Grid.Rows(2).Cells(0).Value = True
+                          vv.menu_Удалить.PerformClick()
+                      End Sub)
+        Assert.True(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01")) And File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02")))
+        Assert.False(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "3.01")))
+        Assert.Contains(TestEnv.Messages, Function(m) m.StartsWith("Количество таблиц = 1: Удалено отчетов = 1"))
+    End Sub
+
     <Fact>
     Public Sub SummationAndItsCheck()
         Dim dir = TestEnv.Prepare("entry")
@@ -367,55 +389,5 @@ Public Class EntryTests
         Assert.Equal("PR_?" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 0 7 0" & vbCrLf & "2 0 0 0" & vbCrLf & "3 0 0 0" & vbCrLf, Dat(dir, "1.01"))
         Assert.Contains("3 83 9 1,2", Dat(dir, "2.01"))
         Assert.False(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "99.01")))
-    End Sub
-End Class
-Public Class EntryExplore
-    <Fact>
-    Public Sub Explore9()
-        Dim dir = TestEnv.Prepare("entry")
-        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & "ЗАЩИТА"))
-        Dim log As New List(Of String)
-        Dim step_ = Sub(n As String)
-                        log.Add(n & ": " & String.Join(" | ", TestEnv.Messages))
-                        TestEnv.Messages.Clear()
-                    End Sub
-        TestEnv.RunUi(Sub()
-                          TestEnv.StartStat()
-                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
-                          vv.Show()
-                          vv.Combo_FFF.Text = "001"
-                          log.Add("RW " & vv.Menu_RW.Enabled)
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
-                          vv.Menu_ReadOnly.PerformClick() : step_("readonly")
-                          log.Add(CStr(File.GetAttributes(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01"))))
-                          vv.Menu_Write.PerformClick() : step_("write")
-                          log.Add(CStr(File.GetAttributes(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01"))))
-                          vv.Menu_V_Dec.PerformClick() : step_("vdec")
-                          log.Add("spr " & vv.Menu_Spr_YYYYMM.Enabled)
-                          TestCalls.CallPrivate(vv, "Menu_Spr_YYYYMM_Click", vv, EventArgs.Empty) : step_("spr")
-                          vv.Menu_Print.PerformClick() : step_("print")
-                          vv.menu_HTM.PerformClick() : step_("htm")
-                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(0).Cells(2)
-                          TestCalls.WhenShown("STAT_VVOD", Sub(f)
-                                                               Dim d = CType(f, STAT_VVOD)
-                                                               log.Add("varch " & d.Menu_VArch.Enabled)
-                                                               d.Menu_Print.PerformClick() : step_("vvod print")
-                                                               d.Menu_TestDD.PerformClick() : step_("testdd")
-                                                               d.Menu_Zero.PerformClick() : step_("zero")
-                                                           End Sub)
-                          TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv.Data_Grid, EventArgs.Empty)
-                          If TestCalls.Failure IsNot Nothing Then log.Add("FAIL " & TestCalls.Failure.ToString)
-                          step_("vvod")
-                          vv.Data_Grid.Rows(1).Cells(0).Value = False
-                          vv.Data_Grid.Rows(2).Cells(0).Value = True
-                          vv.menu_Удалить.PerformClick() : step_("del")
-                          vv.menu_УдалениеАрх.PerformClick() : step_("delarch")
-                      End Sub)
-        step_("end")
-        For Each f In Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Where(Function(x) x.Contains("EXPORT") Or x.Contains("TEMP"))
-            log.Add(f & vbLf & File.ReadAllText(f).Substring(0, 300))
-        Next
-        File.WriteAllText("/tmp/elog2", String.Join(vbLf, log))
     End Sub
 End Class
