@@ -83,6 +83,7 @@ Partial Module STAT_Calc
                     ' When exactly one code was collected, it is returned through i_Cod and a_Cods
                     ' is set to Nothing. With several codes, i_Cod is left as it was.
                     If a_Cods.Length = 1 Then
+                        s = a_Cods(0)
                         a_Cods = Nothing
                         If STAT_Cod.A_Scan(a_Reg, s) >= 0 Then
                             i_Cod = Val(s)

@@ -1,0 +1,37 @@
+Imports System.Text.RegularExpressions
+Imports WindowsApplication1
+
+Public Class CalcTests
+    ''' <summary>Selects the query node named in the first query folder and runs it as Выполнить does.</summary>
+    Private Shared Function RunQuery(main As STAT, name As String) As Boolean
+        Dim root As TreeNode = main.Tree_View.Nodes(0)
+        root.Expand()
+        main.Tree_View.SelectedNode = root.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
+        Return STAT_Calc.Pasp_Calc(main.Tree_View.SelectedNode.Text)
+    End Function
+
+    ''' <summary>The rows of the first table of a page, each as the texts of its cells.</summary>
+    Private Shared Function Rows(file As String) As List(Of String())
+        Dim html As String = TestEnv.ReadText(file)
+        Dim result As New List(Of String())
+        For Each tr As Match In Regex.Matches(html, "<tr[^>]*>(.*?)(?=<tr|</table)", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            Dim cells = Regex.Matches(tr.Groups(1).Value, "<td[^>]*>(.*?)</td>", RegexOptions.Singleline Or RegexOptions.IgnoreCase).Cast(Of Match)().
+                Select(Function(m) Regex.Replace(m.Groups(1).Value, "<[^>]*>", "").Trim()).ToArray()
+            If cells.Length > 0 Then result.Add(cells)
+        Next
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub Scratch()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          RunQuery(main, Environment.GetEnvironmentVariable("Q"))
+                          Console.WriteLine(String.Join(" | ", TestEnv.Messages))
+                          For Each r In Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                              Console.WriteLine(String.Join(" ; ", r))
+                          Next
+                      End Sub)
+    End Sub
+End Class
