@@ -268,7 +268,7 @@ Partial Module STAT_Calc
                         s = ""
                         b_FIX = True
                         Dim s_R As String = F_Str(s_Link, "FIX", s)
-                        s_Link = s_R + s
+                        s_Link = s_R.TrimEnd + s
                     ElseIf s_Link.IndexOf("LAST") >= 0 Or s_Link.IndexOf("YEAR") >= 0 Then
                         b_FIX = True
                     End If

@@ -275,6 +275,7 @@ Partial Module STAT_Calc
                 ' l stays -1 when the formula has no code list.
                 l = -1
                 b_Ex = False
+                b_Err = False
                 N = a_Calc(j)(0)
                 a_Reg = a_Calc(j)(1)
                 If IsArray(a_Calc(j)(2)) Then
@@ -388,7 +389,7 @@ Partial Module STAT_Calc
         Dim ss, sss As String
 
         ' s_YYYY needs at least two characters, or Substring throws.
-        ss = F_Dir(STAT.g_A_CNF, "DAT") & "\DAT_" & s_YYYY.Substring(2) & s_MM & "." & s_FFF & "\" & s_Cod & "." & s_RR
+        ss = F_Dir(STAT.g_A_CNF, "DAT") & "\DAT_" & s_YYYY.Substring(2) & s_MM & "." & s_FFF & "\" & s_Cod & "." & N_Char(CInt(s_RR))
 
         sss = ""
         a_D = Nothing

@@ -405,12 +405,12 @@ Partial Module STAT_Calc
         End If
     End Function
     ''' <summary>
-    ''' Only the literal divisors /0 and /(0) are detected.
+    ''' Only the literal divisors /0 and /(0) are detected (not /0,5).
     ''' </summary>
     Private Function Is_Del_Null(ByVal s_Formul As String) As Boolean
         Is_Del_Null = False
         STAT_Cod.Del_Space(s_Formul)
-        If s_Formul.IndexOf("/0") >= 0 Then
+        If System.Text.RegularExpressions.Regex.IsMatch(s_Formul, "/0(?![0-9,.])") Then
             Is_Del_Null = True
         ElseIf s_Formul.IndexOf("/(0)") >= 0 Then
             Is_Del_Null = True
