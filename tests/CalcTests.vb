@@ -28,7 +28,7 @@ Public Class CalcTests
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           RunQuery(main, Environment.GetEnvironmentVariable("Q"))
-                          Console.WriteLine(String.Join(" | ", TestEnv.Messages))
+                          Console.WriteLine(String.Join(" | ", TestEnv.Messages)) : For Each f In Directory.GetFiles(Path.Combine(dir, "EXPORT")) : Console.WriteLine(f) : Next
                           For Each r In Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
                               Console.WriteLine(String.Join(" ; ", r))
                           Next
