@@ -335,9 +335,8 @@ Partial Module STAT_Calc
         Dim s_End As String = Chr(64 + i_Col_End) & CStr(i_Row_Start + (i_Row_End - i_Row_Start + 1) * i_Step - 1)
 
         If s_Reg.Length = 0 Then
-            ' The year is worked out from what the box shows now, and earlier steps have already
-            ' changed that value.
-            STAT.Text_YYYY.Text = CStr(CInt(STAT.Text_YYYY.Text) - i_Step + 1)
+            ' Each step goes one year back from what the box shows now.
+            STAT.Text_YYYY.Text = CStr(CInt(STAT.Text_YYYY.Text) - 1)
         End If
         o_Range2 = o_Sheet.range(s_Start, s_End)
         o_Range.copy(o_Range2)

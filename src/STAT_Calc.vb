@@ -121,9 +121,8 @@ Partial Module STAT_Calc
 
         s_Address = Chr(64 + i_Col_Start + (i_Step - 1) * i_Graf) & "1"
         s_Address1 = Chr(64 + i_Col_End + (i_Step - 1) * i_Graf) & i_Row_End
-        ' This writes back into the year box, so each call starts from the value the previous call
-        ' left there.
-        STAT.Text_YYYY.Text = CInt(STAT.Text_YYYY.Text) - i_Step + 1
+        ' This writes back into the year box, so each call goes one year back from the previous one.
+        STAT.Text_YYYY.Text = CInt(STAT.Text_YYYY.Text) - 1
         o_Range2 = o_Sheet.range(s_Address, s_Address1)
         o_Range.copy(o_Range2)
         o_Range2.rows(1).cells(1).value = STAT.Text_YYYY.Text

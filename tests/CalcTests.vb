@@ -22,6 +22,19 @@ Public Class CalcTests
         Return result
     End Function
 
+    ''' <summary>The cells of the first sheet of a workbook, row by row, as their texts.</summary>
+    Private Shared Function Sheet(file As String) As List(Of String())
+        Dim result As New List(Of String())
+        Using fs As New FileStream(file, FileMode.Open, FileAccess.Read)
+            Dim sh = New NPOI.HSSF.UserModel.HSSFWorkbook(fs).GetSheetAt(0)
+            For r = 0 To sh.LastRowNum
+                Dim row = sh.GetRow(r)
+                result.Add(If(row Is Nothing, New String() {}, Enumerable.Range(0, Math.Max(0, CInt(row.LastCellNum))).Select(Function(c) If(row.GetCell(c) Is Nothing, "", row.GetCell(c).ToString())).ToArray()))
+            Next
+        End Using
+        Return result
+    End Function
+
     <Fact>
     Public Sub Scratch()
         Dim dir = TestEnv.Prepare("calc")
@@ -29,7 +42,8 @@ Public Class CalcTests
                           Dim main = TestEnv.StartStat()
                           RunQuery(main, Environment.GetEnvironmentVariable("Q"))
                           Console.WriteLine(String.Join(" | ", TestEnv.Messages)) : For Each f In Directory.GetFiles(Path.Combine(dir, "EXPORT")) : Console.WriteLine(f) : Next
-                          For Each r In Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Dim x = Environment.GetEnvironmentVariable("X")
+                          For Each r In If(x Is Nothing, Rows(Path.Combine(dir, "EXPORT", "1.HTM")), Sheet(Path.Combine(dir, "EXPORT", x)))
                               Console.WriteLine(String.Join(" ; ", r))
                           Next
                       End Sub)
