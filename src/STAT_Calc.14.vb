@@ -468,8 +468,8 @@ Partial Module STAT_Calc
                             ' also when a pass leaves early.
                             STAT.Text_YYYY.Text = CStr(CInt(STAT.Text_YYYY.Text) - 1)
 
-                            '=== ЭТАП. ОБНУЛЕНИЕ __________________________________
-                            ALL_Nothing(a_Res, a_DD_Data, a_Find, a_DD_Year_Old, a_Form_Min, a_Form_And, a_Shif, a_A_Cls_Doc_It, _
+                            '=== ЭТАП. ОБНУЛЕНИЕ (the unit list a_Shif is kept for the next pass)
+                            ALL_Nothing(a_Res, a_DD_Data, a_Find, a_DD_Year_Old, a_Form_Min, a_Form_And, Nothing, a_A_Cls_Doc_It, _
                                         a_DD_Map, a_DD_To_Form, a_Form_Pok, a_pr_To, a_ZAG)
 
 
@@ -565,9 +565,8 @@ Partial Module STAT_Calc
                         'Проверка взаимоув-ти
                         '***************
                         'ВОЗМОЖК ЗАГОЛ-ВКА
-                        i_Graf = 1 + i_Graf * i_Multy
-                        ' Columns widen to one leading column plus i_Graf per period: 4 columns
-                        ' over 3 periods give 13.
+                        i_Graf = i_Graf * i_Multy
+                        ' Columns widen to i_Graf per period: 4 columns over 3 periods give 12.
                         Calc_1 = Write_To_1(b_LINK_Xls, s_Multy, a_Form, _
                                             a_Pok, _
                                             i_Graf, s_File_Pasp, s_DirShif)

@@ -17,5 +17,6 @@ Public Class MakeTpl
     Public Sub MakeAll()
         Make("Таблица.XLS", {New String() {"Численность, отчетный_период"}, New String() {"Район", "Текущий год", "Прошлый год", "Рост, %"}, New String() {"1\1\0", "1\1\1", "1\1\2", "1\1\3"}})
         Make("Годы.XLS", {New String() {"Строка", "год", Nothing, Nothing}, New String() {"Первая", "1\1\1", "1\1\2", "1\1\3"}, New String() {"Вторая", "1\2\1", "1\2\2", "1\2\3"}})
+        Make("Ряды.XLS", {New String() {"Строка", "Графа 1", "Графа 2", "Графа 3"}, New String() {"год", "1\1\1", "1\1\2", "1\1\3"}, New String() {"Вторая", "1\2\1", "1\2\2", "1\2\3"}})
     End Sub
 End Class
