@@ -209,10 +209,10 @@ Partial Module STAT_Calc
         Dim a_Txt(0) As Object, b As Boolean : Do
             Dim i_Gr As Long = InStr(s_Txt, "</td>") : If i_Gr = 0 Then : Exit Do : End If
             If UBound(a_Txt) = 0 Then
-                ' Each chunk runs through "</td>" plus one more character. Text after the last tag
-                ' is dropped, and with no tag at all the result is a single empty slot.
-                If b Then : ReDim Preserve a_Txt(UBound(a_Txt) + 1) : a_Txt(UBound(a_Txt)) = Left(s_Txt, i_Gr + 5) : s_Txt = Mid(s_Txt, i_Gr + 6) : Else : a_Txt(0) = Left(s_Txt, i_Gr + 5) : s_Txt = Mid(s_Txt, i_Gr + 6) : b = True : End If
-            Else : ReDim Preserve a_Txt(UBound(a_Txt) + 1) : a_Txt(UBound(a_Txt)) = Left(s_Txt, i_Gr + 5) : s_Txt = Mid(s_Txt, i_Gr + 6)
+                ' Each chunk runs through "</td>". Text after the last tag is dropped, and with no
+                ' tag at all the result is a single empty slot.
+                If b Then : ReDim Preserve a_Txt(UBound(a_Txt) + 1) : a_Txt(UBound(a_Txt)) = Left(s_Txt, i_Gr + 4) : s_Txt = Mid(s_Txt, i_Gr + 5) : Else : a_Txt(0) = Left(s_Txt, i_Gr + 4) : s_Txt = Mid(s_Txt, i_Gr + 5) : b = True : End If
+            Else : ReDim Preserve a_Txt(UBound(a_Txt) + 1) : a_Txt(UBound(a_Txt)) = Left(s_Txt, i_Gr + 4) : s_Txt = Mid(s_Txt, i_Gr + 5)
             End If
         Loop : Return a_Txt
     End Function
