@@ -189,13 +189,17 @@ Partial Module STAT_Calc
                                         ' The first failing region ends the batch and suppresses
                                         ' the completion message.
                                         If b_Err Then Exit For
-                                        ' When V_Paket_XLS reports an Excel link, nothing is
-                                        ' written inside this loop.
+                                        ' With an Excel template each unit's filled workbook is kept
+                                        ' in EXPORT as "<template> - <unit name>.XLS".
                                         If Not b_XLSLink Then
                                             b_Err = Write_Paket(s_Dir_Export_PASP, a_Reg_Paket(ii), s_File_Pasp, a_HTML, a_Reg)
                                             If b_Err Then Exit For
                                             'Запись файлов в папку Export
                                             b_Err = Write_Paket_All(s_Dir_Export_PASP, a_Reg_Paket(ii), s_File_Pasp, a_HTML, a_Reg)
+                                        Else
+                                            b_Err = Write_Html2(b_LINK_Xls, s_File_Pasp, a_HTML, a_Reg, i_Reg_First, True, o_ExcelTitle)
+                                            Dim s_Xls As String = s_Dir_Export_PASP & s_File_Pasp.Substring(s_File_Pasp.LastIndexOf("\"), s_File_Pasp.Length - s_File_Pasp.LastIndexOf("\") - 4)
+                                            If Not b_Err Then File.Copy(s_Xls & ".XLS", s_Xls & " - " & Name_Reg(a_Reg, i_Reg_First) & ".XLS", True)
                                         End If
                                     Next
 

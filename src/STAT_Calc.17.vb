@@ -28,7 +28,7 @@ Partial Module STAT_Calc
         o_Ap = CreateObject("Excel.Application")
         a_D = Nothing
         s = Nothing
-        Open_Sheet(s_File, o_Ap, O000, OO0)
+        b_Err = Open_Sheet(s_File, o_Ap, O000, OO0)
         If Not b_Err Then
 
             With OO0
