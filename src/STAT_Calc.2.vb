@@ -73,6 +73,7 @@ Partial Module STAT_Calc
 
         s_Str = System.IO.File.ReadAllText(s_File, System.Text.Encoding.Default).ToUpper
         s_Str = STAT_Cod.Del_All(s_Str) & vbCrLf
+        SS_Replace(s_Str)
         ' A marker must start a line after the first one, because it is searched together with the
         ' preceding line break. STR takes precedence over DAT.
         If s_Str.IndexOf(vbCrLf & "STR") > 0 Then
