@@ -190,6 +190,8 @@ Partial Module STAT_Calc
         ' s_File is reused for each listed passport below, so the task path is kept here for the
         ' Excel branch.
         s_Path = s_File
+        ' A task outside the first [DIR_PASP] folder is named after its file alone.
+        s_Txt = s_File.Substring(s_File.LastIndexOf("\"))
         s_NamePasp = STAT_Cod.F_Str(s_File, STAT_Cod.F_Dir(a_CNF, "PASP"), s_Txt)
         s_NamePaspOut = s_Txt.Replace("\", "_")
         ' The last five characters are replaced by ".HTM". Example: "ABC.XLSX" becomes "ABC.HTM".

@@ -284,7 +284,7 @@ Partial Module STAT_Calc
             ' Entries must be single-line and longer than the 4-character suffix that is dropped.
             If s_Str.Length > 4 AndAlso s_Str.IndexOf(vbCrLf) = -1 Then
                 s_Str = s_Str.Substring(0, s_Str.Length - 4)
-                s_File = s_Dir + "\" + s_Str + ".xls"
+                s_File = s_Dir + "\" + s_Str + ".XLS"
                 If System.IO.File.Exists(s_File) Then
                     My.Forms.STAT.Text = s_Str
                     ' Each linked file is calculated in batch mode, with the window caption

@@ -38,8 +38,13 @@ Public Class CalcTests
     <Fact>
     Public Sub Scratch()
         Dim dir = TestEnv.Prepare("calc")
+        If Environment.GetEnvironmentVariable("P2") IsNot Nothing Then
+            File.WriteAllText(Path.Combine(dir, "STAT_WIN.INI"), File.ReadAllText(Path.Combine(dir, "STAT_WIN.INI")).Replace(".\PASP", ".\PASP" & vbCrLf & ".\ZAPR"))
+            TestEnv.CopyTree(Path.Combine(dir, "PASP"), Path.Combine(dir, "ZAPR"))
+        End If
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
+                          If Environment.GetEnvironmentVariable("P2") IsNot Nothing Then main.Tree_View.Nodes.RemoveAt(0)
                           RunQuery(main, Environment.GetEnvironmentVariable("Q"))
                           Console.WriteLine(String.Join(" | ", TestEnv.Messages)) : For Each f In Directory.GetFiles(Path.Combine(dir, "EXPORT")) : Console.WriteLine(f) : Next
                           Dim x = Environment.GetEnvironmentVariable("X")
