@@ -247,11 +247,10 @@ Partial Module STAT_Calc
                 d_0_66 = d_Min + d_Dif * 0.66
                 Dim d_Proc As Double
 
-                ' Arrays are reference types, so this aliases the caller's a_DD and every write
-                ' below changes it too. Per matched row, column 0 gets the value and percent
-                ' appended, column 1 is replaced by the coordinate entry, and column 2 is replaced
-                ' by a brush. The same array cannot be passed in twice.
-                STAT.g_a_DD = a_DD
+                ' The map gets copies of the rows, so the caller's table stays as computed. Per
+                ' matched row, column 0 gets the value and percent appended, column 1 is replaced
+                ' by the coordinate entry, and column 2 is replaced by a brush.
+                STAT.g_a_DD = Array.ConvertAll(a_DD, Function(r) CType(CType(r, Object()).Clone(), Object))
                 'Глобальной переменной карты присвоить значения процентов и цветов
                 For i_D = 0 To STAT.g_a_DD.GetUpperBound(0)
                     s_Reg = STAT.g_a_DD(i_D)(1)
