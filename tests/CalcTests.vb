@@ -1,16 +1,27 @@
 Imports System.Text.RegularExpressions
+Imports NPOI.HSSF.UserModel
 Imports WindowsApplication1
 
+''' <summary>
+''' Regular queries (Выполнить) through STAT_Calc.Pasp_Calc → Calc on the data of tests/data/calc:
+''' form 001 for 2024/12 (section 01 of unit u: row 1 = 110u 20u 3u, row 2 = 50u 5u 0) and
+''' 2023/12 (row 1 = 100u 16u 4u, row 2 = 40u 5u 2u); unit 99 holds the sums (u = 6).
+''' </summary>
 Public Class CalcTests
-    ''' <summary>Selects the query node named in the first query folder and runs it as Выполнить does.</summary>
-    Private Shared Function RunQuery(main As STAT, name As String) As Boolean
+    ''' <summary>Selects the query node named in the first query folder (AfterSelect runs).</summary>
+    Private Shared Function Pick(main As STAT, name As String) As TreeNode
         Dim root As TreeNode = main.Tree_View.Nodes(0)
         root.Expand()
         main.Tree_View.SelectedNode = root.Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
-        Return STAT_Calc.Pasp_Calc(main.Tree_View.SelectedNode.Text)
+        Return main.Tree_View.SelectedNode
     End Function
 
-    ''' <summary>The rows of the first table of a page, each as the texts of its cells.</summary>
+    ''' <summary>Runs the named query as Enter and double-click do.</summary>
+    Private Shared Sub Run(main As STAT, name As String)
+        STAT_Calc.Pasp_Calc(Pick(main, name).Text)
+    End Sub
+
+    ''' <summary>The rows of the tables of a page, each as the texts of its cells.</summary>
     Private Shared Function Rows(file As String) As List(Of String())
         Dim html As String = TestEnv.ReadText(file)
         Dim result As New List(Of String())
@@ -22,35 +33,227 @@ Public Class CalcTests
         Return result
     End Function
 
-    ''' <summary>The cells of the first sheet of a workbook, row by row, as their texts.</summary>
-    Private Shared Function Sheet(file As String) As List(Of String())
-        Dim result As New List(Of String())
+    ''' <summary>Every sheet of a workbook: its name, then its rows as the texts of their cells.</summary>
+    Private Shared Function Book(file As String) As List(Of KeyValuePair(Of String, List(Of String())))
+        Dim result As New List(Of KeyValuePair(Of String, List(Of String())))
         Using fs As New FileStream(file, FileMode.Open, FileAccess.Read)
-            Dim sh = New NPOI.HSSF.UserModel.HSSFWorkbook(fs).GetSheetAt(0)
-            For r = 0 To sh.LastRowNum
-                Dim row = sh.GetRow(r)
-                result.Add(If(row Is Nothing, New String() {}, Enumerable.Range(0, Math.Max(0, CInt(row.LastCellNum))).Select(Function(c) If(row.GetCell(c) Is Nothing, "", row.GetCell(c).ToString())).ToArray()))
+            Dim wb As New HSSFWorkbook(fs)
+            For s = 0 To wb.NumberOfSheets - 1
+                Dim sh = wb.GetSheetAt(s)
+                Dim rowsOf As New List(Of String())
+                For r = 0 To sh.LastRowNum
+                    Dim row = sh.GetRow(r)
+                    rowsOf.Add(If(row Is Nothing, New String() {}, Enumerable.Range(0, Math.Max(0, CInt(row.LastCellNum))).
+                        Select(Function(c) If(row.GetCell(c) Is Nothing, "", row.GetCell(c).ToString())).ToArray()))
+                Next
+                result.Add(New KeyValuePair(Of String, List(Of String()))(sh.SheetName, rowsOf))
             Next
         End Using
         Return result
     End Function
 
+    Private Shared Function Sheet(file As String) As List(Of String())
+        Return Book(file)(0).Value
+    End Function
+
     <Fact>
-    Public Sub Scratch()
+    Public Sub DatQueryFromTheMenuWritesOneRowPerUnit()
         Dim dir = TestEnv.Prepare("calc")
-        If Environment.GetEnvironmentVariable("P2") IsNot Nothing Then
-            File.WriteAllText(Path.Combine(dir, "STAT_WIN.INI"), File.ReadAllText(Path.Combine(dir, "STAT_WIN.INI")).Replace(".\PASP", ".\PASP" & vbCrLf & ".\ZAPR"))
-            TestEnv.CopyTree(Path.Combine(dir, "PASP"), Path.Combine(dir, "ZAPR"))
-        End If
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          If Environment.GetEnvironmentVariable("P2") IsNot Nothing Then main.Tree_View.Nodes.RemoveAt(0)
-                          RunQuery(main, Environment.GetEnvironmentVariable("Q"))
-                          Console.WriteLine(String.Join(" | ", TestEnv.Messages)) : For Each f In Directory.GetFiles(Path.Combine(dir, "EXPORT")) : Console.WriteLine(f) : Next
-                          Dim x = Environment.GetEnvironmentVariable("X")
-                          For Each r In If(x Is Nothing, Rows(Path.Combine(dir, "EXPORT", "1.HTM")), Sheet(Path.Combine(dir, "EXPORT", x)))
-                              Console.WriteLine(String.Join(" ; ", r))
-                          Next
+                          Pick(main, "Численность")
+                          main.Menu_Calc.PerformClick()
+                          Dim page = Path.Combine(dir, "EXPORT", "1.HTM")
+                          Dim t = Rows(page)
+                          Assert.Equal({"12 2024."}, t(0))
+                          Assert.Equal({"Центральный район", "110", "100", "10,00"}, t(1))
+                          Assert.Equal({"Всего по области", "660", "600", "10,00"}, t(4))
+                          Assert.EndsWith("1.HTM", Stubs.InternetExplorer.LastPage)
+                          Assert.Empty(TestEnv.Messages)
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DatQueryFillsItsXlsHtmOrDocTemplate()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Run(main, "Таблица")
+                          Dim x = Sheet(Path.Combine(dir, "EXPORT", "Таблица.XLS"))
+                          Assert.Equal("Численность, декабрь 2024", x(0)(0))
+                          Assert.Equal({"Северный район", "220", "200", "10"}, x(3))
+                          Assert.Equal("Всего по области", x(5)(0))
+
+                          Run(main, "Сводка")
+                          Dim h = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Equal({"Район", "Текущий год", "Прошлый год", "Рост, %"}, h(0))
+                          Assert.Equal({"Южный район", "330", "300", "10,00"}, h(3))
+                          Assert.Equal(5, h.Count)
+
+                          Run(main, "Справка")
+                          Dim d = File.ReadAllLines(Path.Combine(dir, "EXPORT", "Справка.DOC"))
+                          Assert.Equal("Численность, декабрь 2024", d(0).TrimStart(ChrW(&HFEFF)))
+                          Assert.Equal("Центральный район" & vbTab & "110" & vbTab & "100" & vbTab & "10,00", d(2))
+                          Assert.Equal("Всего по области" & vbTab & "660" & vbTab & "600" & vbTab & "10,00", d(5))
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StrQueryComputesRowsForTheUnitPickedInTheCombo()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Run(main, "Строки")
+                          Dim t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Contains("Северный район", t(0)(0))
+                          Assert.Equal({"1", "220", "200", "275"}, t(1))
+                          Assert.Equal({"2", "100", "80", "25,0"}, t(2))
+                          Assert.Equal({"3", "320", "280", "250"}, t(3))
+
+                          Assert.True(main.Combo_Box.Visible)
+                          main.Combo_Box.SelectedIndex = main.Combo_Box.Items.IndexOf("3 - Южный район")
+                          t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Contains("Южный район", t(0)(0))
+                          Assert.Equal({"1", "330", "300", "412"}, t(1))
+                          Assert.Equal({"3", "480", "420", "387"}, t(3))
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StrBatchWritesAPagePerUnitAndTheirPacket()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Run(main, "Пакет")
+                          Dim exp = Path.Combine(dir, "EXPORT")
+                          Assert.Equal({"330", "300", "30"}, Rows(Path.Combine(exp, "Пакет - Южный район.HTM"))(0))
+                          Dim all = TestEnv.ReadText(Path.Combine(exp, "Пакет -.HTM"))
+                          Assert.True(all.IndexOf("Центральный район, декабрь 2024") < all.IndexOf("Южный район, декабрь 2024"))
+                          Assert.Equal({"50", "40", "10"}, Rows(Path.Combine(exp, "Пакет -.HTM"))(1))
+
+                          Run(main, "Книга")
+                          Dim x = Sheet(Path.Combine(exp, "Книга - Центральный район.XLS"))
+                          Assert.Equal("Центральный район, декабрь 2024", x(0)(0))
+                          Assert.Equal({"Первая", "110", "100", "10"}, x(1))
+                          Assert.Equal({"Вторая", "150", "120", "30"}, Sheet(Path.Combine(exp, "Книга - Южный район.XLS"))(2))
+                          Assert.Equal(2, TestEnv.Messages.FindAll(Function(m) m.Contains("Пакетная запись завершена")).Count)
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MultyQueriesLayABlockPerYearOrUnit()
+        Dim dir = TestEnv.Prepare("calc")
+        Dim exp = Path.Combine(dir, "EXPORT")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          ' STR, MULTY_X3: blocks of three columns for 2024, 2023, 2022.
+                          Run(main, "Годы")
+                          Dim x = Sheet(Path.Combine(exp, "Годы.XLS"))
+                          Assert.Equal({"Строка", "2024", "", "", "2023", "", "", "2022"}, x(0))
+                          Assert.Equal({"Первая", "220", "40", "260", "200", "32", "232", "180", "30", "210"}, x(1))
+                          Assert.Equal("2024", main.Text_YYYY.Text)
+
+                          ' STR, MULTY_Y2: blocks of rows, headed by the year.
+                          Run(main, "Ряды")
+                          x = Sheet(Path.Combine(exp, "Ряды.XLS"))
+                          Assert.Equal({"2024", "220", "40", "260"}, x(1))
+                          Assert.Equal({"2023", "200", "32", "232"}, x(3))
+                          Assert.Equal({"Вторая", "80", "10", "90"}, x(4))
+
+                          ' STR, MULTY_REG: a block of rows per unit.
+                          Run(main, "Регионы")
+                          x = Sheet(Path.Combine(exp, "Регионы.XLS"))
+                          Assert.Equal({"Южный район", "330", "60", "390"}, x(5))
+                          Assert.Equal({"Вторая", "300", "30", "330"}, x(8))
+
+                          ' DAT, MULTY_X2 with a unit's share of the total (1\1\1\99) in each year.
+                          Run(main, "ДатаX")
+                          x = Sheet(Path.Combine(exp, "ДатаX.XLS"))
+                          Assert.Equal({"Район", "2024", "", "", "2023"}, x(0))
+                          Assert.Equal({"Северный район", "220", "40", "33,3", "200", "32", "33,3"}, x(2))
+
+                          ' DAT, MULTY_Y2: a row per unit and year.
+                          Run(main, "ДатаY")
+                          x = Sheet(Path.Combine(exp, "ДатаY.XLS"))
+                          Assert.Equal({"Центральный район", "110", "20", "16,7"}, x(1))
+                          Assert.Equal({"2023", "100", "16", "16,7"}, x(2))
+
+                          ' DAT, MULTY_X2 without a template: one page, the periods side by side.
+                          File.Delete(Path.Combine(dir, "PASP", "ДатаX.XLS"))
+                          Run(main, "ДатаX")
+                          Assert.Equal({"Всего по области", "660", "120", "100,0", "600", "96", "100,0"}, Rows(Path.Combine(exp, "1.HTM"))(4))
+                          Assert.Empty(TestEnv.Messages)
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LinkTasksJoinTheirQueriesIntoOnePageOrWorkbook()
+        Dim dir = TestEnv.Prepare("calc")
+        Dim exp = Path.Combine(dir, "EXPORT")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          ' Every query listed has an .HTM template; Итог's link is "FIX N_YYYY 12".
+                          Run(main, "Задание")
+                          Dim t = Rows(Path.Combine(exp, "_Задание.HTM"))
+                          Assert.Equal({"Центральный район", "110", "100", "10,00"}, t(1))
+                          Assert.Equal({"Всего по области", "660", "120"}, t(8))
+                          Assert.Contains(TestEnv.Messages, Function(m) m.StartsWith("Пакетная выдача завершена"))
+
+                          ' Every query listed has an .XLS template: one workbook, a sheet per query.
+                          Run(main, "Книги")
+                          Dim b = Book(Path.Combine(exp, "Книги.XLS"))
+                          Assert.Equal({"Лист1", "Годы"}, b.Select(Function(s) s.Key).ToArray())
+                          Assert.Equal({"Северный район", "220", "200", "10"}, b(0).Value(3))
+                          Assert.Equal({"Вторая", "100", "10", "110", "80", "10", "90", "70", "9", "79"}, b(1).Value(2))
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MapQueryKeepsItsTableAndColoursTheUnitsOfTheMap()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Run(main, "КАРТА Численность")
+                          Dim t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Equal({"Северный район", "220", "40"}, t(2))
+                          Assert.Equal(" Численность.PSP", main.g_NameMap)
+                          Assert.Equal("Центральный район ( 110 - 0% )", main.g_a_DD(0)(0))
+                          Assert.Same(Drawing.Brushes.Red, main.g_a_DD(0)(2))
+                          Assert.Same(Drawing.Brushes.Gray, main.g_a_DD(1)(2))
+                          Assert.Same(Drawing.Brushes.Green, main.g_a_DD(2)(2))
+                          Assert.Equal("660", main.g_a_DD(3)(2))
+                      End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Правила.PSP: 1: 001 01; 2: a month back (-0 -1, only unit 1 has data); 3: section given as
+    ''' "2"; 4: FIX 2023 12 written mid-line. Columns: 1\1\1, division by a zero cell, 1\1\1/0.5,
+    ''' the month-back value, 1\1\2, 3\1\1, IF(G1>300:G1), G1/7 with DEC 2, RANG of column 1 into
+    ''' 9, the fixed 2023 value; SORT- 1.
+    ''' </summary>
+    <Fact>
+    Public Sub FormulaRulesLinksShiftsIfDecRangSortAndDivisionByZero()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Run(main, "Правила")
+                          Dim t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Equal({"Всего по области", "660", "***", "1320", "", "120", "6", "660", "94,29", "4", "600"}, t(1))
+                          Assert.Equal({"Южный район", "330", "***", "660", "", "60", "3", "330", "47,14", "3", "300"}, t(2))
+                          Assert.Equal({"Северный район", "220", "***", "440", "", "40", "2", "0", "31,43", "2", "200"}, t(3))
+                          Assert.Equal({"Центральный район", "110", "***", "220", "105", "20", "1", "0", "15,71", "1", "100"}, t(4))
+                          Assert.Empty(TestEnv.Messages)
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LinkToAFormNotInTheCatalogueIsReportedAndNothingIsWritten()
+        Dim dir = TestEnv.Prepare("calc")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Run(main, "Ошибка")
+                          Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Недопустимое значение кода формы"))
+                          Assert.False(File.Exists(Path.Combine(dir, "EXPORT", "1.HTM")))
                       End Sub)
     End Sub
 End Class
