@@ -280,7 +280,7 @@ Partial Module STAT_Calc
                 a_Reg = a_Calc(j)(1)
                 If IsArray(a_Calc(j)(2)) Then
                     a_COD = a_Calc(j)(2)
-                    l = A_Scan(a_COD, i_Cod)
+                    l = A_Scan_not_calc(a_COD, i_Cod)
                 End If
                 If l = -1 Then
                     s_Koef = ""

@@ -229,7 +229,8 @@ Public Class CalcTests
     ''' Правила.PSP: 1: 001 01; 2: a month back (-0 -1, only unit 1 has data); 3: section given as
     ''' "2"; 4: FIX 2023 12 written mid-line. Columns: 1\1\1, division by a zero cell, 1\1\1/0.5,
     ''' the month-back value, 1\1\2, 3\1\1, IF(G1>300:G1), G1/7 with DEC 2, RANG of column 1 into
-    ''' 9, the fixed 2023 value; SORT- 1.
+    ''' 9, the fixed 2023 value; SORT- 1. Разное.PSP: units of SHIFМАЛ (1 and 3), a V line, COD, a
+    ''' column NOT_CALC for unit 3, IND of column 1 into 4.
     ''' </summary>
     <Fact>
     Public Sub FormulaRulesLinksShiftsIfDecRangSortAndDivisionByZero()
@@ -242,6 +243,12 @@ Public Class CalcTests
                           Assert.Equal({"Южный район", "330", "***", "660", "", "60", "3", "330", "47,14", "3", "300"}, t(2))
                           Assert.Equal({"Северный район", "220", "***", "440", "", "40", "2", "0", "31,43", "2", "200"}, t(3))
                           Assert.Equal({"Центральный район", "110", "***", "220", "105", "20", "1", "0", "15,71", "1", "100"}, t(4))
+
+                          Run(main, "Разное")
+                          t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Equal(3, t.Count)
+                          Assert.Equal({"Центральный район", "130", "10", "3", "2"}, t(1))
+                          Assert.Equal({"Южный район", "390", "30", "", "1"}, t(2))
                           Assert.Empty(TestEnv.Messages)
                       End Sub)
     End Sub
