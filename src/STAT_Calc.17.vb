@@ -28,7 +28,7 @@ Partial Module STAT_Calc
         o_Ap = CreateObject("Excel.Application")
         a_D = Nothing
         s = Nothing
-        Open_Sheet(s_File, o_Ap, O000, OO0)
+        b_Err = Open_Sheet(s_File, o_Ap, O000, OO0)
         If Not b_Err Then
 
             With OO0
@@ -275,11 +275,12 @@ Partial Module STAT_Calc
                 ' l stays -1 when the formula has no code list.
                 l = -1
                 b_Ex = False
+                b_Err = False
                 N = a_Calc(j)(0)
                 a_Reg = a_Calc(j)(1)
                 If IsArray(a_Calc(j)(2)) Then
                     a_COD = a_Calc(j)(2)
-                    l = A_Scan(a_COD, i_Cod)
+                    l = A_Scan_not_calc(a_COD, i_Cod)
                 End If
                 If l = -1 Then
                     s_Koef = ""
@@ -388,7 +389,7 @@ Partial Module STAT_Calc
         Dim ss, sss As String
 
         ' s_YYYY needs at least two characters, or Substring throws.
-        ss = F_Dir(STAT.g_A_CNF, "DAT") & "\DAT_" & s_YYYY.Substring(2) & s_MM & "." & s_FFF & "\" & s_Cod & "." & s_RR
+        ss = F_Dir(STAT.g_A_CNF, "DAT") & "\DAT_" & s_YYYY.Substring(2) & s_MM & "." & s_FFF & "\" & s_Cod & "." & N_Char(CInt(s_RR))
 
         sss = ""
         a_D = Nothing

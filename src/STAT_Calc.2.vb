@@ -73,6 +73,7 @@ Partial Module STAT_Calc
 
         s_Str = System.IO.File.ReadAllText(s_File, System.Text.Encoding.Default).ToUpper
         s_Str = STAT_Cod.Del_All(s_Str) & vbCrLf
+        SS_Replace(s_Str)
         ' A marker must start a line after the first one, because it is searched together with the
         ' preceding line break. STR takes precedence over DAT.
         If s_Str.IndexOf(vbCrLf & "STR") > 0 Then
@@ -405,12 +406,12 @@ Partial Module STAT_Calc
         End If
     End Function
     ''' <summary>
-    ''' Only the literal divisors /0 and /(0) are detected.
+    ''' Only the literal divisors /0 and /(0) are detected (not /0,5).
     ''' </summary>
     Private Function Is_Del_Null(ByVal s_Formul As String) As Boolean
         Is_Del_Null = False
         STAT_Cod.Del_Space(s_Formul)
-        If s_Formul.IndexOf("/0") >= 0 Then
+        If System.Text.RegularExpressions.Regex.IsMatch(s_Formul, "/0(?![0-9,.])") Then
             Is_Del_Null = True
         ElseIf s_Formul.IndexOf("/(0)") >= 0 Then
             Is_Del_Null = True
