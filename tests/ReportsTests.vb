@@ -93,14 +93,14 @@ Public Class ReportsTests
                           main.Menu_OtchPer.PerformClick()
                       End Sub)
         Assert.Equal({"003_2412 - Центральный район - КАДРЫ.HTM", "1_001_2412.DOC", "1_002_2412 - Центральный район.XLS",
-                      "2_002_2412 - Северный район.XLS", "99_001_2412.DOC"},
+                      "2_001_2412.DOC", "2_002_2412 - Северный район.XLS", "3_001_2412.DOC", "99_001_2412.DOC"},
                      Directory.GetFiles(Path.Combine(dir, "EXPORT")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray())
         Assert.Contains("Подразделение: Центральный район", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "1_001_2412.DOC")))
     End Sub
 
     <Fact>
     Public Sub AllWithoutDataSaysSo()
-        TestEnv.Prepare()
+        Directory.Delete(Path.Combine(TestEnv.Prepare(), "DAT"), True)
         TestEnv.RunUi(Sub() TestEnv.StartStat().Menu_Otch.PerformClick())
         Assert.Equal({"Нет данных !!!"}, TestEnv.Messages.Select(Function(m) m.Substring(m.IndexOf(": ") + 2)).ToArray())
     End Sub
