@@ -374,14 +374,14 @@ Partial Module STAT_Cod
         Dim s_FFF As String = ""
 
         ' The full-deletion right is checked first, so a user holding both DEL_PODR and DEL_0PODR
-        ' gets the full delete button.
+        ' gets the full delete button; DEL_0PODR alone opens only the zero-report deletion.
         If In_A_Cnf(STAT.g_A_CNF, "DEL_PODR", "STAT_WIN") Then
             STAT.g_b_Exp_Per = True
             Stat_Export.Button_REG.Visible = False
             Stat_Export.Button_ALL.Text = "УДАЛИТЬ"
             Stat_Export.Button_ALL.Visible = True
             Stat_Export.ShowDialog()
-        ElseIf In_A_Cnf(STAT.g_A_CNF, "DEL_0PODR", "STAT_WIN") Then
+        ElseIf STAT.b_0_Podr And In_A_Cnf(STAT.g_A_CNF, "DEL_0PODR", "STAT_WIN") Then
             STAT.g_b_Exp_Per = True
             Stat_Export.Button_REG.Visible = False
             Stat_Export.Button_ALL.Text = "УДАЛИТЬ ПОДРАЗДЕЛЕНИЯ С НУЛЕВЫМИ ОТЧЕТАМИ"

@@ -345,7 +345,7 @@ Public Class STAT_Summ
         End If
     End Function
 
-    Private Sub Check_Box_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Check_Box_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Check_Box.CheckedChanged
         Dim a_Path_Full() As String
         Dim f_Err As Boolean
 
@@ -758,13 +758,7 @@ Public Class STAT_Summ
 
                         'Пишем файлы суммирования территорий.
                         If f_Summ Then
-                            For j_ = 0 To i_COD - 1
-                                f_Err = Write_Summ(a_DD, s_Dir, s_FFF, s_Summ, i_COD)
-
-                                If f_Err Then
-                                    Exit For
-                                End If
-                            Next
+                            f_Err = Write_Summ(a_DD, s_Dir, s_FFF, s_Summ, i_RR)
 
                             If f_Err Then
                                 Exit For

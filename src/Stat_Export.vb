@@ -2,11 +2,13 @@ Public Class Stat_Export
 
     ''' <summary>
     ''' Load sets the buttons only in the period branch, so hiding them here makes a later showing
-    ''' of this form start with both hidden.
+    ''' of this form start with both hidden; the delete mode set by Menu_DELPodr ends here too, so
+    ''' a later Экспорт данных opens in export mode.
     ''' </summary>
     Private Sub Stat_Export_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Button_ALL.Visible = False
         Button_REG.Visible = False
+        Button_ALL.Text = "Выгрузить все" : Text = "Экспорт данных." : STAT.b_0_Podr = False
 
     End Sub
 
@@ -917,7 +919,7 @@ Public Class Stat_Export
 
             For i = 0 To A_Files.Length - 1
                 ss_FF = A_Files(i)
-                ss_FF = ss_FF.Substring(ss_FF.LastIndexOf("\") + 1)
+                ss_FF = ss_FF.Substring(ss_FF.LastIndexOfAny("\/".ToCharArray) + 1)
                 ' Reports are grouped by the name NN_ gives for each file. Only numeric names are
                 ' kept, each once.
                 ss_In = NN_(ss_FF)
