@@ -31,7 +31,6 @@ Public Class STAT_Alg
 
             .Visible = False
             .ColumnCount = 0
-            .RowCount = 1
             .Refresh()
 
             'Формируем таблицу

@@ -381,7 +381,7 @@ Public Class STAT_Summ
 
                                     For j = 0 To a_Path_Full.GetUpperBound(0)
                                         s_WC = a_Path_Full(j)
-                                        s_WC = s_WC.Substring(s_WC.LastIndexOf("\") + 1)
+                                        s_WC = s_WC.Substring(s_WC.LastIndexOfAny("\/".ToCharArray) + 1)
                                         s_WC = s_WC.Substring(0, s_WC.IndexOf("."))
                                         AAdd_S(a_D, s_WC)
                                     Next
@@ -1178,7 +1178,7 @@ Public Class STAT_Summ
                     Else
                         For n = 0 To a_Path_Full.GetUpperBound(0)
                             s_FFF = a_Path_Full(n)
-                            s_FFF = s_FFF.Substring(s_FFF.LastIndexOf("\") + 1)
+                            s_FFF = s_FFF.Substring(s_FFF.LastIndexOfAny("\/".ToCharArray) + 1)
                             s_FFF = s_FFF.Substring(0, s_FFF.IndexOf("."))
                             AAdd_S(a_Y, s_FFF)
                         Next
