@@ -240,8 +240,7 @@ Public Class Stat_Export
                                     o_T = New TreeNode
                                     o_T.Text = ss_Nm
                                     ' Tag holds the folder and report name without extension.
-                                    ' Export_Reg_ later replaces the name with its integer form
-                                    ' and appends each index.
+                                    ' Export_Reg_ later appends each index to it.
                                     o_T.Tag = ss_Prod & "\" & ss_Name
                                     T_Node.Nodes.Add(o_T)
                                 End If
@@ -329,10 +328,9 @@ Public Class Stat_Export
             j = ss.LastIndexOfAny("\/".ToCharArray)
             ss_In = ss.Substring(j + 1)
 
-            ' The report name is the last path segment converted with CInt, so it must be numeric
-            ' and loses any leading zeros. For "...\DAT_1508.001\0123" and i = 3 the file read is
-            ' "...\DAT_1508.001\123." followed by N_Char(3). A non-numeric segment throws here.
-            ss_Prod = ss.Substring(0, j) & "\" & CInt(ss_In) & "." & ss_Mm
+            ' The report name is the last path segment as written: for "...\DAT_1508.001\0123" and
+            ' i = 3 the file read is "...\DAT_1508.001\0123." followed by N_Char(3).
+            ss_Prod = ss.Substring(0, j) & "\" & ss_In & "." & ss_Mm
 
             If System.IO.File.Exists(ss_Prod) Then
 
@@ -839,8 +837,8 @@ Public Class Stat_Export
 
         ss_FFFF = ""
 
-        ' The code is matched as written, without the integer conversion applied in Export_Reg_
-        ' and Stat_Export_Load.
+        ' The code is matched as written, without the integer conversion applied in
+        ' Stat_Export_Load.
         A_Files = System.IO.Directory.GetFiles(ss_Prod, s_COD & ".??")
 
         ' Finding no files is only reported; the function still returns False, so the caller
