@@ -41,7 +41,7 @@ Public Class Form_SUMM
         Dim s_File_shif = STAT.g_Dir_Shif + "\SHIF.TXT"
 
         ' ФУНКЦИЯ
-        a_Files = Directory.GetFiles(STAT.g_Dir_Shif, "SUMM*.TXT")
+        a_Files = Directory.GetFiles(Directory.GetCurrentDirectory(), "SUMM*.txt")
 
         '----------------------------------
         menu_Сохранить.Enabled = False
@@ -53,12 +53,11 @@ Public Class Form_SUMM
         If File.Exists(s_File_shif) = True Then
             STAT_Cod.F_A_Reg(a_REG, s_File_shif)
             If IsNothing(a_REG) = False Then
-                ' The save splits this title at " - " for the header line of SUMM3.TXT, so keep
+                ' The save splits this title at " - " for the header line of SUMM3.txt, so keep
                 ' the separator.
                 Me.Text = a_REG(0)(0) & " - " & a_REG(0)(1)
-                ' Old SUMM*.TXT files in the SHIF folder (where summation reads the files the INI names)
-                ' are removed only when the register loads; a file that fails to delete is reported and
-                ' the loop continues.
+                ' Old SUMM*.txt files are removed only when the register loads; a file that fails
+                ' to delete is reported and the loop continues.
                 If a_Files.Length > 0 Then
                     For i = 0 To a_Files.Length - 1
                         Try
@@ -299,8 +298,8 @@ Public Class Form_SUMM
 
         If b_type_Tree = False Then
 
-            ' ff=1 writes SUMM1.TXT (second-level groups). ff=0 writes SUMM2.TXT (root groups) and
-            ' then SUMM3.TXT, which holds the header and the root codes. Each group is written as
+            ' ff=1 writes SUMM1.txt (second-level groups). ff=0 writes SUMM2.txt (root groups) and
+            ' then SUMM3.txt, which holds the header and the root codes. Each group is written as
             ' "code:" followed by its member codes, one per line.
             For ff = 1 To 0 Step -1
                 a_Summ = a_Summ_ALL(ff)
@@ -319,7 +318,7 @@ Public Class Form_SUMM
                     Next
                     ' запись в файл.
                     Try
-                        File.WriteAllText(STAT.g_Dir_Shif + "\" + "SUMM" + CStr(2 - ff) + ".TXT", s_Name)
+                        File.WriteAllText(Directory.GetCurrentDirectory() + "\" + "SUMM" + CStr(2 - ff) + ".txt", s_Name)
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical)
                         ' A write error skips the remaining files, yet the form still closes
@@ -329,7 +328,7 @@ Public Class Form_SUMM
 
                     If ff = 0 Then
                         Try
-                            File.WriteAllText(STAT.g_Dir_Shif + "\" + "SUMM3.TXT", s_Name_SUMM)
+                            File.WriteAllText(Directory.GetCurrentDirectory() + "\" + "SUMM3.txt", s_Name_SUMM)
                         Catch ex As Exception
                             MsgBox(ex.Message, MsgBoxStyle.Critical)
                             Exit For

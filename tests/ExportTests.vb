@@ -138,7 +138,7 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub FormingSummatorsWritesSummFilesWhereSummationReadsThem()
+    Public Sub FormingSummatorsFromTheUnitRegisterWritesSummFiles()
         Dim dir = TestEnv.Prepare("export")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
@@ -156,10 +156,11 @@ Public Class ExportTests
                           main.menu_ФормированиеСумматоров.PerformClick()
                       End Sub)
         Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
-        Assert.Equal("2:" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
-        Assert.Equal("99:" & Crlf & "2" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
+        Assert.True(File.Exists(Path.Combine(dir, "SHIF", "SUMM.TXT")))
+        Assert.Equal("2:" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SUMM1.txt")))
+        Assert.Equal("99:" & Crlf & "2" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SUMM2.txt")))
         ' The header is the first unit of SHIF.TXT, taken as the overall total.
-        Assert.Equal("1:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM3.TXT")))
+        Assert.Equal("1:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SUMM3.txt")))
     End Sub
 
     Private Shared Sub RowDoubleClick(g As DataGridView, row As Integer)
