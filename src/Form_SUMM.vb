@@ -129,7 +129,8 @@ Public Class Form_SUMM
     End Sub
 
 
-    Private Sub Data_Grid_RowHeaderMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Data_Grid.RowHeaderMouseDoubleClick
+    ' Mono never raises RowHeaderMouseDoubleClick, so a double click on a row's cells adds it too.
+    Private Sub Data_Grid_RowHeaderMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Data_Grid.RowHeaderMouseDoubleClick, Data_Grid.CellMouseDoubleClick
 
         Dim treeNode_AC As TreeNode = Nothing 'Объявление пустого элемента дерева
 

@@ -164,7 +164,7 @@ Public Class ExportTests
     End Sub
 
     Private Shared Sub RowDoubleClick(g As DataGridView, row As Integer)
-        Raise(g, "OnRowHeaderMouseDoubleClick", New DataGridViewCellMouseEventArgs(-1, row, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)))
+        Raise(g, "OnCellMouseDoubleClick", New DataGridViewCellMouseEventArgs(1, row, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)))
     End Sub
 
     <Fact>
