@@ -5,6 +5,11 @@ Imports WindowsApplication1
 ''' Export (J30, J31), summation (J32), summators (J21) and unit deletion (J38) on tests/data/export:
 ''' DAT\DAT_2412.001 holds form 001 reports of units 1 and 2 (sections 01 and 02) and of unit 3
 ''' (section 01 only, all zeros); config/SHIF/SUMM.TXT sums 1, 2, 3 into 99.
+''' A report file DAT\DAT_YYMM.FFF\&lt;code&gt;.NN (NN the section) is CRLF text: a status line
+''' "PR_&lt;mark&gt;" (the loader writes ++/+0, data entry and summation "PR_? "), the header
+''' "! 0000 FFF NN YY MM code", then one line per row: the row number and the column values,
+''' separated by single spaces (readers skip lines not starting with a digit, drop ";" and take "."
+''' as the decimal comma).
 ''' </summary>
 Public Class ExportTests
     Private Const Crlf As String = vbCrLf
