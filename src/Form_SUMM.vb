@@ -38,7 +38,7 @@ Public Class Form_SUMM
     Private Sub Form_SUMM_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim a_Files() As String
         Dim i As Integer = 0
-        Dim s_File_shif = Directory.GetCurrentDirectory() + "\shif.txt"
+        Dim s_File_shif = STAT.g_Dir_Shif + "\SHIF.TXT"
 
         ' ФУНКЦИЯ
         a_Files = Directory.GetFiles(Directory.GetCurrentDirectory(), "SUMM*.txt")
@@ -129,7 +129,8 @@ Public Class Form_SUMM
     End Sub
 
 
-    Private Sub Data_Grid_RowHeaderMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Data_Grid.RowHeaderMouseDoubleClick
+    ' Mono never raises RowHeaderMouseDoubleClick, so a double click on a row's cells adds it too.
+    Private Sub Data_Grid_RowHeaderMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Data_Grid.RowHeaderMouseDoubleClick, Data_Grid.CellMouseDoubleClick
 
         Dim treeNode_AC As TreeNode = Nothing 'Объявление пустого элемента дерева
 
