@@ -48,21 +48,20 @@ Public Class Form_OLD_Классификатор
             S_God = F_Str(S_God, "_", s_Dir_MES)
             If IsNumeric(S_God) And IsNumeric(s_Dir_MES) Then
                 s_Dir_shif = F_Dir(STAT.g_A_CNF, "SHIF").Trim & "\" & S_God & "_" & s_Dir_MES
-                s_File_Shif = s_Dir_shif & "\" & "SHIF.txt"
+                s_File_Shif = s_Dir_shif & "\" & "SHIF.TXT"
                 If System.IO.File.Exists(s_File_Shif) Then
                     B_Error = F_A_Reg(A_Reg, s_File_Shif)
                     ' A True result hides the grid.
                     If B_Error Then
                         Data_Grid.Visible = False
                     Else
-                        ' The grid loads only when the caption already holds this SHIF.txt path;
-                        ' otherwise the caption is set to the path and the grid stays hidden until
-                        ' the next text change for the same folder.
+                        ' The caption is set to this SHIF.TXT path and the grid loads at once.
+                        Me.Text = s_File_Shif
                         If Me.Text = s_File_Shif Then
                             Data_Grid.Visible = True
                             STAT.Dir_Shif_OLD = s_Dir_shif
-                            A_File = System.IO.Directory.GetFiles(s_Dir_shif, "summ*.txt")
-                            ' The summation button is enabled only when a summ*.txt file exists in
+                            A_File = System.IO.Directory.GetFiles(s_Dir_shif, "SUMM*.TXT")
+                            ' The summation button is enabled only when a SUMM*.TXT file exists in
                             ' the folder.
                             If A_File.Length = 0 Then
                                 Button1.Enabled = False

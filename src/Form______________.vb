@@ -28,15 +28,15 @@ Public Class Form_Классификатор
         Dim aFiles() As String
 
         sDirs = F_Dir(STAT.g_A_CNF, "SHIF")
-        sFilePath = sDirs & "\SHIF.txt"
-        aFiles = System.IO.Directory.GetFiles(sDirs, "shif*.txt")
+        sFilePath = sDirs & "\SHIF.TXT"
+        aFiles = System.IO.Directory.GetFiles(sDirs, "SHIF*.TXT")
 
         mnu_Перенести.Enabled = False
         mnu_Сохранить.Enabled = False
 
         Data_Grid.Rows.Clear()
 
-        ' The master list and the combo are filled only when at least two shif*.txt files exist.
+        ' The master list and the combo are filled only when at least two SHIF*.TXT files exist.
         ' Index 0 after sorting is never offered in the combo.
         If aFiles.Length > 1 Then
             Array.Sort(aFiles)
@@ -46,13 +46,13 @@ Public Class Form_Классификатор
                 F_Str(sValue, "SHIF", sValue)
                 sValue = F_Str(sValue, ".", sIni)
                 ' Each combo entry must be the text between "SHIF" and the extension, because
-                ' Combo_Box_TextChanged rebuilds the path as SHIF<entry>.txt.
+                ' Combo_Box_TextChanged rebuilds the path as SHIF<entry>.TXT.
                 If sValue.Length > 0 Then
                     Combo_Box.Items.Add(sValue)
                 End If
             Next
 
-            sFilePath = F_Dir(STAT.g_A_CNF, "SHIF") & "\SHIF.txt"
+            sFilePath = F_Dir(STAT.g_A_CNF, "SHIF") & "\SHIF.TXT"
             ' Encoding.Default is the system ANSI code page, and the save uses the same encoding.
             ' Text is upper-cased, so codes are matched in upper case. The trailing CRLF
             ' terminates the last line.
@@ -169,7 +169,7 @@ Public Class Form_Классификатор
         aFiles = Nothing
         sValue = Combo_Box.Text.Trim
         If sValue.Length > 0 Then
-            sFilePath = sFilePath & sValue & ".txt"
+            sFilePath = sFilePath & sValue & ".TXT"
             If System.IO.File.Exists(sFilePath) Then
                 Me.Text = sFilePath
                 ' The loop is bounded by a_Reg, not by the row count, so there must be at least as
@@ -358,7 +358,7 @@ Public Class Form_Классификатор
                 Combo_Box.Text = ""
                 ' This resets all highlights and ticks in the master list and enables Перенести.
                 Clear_SHIF()
-                sFilePath = sFilePath & sIdent & ".txt"
+                sFilePath = sFilePath & sIdent & ".TXT"
                 If System.IO.File.Exists(sFilePath) Then
                     MsgBox(sFilePath, MsgBoxStyle.Critical, "Файл существует !!!")
                 Else

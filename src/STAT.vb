@@ -580,10 +580,10 @@ Public Class STAT
                     s_ = a_Dat(i_) : sTXT = a_File(j_)
                     s_LocServer = s_.Replace("ARCH\", "")
                     ' Maps the archive folder back to the live one. "ARCH\" is removed, then 13
-                    ' characters are kept from "\DAT": "\DAT_" (5) + YYMM (4) + "." (1) + a
-                    ' 3-character code (3), e.g. "\DAT_1503.001". g_Dir_Dat is joined directly in
-                    ' front, so it must not end with a backslash.
-                    s_LocServer = g_Dir_Dat & s_LocServer.Substring(s_LocServer.LastIndexOf("\DAT"), 13)
+                    ' characters are kept from "\DAT" (or "/DAT", as Mono lists it): "\DAT_" (5) + YYMM
+                    ' (4) + "." (1) + a 3-character code (3), e.g. "\DAT_1503.001". g_Dir_Dat is joined
+                    ' directly in front, so it must not end with a backslash.
+                    s_LocServer = g_Dir_Dat & s_LocServer.Substring(s_LocServer.Replace("/", "\").LastIndexOf("\DAT"), 13)
                     s_ = sTXT.Substring(sTXT.LastIndexOfAny("\/".ToCharArray) + 1)
                     sLoc_File = s_LocServer & "\" & s_
                     If File.Exists(sLoc_File) Then

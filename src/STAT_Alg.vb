@@ -14,7 +14,7 @@ Public Class STAT_Alg
                 l_a_Summ = STAT.g_a_Summ
             End If
         Else
-            l_File_SUMM = System.IO.Directory.GetFiles(STAT.Dir_Shif_OLD, "summ*.txt")
+            l_File_SUMM = System.IO.Directory.GetFiles(STAT.Dir_Shif_OLD, "SUMM*.TXT")
             If l_File_SUMM.Length = 0 Then
                 MsgBox(STAT.Dir_Shif_OLD, vbCritical, "Нет файлов суммирования !!!")
             Else
@@ -30,8 +30,10 @@ Public Class STAT_Alg
             Dim Row As System.Windows.Forms.DataGridViewRow, s_Name As String, s_Cod As String
 
             .Visible = False
-            .ColumnCount = 0
+            ' Rows first, then columns: the grid is left empty (RowCount = 1 on a grid without
+            ' columns would add a column of its own), so the name column added below is column 0.
             .RowCount = 1
+            .ColumnCount = 0
             .Refresh()
 
             'Формируем таблицу
@@ -109,7 +111,7 @@ Public Class STAT_Alg
         End With
     End Sub
     Private Function F_a_Summ_OLD(ByRef a_ALL() As Object, ByVal a_File_SUMM() As String, ByRef a_Reg() As Object) As Boolean
-        Dim Txt As String = STAT.Dir_Shif_OLD & "\shif.txt", Error_b As Boolean
+        Dim Txt As String = STAT.Dir_Shif_OLD & "\SHIF.TXT", Error_b As Boolean
         Dim St As String = "", l_St() As String = Nothing, St_t() As String = Nothing
         Dim l_A_File() As Object = Nothing, l_a_Sum() As Object = Nothing, l_X() As Object = Nothing
         Dim l_TT() As String = Nothing, St_A As String

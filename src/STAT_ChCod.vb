@@ -17,6 +17,8 @@ Public Class STAT_ChCod
 
         Dir_CodO = STAT_Cod.F_Dir(STAT.g_A_CNF, "SHIF")
         File_CodO = Dir_CodO & "\CORR_COD.TXT"
+        ' Load runs on every ShowDialog, so the folder list of the last showing is dropped first.
+        Tree_View.Nodes.Clear()
         '*********************
         '* перекодировка     *
         '*********************

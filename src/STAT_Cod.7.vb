@@ -236,7 +236,7 @@ Partial Module STAT_Cod
     End Function
     ''' <summary>
     ''' Returns True on failure. The node must be a "РАЗДЕЛ n" section under a period node, which is
-    ''' itself under a form node.
+    ''' itself under a form node (STAT_FFF by code), or under a form node under a period node (by date).
     ''' </summary>
     Public Function TreeViewNodeMouseDoubleClick(ByVal oo_Node As TreeNode _
                                                , ByRef s_FFF As String _
@@ -280,6 +280,8 @@ Partial Module STAT_Cod
                     If Not IsNothing(oo_YYYYMM) Then
 
                         s_FFF = oo_YYYYMM.Text
+                        ' By date the parent is the form node and the grandparent the period node.
+                        If Not IsNumeric(s_YYYYMM_P) Then s_FFF = oo_RR.Text : s_YYYYMM_P = CStr(oo_YYYYMM.Tag)
                         ' s_RR_P is reused here as a scratch output after its section value has
                         ' been consumed.
                         s_FFF = CStr(F_Str(s_FFF, " ", s_RR_P))

@@ -13,9 +13,9 @@ Public Class STAT_FFF
         a_Form = Nothing
         b1 = Stat_Log.F_A_Form_Log(a_Form, STAT.g_A_CNF)
         If b1 = False Then
-            ' The tree is built only when F_A_Form_Log returns False. It is built from
-            ' STAT.g_A_Form, while the handlers below search a_Form.
-            F_Tree(STAT.b_FormCod, STAT.g_A_CNF, STAT.g_A_Form)
+            ' The tree is built only when F_A_Form_Log returns False, from the same a_Form the
+            ' handlers below search.
+            F_Tree(STAT.b_FormCod, STAT.g_A_CNF, a_Form)
         End If
     End Sub
     ''' <summary>
@@ -770,7 +770,7 @@ Public Class STAT_FFF
         Dim s_BasePer As String = ""
         Dim s_FFF_COD As String = ""
         Dim s_RR As String = ""
-        b_1 = STAT_Cod.TreeViewNodeMouseDoubleClick(Tree_View.SelectedNode, s_BasePer, s_FFF_COD, s_RR)
+        b_1 = STAT_Cod.TreeViewNodeMouseDoubleClick(Tree_View.SelectedNode, s_FFF_COD, s_RR, s_BasePer)
         If b_1 = False Then
             ' Form_RR is shown modally only when TreeViewNodeMouseDoubleClick returns False.
             Form_RR.ShowDialog()

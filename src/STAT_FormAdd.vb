@@ -234,15 +234,15 @@ Public Class STAT_FormAdd
                 Ro = .Rows(0)
                 s_SS = CStr(Ro.Cells.Item(0).Value)
                 s_CC = CStr(Ro.Cells.Item(1).Value)
-                If CInt(s_SS) > 0 And CInt(s_CC) > 0 Then
+                If Val(s_SS) > 0 And Val(s_CC) > 0 Then
                     ' Sections are read in order, and the first row without both sizes ends the
                     ' loop, so any rows after it are ignored.
                     For r = 0 To 98
                         Ro = .Rows(r)
                         s_SS = CStr(Ro.Cells.Item(0).Value)
                         s_CC = CStr(Ro.Cells.Item(1).Value)
-                        rr = CInt(s_SS)
-                        cc = CInt(s_CC)
+                        rr = Val(s_SS)
+                        cc = Val(s_CC)
                         If rr > 0 And cc > 0 Then
                             ' Build SECTION TEMPLATE is
                             s_FILE = s_DIR & "\" & s_NN & "_" & s_YYYY.Substring(2) & s_MM & "." & N_Char(r + 1) & ".STR"

@@ -8,11 +8,12 @@ Public Class Stat_Update
         With Combo_Box
             .Items.Clear()
             Dim o_Val As Object
+            ' The program's own folder comes first, then the drives.
+            .Items.Add(STAT.g_Dir_ARM)
             For Each o_Val In My.Computer.FileSystem.Drives
                 .Items.Add(o_Val)
             Next o_Val
-            ' Fails when no drives are listed. Setting Text raises TextChanged, which builds the
-            ' tree for the first drive.
+            ' Setting Text raises TextChanged, which builds the tree for the program's folder.
             .Text = .Items.Item(0).ToString
         End With
         ' --------------------------------------------------------
@@ -23,9 +24,9 @@ Public Class Stat_Update
         ' --------------------------------------------------------
         Dim b_Err As Boolean = True
         Dim o_Val As Object
-        ' The tree is rebuilt only when the text equals a drive name exactly, so partly typed text
-        ' does nothing.
-        With Combo_Box.Text : For Each o_Val In My.Computer.FileSystem.Drives
+        ' The tree is rebuilt only when the text equals a listed folder or drive exactly, so partly
+        ' typed text does nothing.
+        With Combo_Box.Text : For Each o_Val In Combo_Box.Items
                 If .ToString = o_Val.ToString Then b_Err = False : Exit For
             Next o_Val : End With : If Not b_Err Then F_Tree(Combo_Box.Text)
         ' --------------------------------------------------------

@@ -1,0 +1,290 @@
+Imports System.Reflection
+Imports WindowsApplication1
+
+''' <summary>
+''' Catalogue, classifier and service dialogs (J17-J20, J23, J33, J34, J36, J37, J39), each opened
+''' from the main window's menu on tests/data/catalog.
+''' </summary>
+Public Class CatalogTests
+
+    Private Failure As Exception
+
+    ''' <summary>
+    ''' When the dialog shows, action runs from its own message loop (not inside TestEnv's timer
+    ''' tick), so the message boxes and dialogs it opens are served too. A failure closes the dialog.
+    ''' </summary>
+    Private Sub Shown(typeName As String, action As Action(Of Form))
+        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(Sub()
+                                                           Try
+                                                               action(f)
+                                                           Catch ex As Exception
+                                                               Failure = ex : f.Close()
+                                                           End Try
+                                                       End Sub))
+    End Sub
+
+    Private Sub Run(body As Action)
+        TestEnv.RunUi(body)
+        If Failure IsNot Nothing Then Throw New Exception(Failure.ToString())
+    End Sub
+
+    ''' <summary>Calls a dialog's own private event handler.</summary>
+    Private Shared Sub Raise(target As Object, handler As String, ParamArray args() As Object)
+        target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+    End Sub
+
+    Private Shared Function Texts(nodes As TreeNodeCollection) As String
+        Return String.Join("|", nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+    End Function
+
+    <Fact>
+    Public Sub FormsByDateShowSectionFiles()
+        TestEnv.Prepare("catalog")
+        Dim caption = "", log = "", zero = "", dec = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("STAT_FFF", Sub(f)
+                                                          Dim tv = CType(f, STAT_FFF).Tree_View
+                                                          tv.SelectedNode = tv.Nodes(0)
+                                                          tv.SelectedNode = tv.Nodes(0).Nodes(0)
+                                                          tv.SelectedNode = tv.Nodes(0).Nodes(0).Nodes(0)
+                                                          Shown("Form_RR", Sub(r)
+                                                                                         Dim rr = CType(r, Form_RR)
+                                                                                         caption = rr.Text : log = rr.Text_LOG.Text
+                                                                                         zero = String.Concat(rr.Data_ZERO.Rows.Cast(Of DataGridViewRow).SelectMany(Function(w) w.Cells.Cast(Of DataGridViewCell)).Select(Function(c) If(c.Value, ".")))
+                                                                                         dec = String.Concat(rr.Data_DEC.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) If(c.Value, ".")))
+                                                                                         r.Close()
+                                                                                     End Sub)
+                                                          Raise(f, "Tree_View_NodeMouseDoubleClick", tv, Nothing)
+                                                          f.Close()
+                                                      End Sub)
+                          main.Menu_FormData.PerformClick()
+                      End Sub)
+        Assert.Equal("ФОРМА 001 РАЗДЕЛ 01", caption)
+        Assert.Equal("стр.1 гр.1 = стр.2 гр.1 + стр.3 гр.1", log.Trim())
+        Assert.Equal("X...X....", zero)
+        Assert.Equal("2..", dec)
+    End Sub
+
+    <Fact>
+    Public Sub NewFormIsWrittenAndCatalogued()
+        Dim dir = TestEnv.Prepare("catalog")
+        Dim roots = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("STAT_FormAdd", Sub(f)
+                                                              Dim a = CType(f, STAT_FormAdd)
+                                                              a.TextBox1.Text = "Новая форма" : a.TextBox2.Text = "002" : a.TextBox3.Text = "2025" : a.TextBox4.Text = "1" : a.TextBox5.Text = "4"
+                                                              Raise(a, "TextBox5_LostFocus", a, EventArgs.Empty)
+                                                              a.DataGrid_View.Rows(0).Cells(0).Value = "2" : a.DataGrid_View.Rows(0).Cells(1).Value = "3"
+                                                              a.DataGrid_View.Rows(1).Cells(0).Value = "1" : a.DataGrid_View.Rows(1).Cells(1).Value = "2"
+                                                              a.Button1.PerformClick()
+                                                              f.Close()
+                                                          End Sub)
+                          main.Menu_FormAdd.PerformClick()
+                          Shown("STAT_FFF", Sub(f)
+                                                          roots = Texts(CType(f, STAT_FFF).Tree_View.Nodes)
+                                                          f.Close()
+                                                      End Sub)
+                          main.Menu_FormCod.PerformClick()
+                      End Sub)
+        Dim formDir = Path.Combine(dir, "FORM", "2025_01.002")
+        Assert.Equal("Новая форма" & vbCrLf & "N_PERIOD 4" & vbCrLf, TestEnv.ReadText(Path.Combine(formDir, "002_2501.TXT")))
+        Assert.Equal(" ;1;2;3;" & vbCrLf & "1" & vbCrLf & "2" & vbCrLf, TestEnv.ReadText(Path.Combine(formDir, "002_2501.01.STR")))
+        Assert.True(File.Exists(Path.Combine(formDir, "002_2501.02.STR")))
+        Assert.False(File.Exists(Path.Combine(formDir, "002_2501.03.STR")))
+        Assert.Contains("Форма зарегистрирована !!!", String.Join("|", TestEnv.Messages))
+        Assert.Contains("002 - Новая форма", roots)
+    End Sub
+
+    <Fact>
+    Public Sub ExistingFormIsNotAddedAgain()
+        Dim dir = TestEnv.Prepare("catalog")
+        Dim gridShown As Boolean = True
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("STAT_FormAdd", Sub(f)
+                                                              Dim a = CType(f, STAT_FormAdd)
+                                                              a.TextBox2.Text = "001" : a.TextBox3.Text = "2024" : a.TextBox4.Text = "12" : a.TextBox5.Text = "12"
+                                                              Raise(a, "TextBox5_LostFocus", a, EventArgs.Empty)
+                                                              gridShown = a.DataGrid_View.Visible Or a.Button1.Enabled
+                                                              f.Close()
+                                                          End Sub)
+                          main.Menu_FormAdd.PerformClick()
+                      End Sub)
+        Assert.False(gridShown)
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Форма с заданной датой начала эксплуатации уже существует"))
+        Assert.Single(Directory.GetDirectories(Path.Combine(dir, "FORM")))
+    End Sub
+
+    <Fact>
+    Public Sub ClassifierSubsetGetsAUnitFromTheMasterList()
+        Dim dir = TestEnv.Prepare("catalog")
+        Dim units = 0, subset = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("Form_Классификатор", Sub(f)
+                                                                    Dim k = CType(f, Form_Классификатор)
+                                                                    units = k.Data_SHIF.Rows.Count
+                                                                    k.Combo_Box.Text = CStr(k.Combo_Box.Items(0))
+                                                                    subset = CStr(k.Data_Grid.Rows(0).Cells(2).Value)
+                                                                    k.Data_SHIF.Rows(1).Cells(0).Value = True
+                                                                    Raise(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+                                                                    k.mnu_Перенести.PerformClick()
+                                                                    k.mnu_Сохранить.PerformClick()
+                                                                    f.Close()
+                                                                End Sub)
+                          main.Menu_Классификатор_Редактировать.PerformClick()
+                      End Sub)
+        Assert.Equal(4, units)
+        Assert.Equal("1", subset)
+        Dim lines = TestEnv.ReadText(Path.Combine(dir, "SHIF", "SHIFA.TXT")).Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Equal({"1 ЦЕНТРАЛЬНЫЙ РАЙОН", "2 СЕВЕРНЫЙ РАЙОН"}, lines.Take(2).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub PastYearClassifierShowsItsSummationAlgorithm()
+        TestEnv.Prepare("catalog")
+        Dim caption = "", codes = "", alg = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("Form_OLD_Классификатор", Sub(f)
+                                                                        Dim o = CType(f, Form_OLD_Классификатор)
+                                                                        caption = o.Text
+                                                                        codes = String.Join("|", o.Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(w) CStr(w.Cells(0).Value)))
+                                                                        Shown("STAT_Alg", Sub(g)
+                                                                                                        alg = String.Join("|", CType(g, STAT_Alg).Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(w) w.Cells(0).Value & "=" & w.Cells(1).Value))
+                                                                                                        g.Close()
+                                                                                                    End Sub)
+                                                                        o.Button1.PerformClick()
+                                                                        f.Close()
+                                                                    End Sub)
+                          main.Menu_Классификатор_ПрошлыеГоды.PerformClick()
+                      End Sub)
+        Assert.EndsWith("2023_12\SHIF.TXT", caption)
+        Assert.StartsWith("1 (Центральный район)|2 (Северный р-н)|99", codes)
+        Assert.StartsWith("Центральный район=+|Северный район=+|Всего по области=S", alg)
+    End Sub
+
+    <Fact>
+    Public Sub PeriodIsWrittenBackToTheIni()
+        Dim dir = TestEnv.Prepare("catalog")
+        Dim ini = Path.Combine(dir, "STAT_WIN.INI")
+        Dim mm = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("STAT_Period", Sub(f)
+                                                             CType(f, STAT_Period).Text_MM.Text = "11"
+                                                             f.Close()
+                                                         End Sub)
+                          main.Menu_MMYYYY.PerformClick()
+                          mm = main.Text_MM.Text
+                      End Sub)
+        Assert.Equal("11", mm)
+        Dim text = TestEnv.ReadText(ini)
+        Assert.Contains("[STAT_WIN]" & vbCrLf & " YYYY= 2024" & vbCrLf & " MM= 11" & vbCrLf, text)
+        Assert.EndsWith("[DIR_EXPORT]" & vbCrLf & " .\EXPORT" & vbCrLf, text)
+    End Sub
+
+    <Fact>
+    Public Sub CodeReplacementRebuildsTheDataFolder()
+        Dim dir = TestEnv.Prepare("catalog")
+        Dim firstShow = "", secondShow = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("STAT_ChCod", Sub(f)
+                                                            firstShow = Texts(CType(f, STAT_ChCod).Tree_View.Nodes)
+                                                            f.Close()
+                                                        End Sub)
+                          main.Menu_ChangeCod.PerformClick()
+                          Shown("STAT_ChCod", Sub(f)
+                                                            Dim c = CType(f, STAT_ChCod)
+                                                            secondShow = Texts(c.Tree_View.Nodes)
+                                                            c.Button1.PerformClick()
+                                                            f.Close()
+                                                        End Sub)
+                          main.Menu_ChangeCod.PerformClick()
+                      End Sub)
+        Assert.Equal("DAT_2412.001", firstShow)
+        Assert.Equal(firstShow, secondShow)
+        Assert.Contains("Данные перекодированы !!!", String.Join("|", TestEnv.Messages))
+        Dim live = Path.Combine(dir, "DAT", "DAT_2412.001")
+        Assert.Equal({"1.01", "1.02", "2.01", "2.02", "3.01"}, Directory.GetFiles(live).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(s) s).ToArray())
+        Assert.Equal("1 3 3 3", File.ReadAllLines(Path.Combine(live, "3.01"))(0))
+        Dim arch = Directory.GetDirectories(Path.Combine(dir, "DAT"), "* - ЗАМЕНА КОДОВ").Single()
+        Assert.True(File.Exists(Path.Combine(arch, "DAT_2412.001", "5.01")))
+        Assert.True(File.Exists(Path.Combine(arch, "CORR_COD.TXT")))
+        Assert.False(File.Exists(Path.Combine(dir, "SHIF", "CORR_COD.TXT")))
+    End Sub
+
+    <Fact>
+    Public Sub FormatControlReportsTheWrongColumnCount()
+        TestEnv.Prepare("catalog")
+        Dim report = ""
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("STAT_Format", Sub(f)
+                                                             Dim c = CType(f, STAT_Format)
+                                                             c.Button1.PerformClick()
+                                                             Dim n = c.Tree_View.Nodes(0)
+                                                             report = n.ForeColor.Name & "|" & Texts(n.Nodes) & "|" & Texts(n.Nodes(0).Nodes)
+                                                             f.Close()
+                                                         End Sub)
+                          main.Menu_Format.PerformClick()
+                      End Sub)
+        Assert.Equal("Red|раздел 02 ( строк - 2, граф - 2 )|Северный район ( 2 ) - количество граф ( 3 ) не равно каталогизированному значению !!!", report)
+    End Sub
+
+    <Fact>
+    Public Sub ArchiveCopiesThePeriodIntoTheNextNumberedFolder()
+        Dim dir = TestEnv.Prepare("catalog")
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          main.Menu_Архивировать.PerformClick()
+                      End Sub)
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Архивация завершена !!!"))
+        Dim arch = Directory.GetDirectories(Path.Combine(dir, "DAT", "_ARCHIVE"), "DAT_2412.001 - 002 (*)").Single()
+        Assert.Equal(File.ReadAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "1.01")), File.ReadAllText(Path.Combine(arch, "1.01")))
+        Assert.Equal(5, Directory.GetFiles(arch).Length)
+    End Sub
+
+    <Fact>
+    Public Sub ComparisonWithTheArchiveShowsTheChangedValue()
+        Dim dir = TestEnv.Prepare("catalog")
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          main.Menu_Сравнение.PerformClick()
+                      End Sub)
+        Dim page = Directory.GetFiles(dir, "V_ARCHIVE-*.HTM").Single()
+        Assert.Equal(page, Stubs.InternetExplorer.LastPage.Replace("\", "/"))
+        Dim html = TestEnv.ReadText(page)
+        Assert.Contains("ФОРМА  001", html)
+        Assert.Contains("Центральный район - раздел 01", html)
+        Assert.Contains("21/20", html)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsUpdateCopiesAPackageFromTheProgramFolder()
+        Dim dir = TestEnv.Prepare("catalog")
+        Dim sections = 0
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          Shown("Stat_Update", Sub(f)
+                                                             Dim tv = CType(f, Stat_Update).Tree_View
+                                                             Dim upd = tv.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = " >> UPDATE")
+                                                             upd.Expand()
+                                                             tv.SelectedNode = upd.Nodes(0)
+                                                             Raise(f, "Tree_View_DoubleClick", tv, EventArgs.Empty)
+                                                             f.Close()
+                                                         End Sub)
+                          main.Menu_Update.PerformClick()
+                          sections = CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Length
+                      End Sub)
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Настройки скопированы !!!"))
+        Assert.True(File.Exists(Path.Combine(dir, "FORM", "2024_12.001", "001_2412.03.STR")))
+        Dim backup = Directory.GetDirectories(Path.Combine(dir, "FORM"), "2024_12.001 - *").Single()
+        Assert.True(File.Exists(Path.Combine(backup, "001_2412.02.STR")))
+        Assert.False(File.Exists(Path.Combine(backup, "001_2412.03.STR")))
+        Assert.Equal(3, sections)
+    End Sub
+End Class
