@@ -78,6 +78,8 @@ Public Class CatalogTests
                                                               Raise(a, "TextBox5_LostFocus", a, EventArgs.Empty)
                                                               a.DataGrid_View.Rows(0).Cells(0).Value = "2" : a.DataGrid_View.Rows(0).Cells(1).Value = "3"
                                                               a.DataGrid_View.Rows(1).Cells(0).Value = "1" : a.DataGrid_View.Rows(1).Cells(1).Value = "2"
+                                                              ' A row typed into and cleared again holds "" rather than Nothing.
+                                                              a.DataGrid_View.Rows(2).Cells(0).Value = "" : a.DataGrid_View.Rows(2).Cells(1).Value = ""
                                                               a.Button1.PerformClick()
                                                               f.Close()
                                                           End Sub)
