@@ -164,7 +164,7 @@ Public Class CatalogTests
                           main.Menu_Классификатор_ПрошлыеГоды.PerformClick()
                       End Sub)
         Assert.EndsWith("2023_12\SHIF.TXT", caption)
-        Assert.StartsWith("1 (Центральный район)|2 (Северный р-н)|99", codes)
+        Assert.StartsWith("1|2 (5)|99", codes)
         Assert.StartsWith("Центральный район=+|Северный район=+|Всего по области=S", alg)
     End Sub
 
