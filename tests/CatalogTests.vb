@@ -45,9 +45,10 @@ Public Class CatalogTests
                           Dim main = TestEnv.StartStat()
                           Shown("STAT_FFF", Sub(f)
                                                           Dim tv = CType(f, STAT_FFF).Tree_View
-                                                          tv.SelectedNode = tv.Nodes(0)
-                                                          tv.SelectedNode = tv.Nodes(0).Nodes(0)
-                                                          tv.SelectedNode = tv.Nodes(0).Nodes(0).Nodes(0)
+                                                          Dim last = tv.Nodes(tv.Nodes.Count - 1)
+                                                          tv.SelectedNode = last
+                                                          tv.SelectedNode = last.Nodes(0)
+                                                          tv.SelectedNode = last.Nodes(0).Nodes(0)
                                                           Shown("Form_RR", Sub(r)
                                                                                          Dim rr = CType(r, Form_RR)
                                                                                          caption = rr.Text : log = rr.Text_LOG.Text
@@ -116,7 +117,7 @@ Public Class CatalogTests
                       End Sub)
         Assert.False(gridShown)
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Форма с заданной датой начала эксплуатации уже существует"))
-        Assert.Single(Directory.GetDirectories(Path.Combine(dir, "FORM")))
+        Assert.Equal(Directory.GetDirectories(Path.Combine(TestEnv.RepoDir(), "config", "FORM")).Length, Directory.GetDirectories(Path.Combine(dir, "FORM")).Length)
     End Sub
 
     <Fact>
@@ -280,7 +281,7 @@ Public Class CatalogTests
                                                              f.Close()
                                                          End Sub)
                           main.Menu_Update.PerformClick()
-                          sections = CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Length
+                          sections = CType(main.g_A_Form.Cast(Of Object()).Single(Function(a) a(main.i_FORM_BASE_PER) = "202412")(main.i_FORM_RR), Object()).Length
                       End Sub)
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Настройки скопированы !!!"))
         Assert.True(File.Exists(Path.Combine(dir, "FORM", "2024_12.001", "001_2412.03.STR")))

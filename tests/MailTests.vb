@@ -55,7 +55,6 @@ Public Class MailTests
         ' The window is on May 2024 (MM=5): a name without period takes it (as 2405), while the
         ' reports whose "!" line says 24 12 are rejected; the mail is moved all the same.
         Dim dir = TestEnv.Prepare("mail")
-        Directory.Delete(Path.Combine(dir, "DAT"), True)
         Directory.Delete(Path.Combine(dir, "MAIL", "INBOX", "1"), True)
         File.WriteAllText(Path.Combine(dir, "MAIL", "INBOX", "2", "1_001.rar"), "RAR")
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")

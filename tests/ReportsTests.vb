@@ -93,7 +93,7 @@ Public Class ReportsTests
                           main.Menu_OtchPer.PerformClick()
                       End Sub)
         Assert.Equal({"003_2412 - Центральный район - КАДРЫ.HTM", "1_001_2412.DOC", "1_002_2412 - Центральный район.XLS",
-                      "2_001_2412.DOC", "2_002_2412 - Северный район.XLS", "3_001_2412.DOC", "99_001_2412.DOC"},
+                      "2_002_2412 - Северный район.XLS", "99_001_2412.DOC"},
                      Directory.GetFiles(Path.Combine(dir, "EXPORT")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray())
         Assert.Contains("Подразделение: Центральный район", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "1_001_2412.DOC")))
     End Sub

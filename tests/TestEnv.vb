@@ -20,11 +20,12 @@ Public Module TestEnv
         Return d
     End Function
 
-    ''' <summary>Copies config/ and then tests/data/&lt;name&gt; over it into a new folder and makes it current.</summary>
+    ''' <summary>Copies config/ into a new folder and makes it current; with a test data set, the shipped
+    ''' data (DAT) give way to tests/data/&lt;name&gt;, copied over the rest.</summary>
     Public Function Prepare(Optional data As String = Nothing) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "stat-" & Guid.NewGuid().ToString("N"))
         CopyTree(Path.Combine(RepoDir(), "config"), dir)
-        If data IsNot Nothing Then CopyTree(Path.Combine(RepoDir(), "tests", "data", data), dir)
+        If data IsNot Nothing Then Directory.Delete(Path.Combine(dir, "DAT"), True) : CopyTree(Path.Combine(RepoDir(), "tests", "data", data), dir)
         Directory.SetCurrentDirectory(dir)
         Messages.Clear() : Handlers.Clear()
         Return dir
