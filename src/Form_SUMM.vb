@@ -41,7 +41,7 @@ Public Class Form_SUMM
         Dim s_File_shif = STAT.g_Dir_Shif + "\SHIF.TXT"
 
         ' ФУНКЦИЯ
-        a_Files = Directory.GetFiles(Directory.GetCurrentDirectory(), "SUMM*.txt")
+        a_Files = Directory.GetFiles(STAT.g_Dir_Shif, "SUMM*.TXT")
 
         '----------------------------------
         menu_Сохранить.Enabled = False
@@ -319,7 +319,7 @@ Public Class Form_SUMM
                     Next
                     ' запись в файл.
                     Try
-                        File.WriteAllText(Directory.GetCurrentDirectory() + "\" + "SUMM" + CStr(2 - ff) + ".txt", s_Name)
+                        File.WriteAllText(STAT.g_Dir_Shif + "\" + "SUMM" + CStr(2 - ff) + ".TXT", s_Name)
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical)
                         ' A write error skips the remaining files, yet the form still closes
@@ -329,7 +329,7 @@ Public Class Form_SUMM
 
                     If ff = 0 Then
                         Try
-                            File.WriteAllText(Directory.GetCurrentDirectory() + "\" + "SUMM3.txt", s_Name_SUMM)
+                            File.WriteAllText(STAT.g_Dir_Shif + "\" + "SUMM3.TXT", s_Name_SUMM)
                         Catch ex As Exception
                             MsgBox(ex.Message, MsgBoxStyle.Critical)
                             Exit For

@@ -4,7 +4,7 @@ Imports WindowsApplication1
 ''' <summary>
 ''' Export (J30, J31), summation (J32), summators (J21) and unit deletion (J38) on tests/data/export:
 ''' DAT\DAT_2412.001 holds form 001 reports of units 1 and 2 (sections 01 and 02) and of unit 3
-''' (section 01 only, all zeros); config/SHIF/SUMM.TXT sums 1, 2, 3 into 99.
+''' (section 01 only, all zeros); config/SHIF/SUMM2.TXT sums 1, 2, 3 into 99.
 ''' A report file DAT\DAT_YYMM.FFF\&lt;code&gt;.NN (NN the section) is CRLF text: a status line
 ''' "PR_&lt;mark&gt;" (the loader writes ++/+0, data entry and summation "PR_? "), the header
 ''' "! 0000 FFF NN YY MM code", then one line per row: the row number and the column values,
@@ -46,7 +46,7 @@ Public Class ExportTests
 
     Private Shared Sub AddKeys(dir As String, keys As String)
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, TestEnv.ReadText(ini).Replace("SUMM.TXT" & Crlf, "SUMM.TXT" & Crlf & keys & Crlf))
+        File.WriteAllText(ini, TestEnv.ReadText(ini).Replace("SUMM2.TXT" & Crlf, "SUMM2.TXT" & Crlf & keys & Crlf))
     End Sub
 
     <Fact>
@@ -161,11 +161,10 @@ Public Class ExportTests
                           main.menu_ФормированиеСумматоров.PerformClick()
                       End Sub)
         Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
-        Assert.True(File.Exists(Path.Combine(dir, "SHIF", "SUMM.TXT")))
-        Assert.Equal("2:" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SUMM1.txt")))
-        Assert.Equal("99:" & Crlf & "2" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SUMM2.txt")))
+                Assert.Equal("2:" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
+        Assert.Equal("99:" & Crlf & "2" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
         ' The header is the first unit of SHIF.TXT, taken as the overall total.
-        Assert.Equal("1:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SUMM3.txt")))
+        Assert.Equal("1:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM3.TXT")))
     End Sub
 
     Private Shared Sub RowDoubleClick(g As DataGridView, row As Integer)

@@ -32,7 +32,7 @@ Public Class TreeTests
     Public Sub SelectingQueriesOffersRegionsOrUnitListsAndGeneratesPassports()
         Dim dir = TestEnv.Prepare("tree")
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, TestEnv.ReadText(ini).Replace("SUMM.TXT" & vbCrLf, "SUMM.TXT" & vbCrLf & "SHIF // Все" & vbCrLf & "SHIF1 // Центр и север" & vbCrLf))
+        File.WriteAllText(ini, TestEnv.ReadText(ini).Replace("SUMM2.TXT" & vbCrLf, "SUMM2.TXT" & vbCrLf & "SHIF // Все" & vbCrLf & "SHIF1 // Центр и север" & vbCrLf))
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           Dim root = main.Tree_View.Nodes(0)
