@@ -38,7 +38,7 @@ Partial Module STAT_Calc
                 '(Сортируем в алфавитном порядке)
                 For ii = a_Dir.Length - 1 To 0 Step -1
                     s_Shif_REG = a_Dir(ii)
-                    s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOf("\") + 1)
+                    s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOfAny("\/".ToCharArray) + 1)
                     ' Folder names are compared as strings, which orders them correctly only while
                     ' every name has the same YYYY_MM width. With period 2015_03, folder 2014_12
                     ' stops the loop and 2015_06 does not.
@@ -49,22 +49,22 @@ Partial Module STAT_Calc
                     s_Shif_REG = ""
                 Next
                 ' Old codes come from the latest folder strictly before the period.
-                If s_Shif_REG.Length > 0 Then F_a_OLD_COD(a_OLD_COD, s_DirShif + "\" + s_Shif_REG + "\shif.cod")
+                If s_Shif_REG.Length > 0 Then F_a_OLD_COD(a_OLD_COD, s_DirShif + "\" + s_Shif_REG + "\SHIF.COD")
 
                 ' Takes the newest folder. If even that one precedes the period, the root table
                 ' named by g_Shif is used; otherwise the first folder at or after the period
-                ' supplies Shif.txt. Example: period 2015_03 with folders 2014_12 and 2015_06
-                ' reads old codes from 2014_12\shif.cod and the table from 2015_06\Shif.txt.
+                ' supplies SHIF.TXT. Example: period 2015_03 with folders 2014_12 and 2015_06
+                ' reads old codes from 2014_12\SHIF.COD and the table from 2015_06\SHIF.TXT.
                 s_Shif_REG = a_Dir(a_Dir.Length - 1)
-                s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOf("\") + 1)
+                s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOfAny("\/".ToCharArray) + 1)
                 If s_Shif_REG < s_DirPER Then
                     s_FileShif = s_DirShif + "\" + STAT.g_Shif
                 Else
                     For ii = 0 To a_Dir.Length - 1
                         s_Shif_REG = a_Dir(ii)
-                        s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOf("\") + 1)
+                        s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOfAny("\/".ToCharArray) + 1)
                         If s_Shif_REG >= s_DirPER Then
-                            s_FileShif = a_Dir(ii) + "\Shif.txt"
+                            s_FileShif = a_Dir(ii) + "\SHIF.TXT"
                             Exit For
                         End If
                     Next
