@@ -38,10 +38,10 @@ Public Class Form_SUMM
     Private Sub Form_SUMM_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim a_Files() As String
         Dim i As Integer = 0
-        Dim s_File_shif = Directory.GetCurrentDirectory() + "\shif.txt"
+        Dim s_File_shif = STAT.g_Dir_Shif + "\SHIF.TXT"
 
         ' ФУНКЦИЯ
-        a_Files = Directory.GetFiles(Directory.GetCurrentDirectory(), "SUMM*.txt")
+        a_Files = Directory.GetFiles(STAT.g_Dir_Shif, "SUMM*.TXT")
 
         '----------------------------------
         menu_Сохранить.Enabled = False
@@ -129,7 +129,8 @@ Public Class Form_SUMM
     End Sub
 
 
-    Private Sub Data_Grid_RowHeaderMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Data_Grid.RowHeaderMouseDoubleClick
+    ' Mono never raises RowHeaderMouseDoubleClick, so a double click on a row's cells adds it too.
+    Private Sub Data_Grid_RowHeaderMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles Data_Grid.RowHeaderMouseDoubleClick, Data_Grid.CellMouseDoubleClick
 
         Dim treeNode_AC As TreeNode = Nothing 'Объявление пустого элемента дерева
 
@@ -318,7 +319,7 @@ Public Class Form_SUMM
                     Next
                     ' запись в файл.
                     Try
-                        File.WriteAllText(Directory.GetCurrentDirectory() + "\" + "SUMM" + CStr(2 - ff) + ".txt", s_Name)
+                        File.WriteAllText(STAT.g_Dir_Shif + "\" + "SUMM" + CStr(2 - ff) + ".TXT", s_Name)
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical)
                         ' A write error skips the remaining files, yet the form still closes
@@ -328,7 +329,7 @@ Public Class Form_SUMM
 
                     If ff = 0 Then
                         Try
-                            File.WriteAllText(Directory.GetCurrentDirectory() + "\" + "SUMM3.txt", s_Name_SUMM)
+                            File.WriteAllText(STAT.g_Dir_Shif + "\" + "SUMM3.TXT", s_Name_SUMM)
                         Catch ex As Exception
                             MsgBox(ex.Message, MsgBoxStyle.Critical)
                             Exit For

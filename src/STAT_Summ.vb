@@ -345,7 +345,7 @@ Public Class STAT_Summ
         End If
     End Function
 
-    Private Sub Check_Box_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Check_Box_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Check_Box.CheckedChanged
         Dim a_Path_Full() As String
         Dim f_Err As Boolean
 
@@ -381,7 +381,7 @@ Public Class STAT_Summ
 
                                     For j = 0 To a_Path_Full.GetUpperBound(0)
                                         s_WC = a_Path_Full(j)
-                                        s_WC = s_WC.Substring(s_WC.LastIndexOf("\") + 1)
+                                        s_WC = s_WC.Substring(s_WC.LastIndexOfAny("\/".ToCharArray) + 1)
                                         s_WC = s_WC.Substring(0, s_WC.IndexOf("."))
                                         AAdd_S(a_D, s_WC)
                                     Next
@@ -758,13 +758,7 @@ Public Class STAT_Summ
 
                         'Пишем файлы суммирования территорий.
                         If f_Summ Then
-                            For j_ = 0 To i_COD - 1
-                                f_Err = Write_Summ(a_DD, s_Dir, s_FFF, s_Summ, i_COD)
-
-                                If f_Err Then
-                                    Exit For
-                                End If
-                            Next
+                            f_Err = Write_Summ(a_DD, s_Dir, s_FFF, s_Summ, i_RR)
 
                             If f_Err Then
                                 Exit For
@@ -1184,7 +1178,7 @@ Public Class STAT_Summ
                     Else
                         For n = 0 To a_Path_Full.GetUpperBound(0)
                             s_FFF = a_Path_Full(n)
-                            s_FFF = s_FFF.Substring(s_FFF.LastIndexOf("\") + 1)
+                            s_FFF = s_FFF.Substring(s_FFF.LastIndexOfAny("\/".ToCharArray) + 1)
                             s_FFF = s_FFF.Substring(0, s_FFF.IndexOf("."))
                             AAdd_S(a_Y, s_FFF)
                         Next

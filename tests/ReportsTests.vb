@@ -100,7 +100,7 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub AllWithoutDataSaysSo()
-        TestEnv.Prepare()
+        Directory.Delete(Path.Combine(TestEnv.Prepare(), "DAT"), True)
         TestEnv.RunUi(Sub() TestEnv.StartStat().Menu_Otch.PerformClick())
         Assert.Equal({"Нет данных !!!"}, TestEnv.Messages.Select(Function(m) m.Substring(m.IndexOf(": ") + 2)).ToArray())
     End Sub
