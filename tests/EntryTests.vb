@@ -222,7 +222,7 @@ Public Class EntryTests
 
     Private Shared Sub AddToStatWin(dir As String, lines As String)
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace("SUMM.TXT", "SUMM.TXT" & vbCrLf & lines))
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[DIR_ARM]", lines & vbCrLf & "[DIR_ARM]"))
     End Sub
 
     ''' <summary>With MAIL_OUT the export is also mailed to the configured address (one with a "-",
