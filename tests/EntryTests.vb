@@ -27,12 +27,23 @@ Public Class EntryTests
         Return TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2412.001", name))
     End Function
 
+    ''' <summary>Disposes the named dialogs (hidden after their modal run, they would otherwise be
+    ''' left to the finalizer, which Mono's forms do not survive) and passes on what a WhenShown action threw.</summary>
+    Private Shared Sub Done(ParamArray names() As String)
+        Dim forms = WindowsApplication1.My.MyProject.Forms
+        For Each n In names
+            Dim f = CType(forms.GetType().GetField("m_" & n).GetValue(forms), Form)
+            If f IsNot Nothing Then f.Dispose()
+        Next
+        If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+    End Sub
+
     ''' <summary>Opens STAT_VVOD with Enter on the unit's row, column of section 1; body drives it.</summary>
     Private Shared Sub EnterTable(vv As STAT_VV, unitRow As Integer, body As Action(Of STAT_VVOD))
         vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(unitRow).Cells(2)
         TestCalls.WhenShown("STAT_VVOD", Sub(f) body(CType(f, STAT_VVOD)))
         TestCalls.CallPrivate(vv, "Data_Grid_KeyDown", vv.Data_Grid, New KeyEventArgs(Keys.Enter))
-        If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+        Done("STAT_VVOD")
     End Sub
 
     <Fact>
@@ -116,7 +127,7 @@ Public Class EntryTests
                                                                d.Menu_Exit_NotWrite.PerformClick()
                                                            End Sub)
                           TestCalls.CallPrivate(vv, "Data_Grid_DoubleClick", vv.Data_Grid, EventArgs.Empty)
-                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                          Done("STAT_VVOD")
                       End Sub)
         Assert.Empty(TestEnv.Messages)
     End Sub
@@ -179,7 +190,7 @@ Public Class EntryTests
                           vv.Data_Grid.Rows(1).Cells(0).Value = True
                           TestCalls.WhenShown("Form_LOG_ALL", Sub(f) CType(f, Form_LOG_ALL).Button_LOG_ALL.PerformClick())
                           vv.Menu_LOG_ALL.PerformClick()
-                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                          Done("Form_LOG_ALL")
                       End Sub)
         Assert.StartsWith("PR_??", TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")))
         Assert.StartsWith("PR_!!", TestEnv.ReadText(Path.Combine(dat, "2.01")))
@@ -212,7 +223,7 @@ Public Class EntryTests
                                                                   t.Button1.PerformClick()
                                                               End Sub)
                           vv.Menu_Log_Vib.PerformClick()
-                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                          Done("form_Log_Vib")
                       End Sub)
         Assert.Contains("84  <> 80 + 3", TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "*.HTM").Single()))
         ' MAIL_OUT mails a protocol only to the sender of loaded mail; here there is none.
@@ -266,6 +277,7 @@ Public Class EntryTests
                               main.menu_ВВОД_ДАННЫХ.PerformClick()
                               If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
                           Next
+                          Done("STAT_VV")
                       End Sub)
         Assert.StartsWith("! 0000 001 01 24 12 2" & vbCrLf, TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_202412.TXT")))
     End Sub
@@ -354,7 +366,7 @@ Public Class EntryTests
                                                               g.Button_Save.PerformClick()
                                                           End Sub)
                           vv.Button_Str.PerformClick()
-                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                          Done("Stat_Str")
                       End Sub)
         Assert.Equal("PR_? " & vbCrLf & "! 0000 001 01 25 01 1" & vbCrLf & "1 0 0 0" & vbCrLf & "2 4 0 6" & vbCrLf & "3 0 0 0" & vbCrLf,
                      TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "1.01")))
@@ -384,7 +396,7 @@ Public Class EntryTests
                                                                   g.menu_СохранитьИВыйти.PerformClick()
                                                               End Sub)
                           main.ПоОднойГрафеДляВсехПодразделенийToolStripMenuItem.PerformClick()
-                          If TestCalls.Failure IsNot Nothing Then Throw TestCalls.Failure
+                          Done("Form_CheckList", "Form_vv_1_gr")
                       End Sub)
         Assert.Equal("PR_?" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 0 7 0" & vbCrLf & "2 0 0 0" & vbCrLf & "3 0 0 0" & vbCrLf, Dat(dir, "1.01"))
         Assert.Contains("3 83 9 1,2", Dat(dir, "2.01"))
