@@ -284,6 +284,7 @@ Public Class Form_LOG_ALL
         s_FFF = F_Str(Combo_Box.Text.Trim, "-", s_RRR).ToString.Trim 'Код формы - (код рег-ия)
         s_RRR = s_RRR.Trim 'Код региона
 
+        ' The period of STAT_VV, from which Load_FFF built the grid.
         s = STAT_VV.Txt_YYYY.Text
         s_YY = s.Substring(2, 2)
         s_MM = N_Char(CInt(STAT_VV.Txt_MM.Text))

@@ -1,4 +1,5 @@
 Public Class form_Log_Vib
+    ' The period is STAT_VV's, whose grid the ticked units come from.
     Private Sub form_Log_Vib_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim b_Err As Boolean = False
         Dim b As Boolean = False
@@ -244,6 +245,7 @@ Public Class form_Log_Vib
         b_Err = STAT_VV.F_A_DD(a_RR, a_XLS, s_FFF, a_RR.GetUpperBound(0) + 1,
       s_YYMM, s_COD)
         If b_Err = False Then
+            ' No address (Nothing): the protocol of an interactive check is not mailed.
             Stat_LoadDD.XLS_V_Log(Nothing, STAT.g_A_CNF, a_Form, a_XLS, s_FFF, s_BasePer, s_COD,
                                  s_YYMM, s_File_SLOG, b_Col, System.IO.Directory.GetCurrentDirectory())
         End If

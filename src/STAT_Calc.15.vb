@@ -38,7 +38,7 @@ Partial Module STAT_Calc
                 '(Сортируем в алфавитном порядке)
                 For ii = a_Dir.Length - 1 To 0 Step -1
                     s_Shif_REG = a_Dir(ii)
-                    s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOf("\") + 1)
+                    s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOfAny("\/".ToCharArray) + 1)
                     ' Folder names are compared as strings, which orders them correctly only while
                     ' every name has the same YYYY_MM width. With period 2015_03, folder 2014_12
                     ' stops the loop and 2015_06 does not.
@@ -49,22 +49,22 @@ Partial Module STAT_Calc
                     s_Shif_REG = ""
                 Next
                 ' Old codes come from the latest folder strictly before the period.
-                If s_Shif_REG.Length > 0 Then F_a_OLD_COD(a_OLD_COD, s_DirShif + "\" + s_Shif_REG + "\shif.cod")
+                If s_Shif_REG.Length > 0 Then F_a_OLD_COD(a_OLD_COD, s_DirShif + "\" + s_Shif_REG + "\SHIF.COD")
 
                 ' Takes the newest folder. If even that one precedes the period, the root table
                 ' named by g_Shif is used; otherwise the first folder at or after the period
-                ' supplies Shif.txt. Example: period 2015_03 with folders 2014_12 and 2015_06
-                ' reads old codes from 2014_12\shif.cod and the table from 2015_06\Shif.txt.
+                ' supplies SHIF.TXT. Example: period 2015_03 with folders 2014_12 and 2015_06
+                ' reads old codes from 2014_12\SHIF.COD and the table from 2015_06\SHIF.TXT.
                 s_Shif_REG = a_Dir(a_Dir.Length - 1)
-                s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOf("\") + 1)
+                s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOfAny("\/".ToCharArray) + 1)
                 If s_Shif_REG < s_DirPER Then
                     s_FileShif = s_DirShif + "\" + STAT.g_Shif
                 Else
                     For ii = 0 To a_Dir.Length - 1
                         s_Shif_REG = a_Dir(ii)
-                        s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOf("\") + 1)
+                        s_Shif_REG = s_Shif_REG.Substring(s_Shif_REG.LastIndexOfAny("\/".ToCharArray) + 1)
                         If s_Shif_REG >= s_DirPER Then
-                            s_FileShif = a_Dir(ii) + "\Shif.txt"
+                            s_FileShif = a_Dir(ii) + "\SHIF.TXT"
                             Exit For
                         End If
                     Next
@@ -189,13 +189,17 @@ Partial Module STAT_Calc
                                         ' The first failing region ends the batch and suppresses
                                         ' the completion message.
                                         If b_Err Then Exit For
-                                        ' When V_Paket_XLS reports an Excel link, nothing is
-                                        ' written inside this loop.
+                                        ' With an Excel template each unit's filled workbook is kept
+                                        ' in EXPORT as "<template> - <unit name>.XLS".
                                         If Not b_XLSLink Then
                                             b_Err = Write_Paket(s_Dir_Export_PASP, a_Reg_Paket(ii), s_File_Pasp, a_HTML, a_Reg)
                                             If b_Err Then Exit For
                                             'Запись файлов в папку Export
                                             b_Err = Write_Paket_All(s_Dir_Export_PASP, a_Reg_Paket(ii), s_File_Pasp, a_HTML, a_Reg)
+                                        Else
+                                            b_Err = Write_Html2(b_LINK_Xls, s_File_Pasp, a_HTML, a_Reg, i_Reg_First, True, o_ExcelTitle)
+                                            Dim s_Xls As String = s_Dir_Export_PASP & s_File_Pasp.Substring(s_File_Pasp.LastIndexOf("\"), s_File_Pasp.Length - s_File_Pasp.LastIndexOf("\") - 4)
+                                            If Not b_Err Then File.Copy(s_Xls & ".XLS", s_Xls & " - " & Name_Reg(a_Reg, i_Reg_First) & ".XLS", True)
                                         End If
                                     Next
 
@@ -268,7 +272,7 @@ Partial Module STAT_Calc
                         s = ""
                         b_FIX = True
                         Dim s_R As String = F_Str(s_Link, "FIX", s)
-                        s_Link = s_R + s
+                        s_Link = s_R.TrimEnd + s
                     ElseIf s_Link.IndexOf("LAST") >= 0 Or s_Link.IndexOf("YEAR") >= 0 Then
                         b_FIX = True
                     End If

@@ -555,7 +555,7 @@ collapse;table-layout:fixed;width:261pt'>
                 s_Cod = "" & Data_Grid.Rows(I_Row).Cells(1).Value
 
                 ' The ">1<" and ">2<" placeholders take the row header value and cell 1; ">2<" goes
-                ' first, so that a code "2" put in place of ">1<" is not taken for the name's place.
+                ' first, so that a unit coded 2 keeps its code.
                 s_Row = s_T2.Replace(">2<", ">" & s_Cod & "<")
                 s_Row = s_Row.Replace(">1<", ">" & s & "<")
 

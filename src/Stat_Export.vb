@@ -2,11 +2,13 @@ Public Class Stat_Export
 
     ''' <summary>
     ''' Load sets the buttons only in the period branch, so hiding them here makes a later showing
-    ''' of this form start with both hidden.
+    ''' of this form start with both hidden; the delete mode set by Menu_DELPodr ends here too, so
+    ''' a later Экспорт данных opens in export mode.
     ''' </summary>
     Private Sub Stat_Export_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Button_ALL.Visible = False
         Button_REG.Visible = False
+        Button_ALL.Text = "Выгрузить все" : Text = "Экспорт данных." : STAT.b_0_Podr = False
 
     End Sub
 
@@ -238,8 +240,7 @@ Public Class Stat_Export
                                     o_T = New TreeNode
                                     o_T.Text = ss_Nm
                                     ' Tag holds the folder and report name without extension.
-                                    ' Export_Reg_ later replaces the name with its integer form
-                                    ' and appends each index.
+                                    ' Export_Reg_ later appends each index to it.
                                     o_T.Tag = ss_Prod & "\" & ss_Name
                                     T_Node.Nodes.Add(o_T)
                                 End If
@@ -327,10 +328,9 @@ Public Class Stat_Export
             j = ss.LastIndexOfAny("\/".ToCharArray)
             ss_In = ss.Substring(j + 1)
 
-            ' The report name is the last path segment converted with CInt, so it must be numeric
-            ' and loses any leading zeros. For "...\DAT_1508.001\0123" and i = 3 the file read is
-            ' "...\DAT_1508.001\123." followed by N_Char(3). A non-numeric segment throws here.
-            ss_Prod = ss.Substring(0, j) & "\" & CInt(ss_In) & "." & ss_Mm
+            ' The report name is the last path segment as written: for "...\DAT_1508.001\0123" and
+            ' i = 3 the file read is "...\DAT_1508.001\0123." followed by N_Char(3).
+            ss_Prod = ss.Substring(0, j) & "\" & ss_In & "." & ss_Mm
 
             If System.IO.File.Exists(ss_Prod) Then
 
@@ -837,8 +837,8 @@ Public Class Stat_Export
 
         ss_FFFF = ""
 
-        ' The code is matched as written, without the integer conversion applied in Export_Reg_
-        ' and Stat_Export_Load.
+        ' The code is matched as written, without the integer conversion applied in
+        ' Stat_Export_Load.
         A_Files = System.IO.Directory.GetFiles(ss_Prod, s_COD & ".??")
 
         ' Finding no files is only reported; the function still returns False, so the caller
@@ -917,7 +917,7 @@ Public Class Stat_Export
 
             For i = 0 To A_Files.Length - 1
                 ss_FF = A_Files(i)
-                ss_FF = ss_FF.Substring(ss_FF.LastIndexOf("\") + 1)
+                ss_FF = ss_FF.Substring(ss_FF.LastIndexOfAny("\/".ToCharArray) + 1)
                 ' Reports are grouped by the name NN_ gives for each file. Only numeric names are
                 ' kept, each once.
                 ss_In = NN_(ss_FF)
