@@ -161,8 +161,8 @@ LABEL_EXP_088:
         Dim S_NumRow As String = ""
         Dim s_YYMM As String
 
-        Dim s_YY As String = STAT.Text_YYYY.Text
-        Dim s_MM As String = STAT.Text_MM.Text
+        Dim s_YY As String = Txt_YYYY.Text
+        Dim s_MM As String = Txt_MM.Text
         ' Substring(2) keeps the year from its third character on, so a four-digit year gives two
         ' digits.
         s_YYMM = s_YY.Substring(2) + Stat_Cod.N_Char(s_MM)
