@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports WindowsApplication1
 
 ''' <summary>
@@ -7,30 +6,9 @@ Imports WindowsApplication1
 ''' </summary>
 Public Class CatalogTests
 
-    Private Failure As Exception
-
-    ''' <summary>
-    ''' When the dialog shows, action runs from its own message loop (not inside TestEnv's timer
-    ''' tick), so the message boxes and dialogs it opens are served too. A failure closes the dialog.
-    ''' </summary>
-    Private Sub Shown(typeName As String, action As Action(Of Form))
-        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(Sub()
-                                                           Try
-                                                               action(f)
-                                                           Catch ex As Exception
-                                                               Failure = ex : f.Close()
-                                                           End Try
-                                                       End Sub))
-    End Sub
-
     Private Sub Run(body As Action)
         TestEnv.RunUi(body)
-        If Failure IsNot Nothing Then Throw New Exception(Failure.ToString())
-    End Sub
-
-    ''' <summary>Calls a dialog's own private event handler.</summary>
-    Private Shared Sub Raise(target As Object, handler As String, ParamArray args() As Object)
-        target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+        Assert.Null(TestCalls.Failure)
     End Sub
 
     Private Shared Function Texts(nodes As TreeNodeCollection) As String
@@ -43,20 +21,20 @@ Public Class CatalogTests
         Dim caption = "", log = "", zero = "", dec = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("STAT_FFF", Sub(f)
+                          TestCalls.WhenShown("STAT_FFF", Sub(f)
                                                           Dim tv = CType(f, STAT_FFF).Tree_View
                                                           Dim last = tv.Nodes(tv.Nodes.Count - 1)
                                                           tv.SelectedNode = last
                                                           tv.SelectedNode = last.Nodes(0)
                                                           tv.SelectedNode = last.Nodes(0).Nodes(0)
-                                                          Shown("Form_RR", Sub(r)
+                                                          TestCalls.WhenShown("Form_RR", Sub(r)
                                                                                          Dim rr = CType(r, Form_RR)
                                                                                          caption = rr.Text : log = rr.Text_LOG.Text
                                                                                          zero = String.Concat(rr.Data_ZERO.Rows.Cast(Of DataGridViewRow).SelectMany(Function(w) w.Cells.Cast(Of DataGridViewCell)).Select(Function(c) If(c.Value, ".")))
                                                                                          dec = String.Concat(rr.Data_DEC.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) If(c.Value, ".")))
                                                                                          r.Close()
                                                                                      End Sub)
-                                                          Raise(f, "Tree_View_NodeMouseDoubleClick", tv, Nothing)
+                                                          TestCalls.CallPrivate(f, "Tree_View_NodeMouseDoubleClick", tv, Nothing)
                                                           f.Close()
                                                       End Sub)
                           main.Menu_FormData.PerformClick()
@@ -73,10 +51,10 @@ Public Class CatalogTests
         Dim roots = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("STAT_FormAdd", Sub(f)
+                          TestCalls.WhenShown("STAT_FormAdd", Sub(f)
                                                               Dim a = CType(f, STAT_FormAdd)
                                                               a.TextBox1.Text = "Новая форма" : a.TextBox2.Text = "002" : a.TextBox3.Text = "2025" : a.TextBox4.Text = "1" : a.TextBox5.Text = "4"
-                                                              Raise(a, "TextBox5_LostFocus", a, EventArgs.Empty)
+                                                              TestCalls.CallPrivate(a, "TextBox5_LostFocus", a, EventArgs.Empty)
                                                               a.DataGrid_View.Rows(0).Cells(0).Value = "2" : a.DataGrid_View.Rows(0).Cells(1).Value = "3"
                                                               a.DataGrid_View.Rows(1).Cells(0).Value = "1" : a.DataGrid_View.Rows(1).Cells(1).Value = "2"
                                                               ' A row typed into and cleared again holds "" rather than Nothing.
@@ -85,7 +63,7 @@ Public Class CatalogTests
                                                               f.Close()
                                                           End Sub)
                           main.Menu_FormAdd.PerformClick()
-                          Shown("STAT_FFF", Sub(f)
+                          TestCalls.WhenShown("STAT_FFF", Sub(f)
                                                           roots = Texts(CType(f, STAT_FFF).Tree_View.Nodes)
                                                           f.Close()
                                                       End Sub)
@@ -106,10 +84,10 @@ Public Class CatalogTests
         Dim gridShown As Boolean = True
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("STAT_FormAdd", Sub(f)
+                          TestCalls.WhenShown("STAT_FormAdd", Sub(f)
                                                               Dim a = CType(f, STAT_FormAdd)
                                                               a.TextBox2.Text = "001" : a.TextBox3.Text = "2024" : a.TextBox4.Text = "12" : a.TextBox5.Text = "12"
-                                                              Raise(a, "TextBox5_LostFocus", a, EventArgs.Empty)
+                                                              TestCalls.CallPrivate(a, "TextBox5_LostFocus", a, EventArgs.Empty)
                                                               gridShown = a.DataGrid_View.Visible Or a.Button1.Enabled
                                                               f.Close()
                                                           End Sub)
@@ -126,13 +104,13 @@ Public Class CatalogTests
         Dim units = 0, subset = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("Form_Классификатор", Sub(f)
+                          TestCalls.WhenShown("Form_Классификатор", Sub(f)
                                                                     Dim k = CType(f, Form_Классификатор)
                                                                     units = k.Data_SHIF.Rows.Count
                                                                     k.Combo_Box.Text = CStr(k.Combo_Box.Items(0))
                                                                     subset = CStr(k.Data_Grid.Rows(0).Cells(2).Value)
                                                                     k.Data_SHIF.Rows(1).Cells(0).Value = True
-                                                                    Raise(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+                                                                    TestCalls.CallPrivate(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
                                                                     k.mnu_Перенести.PerformClick()
                                                                     k.mnu_Сохранить.PerformClick()
                                                                     f.Close()
@@ -151,11 +129,11 @@ Public Class CatalogTests
         Dim caption = "", codes = "", alg = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("Form_OLD_Классификатор", Sub(f)
+                          TestCalls.WhenShown("Form_OLD_Классификатор", Sub(f)
                                                                         Dim o = CType(f, Form_OLD_Классификатор)
                                                                         caption = o.Text
                                                                         codes = String.Join("|", o.Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(w) CStr(w.Cells(0).Value)))
-                                                                        Shown("STAT_Alg", Sub(g)
+                                                                        TestCalls.WhenShown("STAT_Alg", Sub(g)
                                                                                                         alg = String.Join("|", CType(g, STAT_Alg).Data_Grid.Rows.Cast(Of DataGridViewRow).Select(Function(w) w.Cells(0).Value & "=" & w.Cells(1).Value))
                                                                                                         g.Close()
                                                                                                     End Sub)
@@ -176,7 +154,7 @@ Public Class CatalogTests
         Dim mm = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("STAT_Period", Sub(f)
+                          TestCalls.WhenShown("STAT_Period", Sub(f)
                                                              CType(f, STAT_Period).Text_MM.Text = "11"
                                                              f.Close()
                                                          End Sub)
@@ -195,12 +173,12 @@ Public Class CatalogTests
         Dim firstShow = "", secondShow = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("STAT_ChCod", Sub(f)
+                          TestCalls.WhenShown("STAT_ChCod", Sub(f)
                                                             firstShow = Texts(CType(f, STAT_ChCod).Tree_View.Nodes)
                                                             f.Close()
                                                         End Sub)
                           main.Menu_ChangeCod.PerformClick()
-                          Shown("STAT_ChCod", Sub(f)
+                          TestCalls.WhenShown("STAT_ChCod", Sub(f)
                                                             Dim c = CType(f, STAT_ChCod)
                                                             secondShow = Texts(c.Tree_View.Nodes)
                                                             c.Button1.PerformClick()
@@ -226,7 +204,7 @@ Public Class CatalogTests
         Dim report = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("STAT_Format", Sub(f)
+                          TestCalls.WhenShown("STAT_Format", Sub(f)
                                                              Dim c = CType(f, STAT_Format)
                                                              c.Button1.PerformClick()
                                                              Dim n = c.Tree_View.Nodes(0)
@@ -272,12 +250,12 @@ Public Class CatalogTests
         Dim sections = 0
         Run(Sub()
                           Dim main = TestEnv.StartStat()
-                          Shown("Stat_Update", Sub(f)
+                          TestCalls.WhenShown("Stat_Update", Sub(f)
                                                              Dim tv = CType(f, Stat_Update).Tree_View
                                                              Dim upd = tv.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = " >> UPDATE")
                                                              upd.Expand()
                                                              tv.SelectedNode = upd.Nodes(0)
-                                                             Raise(f, "Tree_View_DoubleClick", tv, EventArgs.Empty)
+                                                             TestCalls.CallPrivate(f, "Tree_View_DoubleClick", tv, EventArgs.Empty)
                                                              f.Close()
                                                          End Sub)
                           main.Menu_Update.PerformClick()

@@ -28,18 +28,6 @@ Public Class ExportTests
         Return nodes.Cast(Of TreeNode)().First(Function(n) n.Text.Contains(part))
     End Function
 
-    ''' <summary>When the dialog shows, work runs on it from its own message loop (so message boxes get closed), then it closes.</summary>
-    Private Shared Sub OnDialog(typeName As String, work As Action(Of Form))
-        TestEnv.OnShown(typeName, Sub(f) f.BeginInvoke(Sub()
-                                                           Try
-                                                               work(f)
-                                                           Catch ex As Exception
-                                                               TestEnv.Messages.Add("FAILED " & ex.ToString())
-                                                           End Try
-                                                           f.Close()
-                                                       End Sub))
-    End Sub
-
     Private Shared Function Dat(dir As String, name As String) As String
         Return Path.Combine(dir, "DAT", "DAT_2412.001", name)
     End Function
@@ -54,7 +42,7 @@ Public Class ExportTests
         Dim dir = TestEnv.Prepare("export")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("Stat_Export", Sub(f)
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Dim folder = ex.Tree_View.Nodes(0)
                                                       Assert.Equal("2024 12 001 - ЧИСЛЕННОСТЬ И ЗАНЯТОСТЬ", folder.Text)
@@ -65,7 +53,7 @@ Public Class ExportTests
                                                   End Sub)
                           main.Menu_Export.PerformClick()
                       End Sub)
-        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
+        Assert.Null(TestCalls.Failure)
         Dim folderText = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2024 12 001.TXT"))
         Assert.Contains("! 0000 001 01 24 12 1" & Crlf & "1 1 2 3" & Crlf & "2 4 5 6" & Crlf & "3 7 8 9" & Crlf, folderText)
         Assert.Contains("! 0000 001 02 24 12 2" & Crlf & "1 0.25 1" & Crlf & "2 1 1" & Crlf, folderText)
@@ -83,7 +71,7 @@ Public Class ExportTests
         Dim dir = TestEnv.Prepare("export")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("Stat_Export", Sub(f)
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Assert.True(ex.Button_ALL.Visible AndAlso ex.Button_REG.Visible)
                                                       DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[2]"))
@@ -94,7 +82,7 @@ Public Class ExportTests
                                                   End Sub)
                           main.Menu_Exp_Period.PerformClick()
                       End Sub)
-        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
+        Assert.Null(TestCalls.Failure)
         Dim unit = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_202412.TXT"))
         Assert.StartsWith("PR_++" & Crlf & "! 0000 001 01 24 12 2" & Crlf & "1 10 20 30", unit)
         Assert.Contains("! 0000 001 02 24 12 2" & Crlf & "1 0.25 1", unit)
@@ -117,14 +105,14 @@ Public Class ExportTests
         Dim grid As New List(Of String)
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("STAT_Summ", Sub(f)
+                          TestCalls.WhenShown("STAT_Summ", Sub(f)
                                                     Dim sm = CType(f, STAT_Summ)
                                                     sm.Tree_View.SelectedNode = sm.Tree_View.Nodes(0)
                                                     sm.Button_Summ.PerformClick()
                                                     Assert.Contains(sm.Tree_View.Nodes(0).Nodes.Cast(Of TreeNode)(), Function(n) n.Text = "ВСЕГО ПО ОБЛАСТИ ( 99 )")
                                                     Assert.False(Directory.Exists(archive) AndAlso Directory.GetFiles(archive).Length > 0)
                                                     sm.Button_Summ.PerformClick()
-                                                    OnDialog("STAT_Alg", Sub(a)
+                                                    TestCalls.WhenShown("STAT_Alg", Sub(a)
                                                                              For Each r As DataGridViewRow In CType(a, STAT_Alg).Data_Grid.Rows
                                                                                  grid.Add(CStr(r.HeaderCell.Value) & ":" & CStr(r.Cells(1).Value))
                                                                              Next
@@ -133,7 +121,7 @@ Public Class ExportTests
                                                 End Sub)
                           main.Menu_Summ.PerformClick()
                       End Sub)
-        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
+        Assert.Null(TestCalls.Failure)
         Assert.Equal("PR_? " & Crlf & "! 0000 001 01 24 12 99" & Crlf & "1 11 22 33" & Crlf & "2 44 55 66" & Crlf & "3 77 88 99" & Crlf,
                      TestEnv.ReadText(Dat(dir, "99.01")))
         Assert.Equal("PR_? " & Crlf & "! 0000 001 02 24 12 99" & Crlf & "1 1,75 3" & Crlf & "2 4 5" & Crlf,
@@ -147,7 +135,7 @@ Public Class ExportTests
         Dim dir = TestEnv.Prepare("export")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("Form_SUMM", Sub(f)
+                          TestCalls.WhenShown("Form_SUMM", Sub(f)
                                                     Dim fs = CType(f, Form_SUMM)
                                                     fs.menu_Группу.PerformClick()
                                                     ' Rows 0-3 are units 1, 2, 3, 99: 99 as a root, 2 below it, 3 below 2.
@@ -160,7 +148,7 @@ Public Class ExportTests
                                                 End Sub)
                           main.menu_ФормированиеСумматоров.PerformClick()
                       End Sub)
-        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
+        Assert.Null(TestCalls.Failure)
                 Assert.Equal("2:" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
         Assert.Equal("99:" & Crlf & "2" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
         ' The header is the first unit of SHIF.TXT, taken as the overall total.
@@ -177,19 +165,19 @@ Public Class ExportTests
         AddKeys(dir, "DEL_PODR" & Crlf & "DEL_0PODR")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("Stat_Export", Sub(f)
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Assert.Equal("Удаление подразделения.", ex.Text)
                                                       DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[2]").Nodes(0))
                                                   End Sub)
                           main.Menu_Уд_Подр.PerformClick()
-                          OnDialog("Stat_Export", Sub(f)
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Assert.Equal("Удаление подразделений с нулевыми отчетами.", ex.Text)
                                                       DoubleClick(ex.Tree_View, ex.Tree_View.Nodes(0))
                                                   End Sub)
                           main.Menu_УдалениеПодр0.PerformClick()
-                          OnDialog("Stat_Export", Sub(f)
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Assert.Equal("Экспорт данных.", ex.Text)
                                                       Assert.Equal("Выгрузить все", ex.Button_ALL.Text)
@@ -198,7 +186,7 @@ Public Class ExportTests
                                                   End Sub)
                           main.Menu_Export.PerformClick()
                       End Sub)
-        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("FAILED"))
+        Assert.Null(TestCalls.Failure)
         Assert.False(File.Exists(Dat(dir, "2.01")) OrElse File.Exists(Dat(dir, "2.02")) OrElse File.Exists(Dat(dir, "3.01")))
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("УДАЛЕНЫ НУЛЕВЫЕ ОТЧЕТЫ") AndAlso m.Contains("Южный район"))
         Assert.True(File.Exists(Dat(dir, "1.01")) AndAlso File.Exists(Dat(dir, "1.02")))
@@ -209,7 +197,7 @@ Public Class ExportTests
         AddKeys(dir, "DEL_0PODR")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("Stat_Export", Sub(f) TestEnv.Messages.Add("FAILED opened"))
+                          TestCalls.WhenShown("Stat_Export", Sub(f) TestEnv.Messages.Add("FAILED opened"))
                           main.Menu_Уд_Подр.PerformClick()
                       End Sub)
         Assert.Equal({"???: У Вас нет прав для удаления !!!"}, TestEnv.Messages.ToArray())
@@ -222,7 +210,7 @@ Public Class ExportTests
         File.WriteAllText(Dat(dir, "Thumbs.db"), "x")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          OnDialog("Stat_Export", Sub(f)
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       ex.Tree_View.SelectedNode = ex.Tree_View.Nodes(0)
                                                       DoubleClick(ex.Tree_View, ex.Tree_View.Nodes(0))

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports WindowsApplication1
 
@@ -7,28 +6,24 @@ Imports WindowsApplication1
 ''' 2024-12, DAT files of regions 1 and 2 for both years.
 ''' </summary>
 Public Class STZTests
-    Private Shared Sub Handler(z As STAT_Z, name As String, ParamArray args() As Object)
-        GetType(STAT_Z).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(z, args)
-    End Sub
-
     ''' <summary>Shows STAT_Z (its Load builds the form tree) and opens section 1 of form 001.</summary>
     Private Shared Function OpenSection() As STAT_Z
         Dim z As STAT_Z = WindowsApplication1.My.MyProject.Forms.STAT_Z
         z.Show()
         z.Tree_View.SelectedNode = z.Tree_View.Nodes(0).Nodes(0)
-        Handler(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+        TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
         Return z
     End Function
 
     Private Shared Sub ClickCell(z As STAT_Z, row As Integer, col As Integer)
         z.Data_GridView.CurrentCell = z.Data_GridView.Rows(row).Cells(col)
-        Handler(z, "Data_GridView_CellClick1", z.Data_GridView, New DataGridViewCellEventArgs(col, row))
+        TestCalls.CallPrivate(z, "Data_GridView_CellClick1", z.Data_GridView, New DataGridViewCellEventArgs(col, row))
     End Sub
 
     ''' <summary>Picks line number n for the ".." of the last template line (share, rank, index).</summary>
     Private Shared Sub ChooseLine(z As STAT_Z, n As Integer)
         z.List_Box.SelectedIndex = z.List_Box.Items.Count - 1
-        Handler(z, "List_Box_MouseClick", z.List_Box, Nothing)
+        TestCalls.CallPrivate(z, "List_Box_MouseClick", z.List_Box, Nothing)
         z.Numeric_UpDown.Value = n
     End Sub
 
@@ -52,7 +47,7 @@ Public Class STZTests
                                                       CType(f.AcceptButton, Button).PerformClick()
                                                   End Sub)
                           z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
-                          Handler(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+                          TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
                           Assert.Equal({"1: 001 01", "2: 001 01 -1", "DAT", "1= 1\1\2", "2= 2\1\2",
                                         "3= 100*(1\1\2 - 2\1\2)/2\1\2", "DEC", "3 2"},
                                        Lines(Path.Combine(dir, "PASP", "Занятые.PSP")))
