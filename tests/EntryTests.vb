@@ -169,25 +169,37 @@ Public Class EntryTests
         Assert.Contains("0  <> 40 + 10", report)
     End Sub
 
-    ''' <summary>Логика по всем формам in STAT_VV's own period (2025 01, the main window keeps 2024 12):
-    ''' the ticked unit's files of that period (total wrong) are checked and marked, 2024 12's are left alone.</summary>
-    <Fact>
-    Public Sub LogicOfAllFormsInTheDialogsPeriod()
-        Dim dir = TestEnv.Prepare("entry")
+    ''' <summary>Unit 2's reports copied into 2025 01 with a wrong total, and MAIL_OUT set.</summary>
+    Private Shared Sub CopyToJanuary(dir As String)
         Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
         Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
         For Each f In {"2.01", "2.02"}
             File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", f), File.ReadAllText(Path.Combine(dat, f)).Replace(" 24 12 ", " 25 01 ").Replace("3 83 ", "3 84 "))
         Next
         AddToStatWin(dir, "MAIL_OUT")
+    End Sub
+
+    ''' <summary>ВВОД ДАННЫХ on form 001 in 2025 01 (the main window keeps 2024 12), unit 2 ticked.</summary>
+    Private Shared Function OpenInJanuary() As STAT_VV
+        TestEnv.StartStat()
+        Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
+        vv.Show()
+        vv.Txt_YYYY.Text = "2025"
+        vv.Txt_MM.Text = "1"
+        vv.Combo_FFF.Text = "001"
+        vv.Data_Grid.Rows(1).Cells(0).Value = True
+        Return vv
+    End Function
+
+    ''' <summary>Логика по всем формам in STAT_VV's own period (2025 01, the main window keeps 2024 12):
+    ''' the ticked unit's files of that period (total wrong) are checked and marked, 2024 12's are left alone.</summary>
+    <Fact>
+    Public Sub LogicOfAllFormsInTheDialogsPeriod()
+        Dim dir = TestEnv.Prepare("entry")
+        Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
+        CopyToJanuary(dir)
         TestEnv.RunUi(Sub()
-                          TestEnv.StartStat()
-                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
-                          vv.Show()
-                          vv.Txt_YYYY.Text = "2025"
-                          vv.Txt_MM.Text = "1"
-                          vv.Combo_FFF.Text = "001"
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          Dim vv = OpenInJanuary()
                           TestCalls.WhenShown("Form_LOG_ALL", Sub(f) CType(f, Form_LOG_ALL).Button_LOG_ALL.PerformClick())
                           vv.Menu_LOG_ALL.PerformClick()
                           Done("Form_LOG_ALL")
@@ -204,19 +216,9 @@ Public Class EntryTests
     Public Sub SelectedLogicBlocksInTheDialogsPeriod()
         Dim dir = TestEnv.Prepare("entry")
         Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
-        Directory.CreateDirectory(Path.Combine(dir, "DAT", "DAT_2501.001"))
-        For Each f In {"2.01", "2.02"}
-            File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", f), File.ReadAllText(Path.Combine(dat, f)).Replace(" 24 12 ", " 25 01 ").Replace("3 83 ", "3 84 "))
-        Next
-        AddToStatWin(dir, "MAIL_OUT")
+        CopyToJanuary(dir)
         TestEnv.RunUi(Sub()
-                          TestEnv.StartStat()
-                          Dim vv = WindowsApplication1.My.MyProject.Forms.STAT_VV
-                          vv.Show()
-                          vv.Txt_YYYY.Text = "2025"
-                          vv.Txt_MM.Text = "1"
-                          vv.Combo_FFF.Text = "001"
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          Dim vv = OpenInJanuary()
                           TestCalls.WhenShown("form_Log_Vib", Sub(f)
                                                                   Dim t = CType(f, form_Log_Vib)
                                                                   t.Tree_View.Nodes(0).Nodes(0).Checked = True
