@@ -406,7 +406,7 @@ Public Class STAT
         sYYMM_ = Text_YYYY.Text & STAT_Cod.N_Char(CInt(Text_MM.Text)) : a_DAT_ = Nothing
         sYYMM_ = sYYMM_.Substring(2)
         a_DAT_ = Directory.GetDirectories(s_Dir_Dat)
-        If a_DAT_.Length = 0 Then MsgBox(g_Dir_Dat, MsgBoxStyle.Information, "Нет данных !!!") : Return b_Err
+        If a_DAT_.Length = 0 Then MsgBox(s_Dir_Dat, MsgBoxStyle.Information, "Нет данных !!!") : Return b_Err
         ' Sorting here keeps a_Dir in folder-name order.
         Array.Sort(a_DAT_)
         For i_ = 0 To a_DAT_.Length - 1

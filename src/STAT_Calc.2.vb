@@ -303,7 +303,8 @@ Partial Module STAT_Calc
                         Dim i_Ind_ As Integer = STAT_Cod.A_Scan(a_Reg, CStr(i_RR))
                         s_Dir_BDS = CStr(a_Reg(i_Ind_)(1))
                         s_File_HTM = s_File_Pasp.Substring(0, s_File_Pasp.Length - 4) & ".HTM"
-                        Calc2__HTM = Write2_Html2_(s_File_HTM, a_t, s_Dir_BDS)
+                        i_Ind_ = STAT_Cod.A_Scan(a_Reg, F_Cod_Group(STAT.g_a_Summ, i_RR))
+                        Calc2__HTM = Write_Html2__(s_File_HTM, a_t, s_Dir_BDS, If(i_Ind_ >= 0, a_Reg(i_Ind_)(1), ""))
                         If Calc2__HTM = False Then
                             ' The export directory is read from STAT.g_A_CNF here, not from a_Cnf.
                             s_HTM_Left = System.IO.File.ReadAllText(STAT_Cod.F_Dir(STAT.g_A_CNF, "EXPORT") & "\1.HTM", System.Text.Encoding.Default)

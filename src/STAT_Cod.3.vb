@@ -147,7 +147,7 @@ Partial Module STAT_Cod
             GoTo END_Function
         End If
         INPUT = FILE_PASP_OLD.Substring(FILE_PASP_OLD.LastIndexOfAny("\/".ToCharArray) + 1)
-        INPUT = INPUT.Substring(0, INPUT.Length - 4)
+        INPUT = INPUT.Substring(0, INPUT.LastIndexOf("."))
         INPUT = InputBox$("ВВЕДИТЕ НОВОЕ ИМЯ", _
                          "Переименование запроса.", INPUT)
         ' InputBox returns an empty string on Cancel, so nothing is renamed.

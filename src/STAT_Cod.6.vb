@@ -57,6 +57,7 @@ Partial Module STAT_Cod
                 End If
 
                 V_SHIF(s_Shif.ToUpper, a_Reg)
+                s_Form = ""
 
                 For i = 0 To a_Reg.GetUpperBound(0)
                     S_Path = a_Reg(i)(0) & " - " & a_Reg(i)(1)

@@ -271,6 +271,7 @@ Public Class STAT_FormAdd
                     Next r
                 Else
                     MsgBox("Не определена размерность раздела !!!", MsgBoxStyle.Critical, "ОШИБКА !!!")
+                    l_ERR = True
                 End If
             End If
 

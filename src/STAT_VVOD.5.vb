@@ -2,7 +2,8 @@ Partial Public Class STAT_VVOD
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Every cell of a_Old is compared with a_DD, so a_DD needs at least as many rows and columns.
+    ''' Every cell of a_Old is compared with a_DD (two numbers by value: 4 equals 4,0), so a_DD needs
+    ''' at least as many rows and columns.
     ''' All differences go into one message, numbered from 1: a_Old(0,2) is shown as стр.1 гр.3.
     ''' </summary>
     Private Function V_ReCalc(ByVal a_DD() As Object, ByVal a_Old As Object(,)) As Boolean
@@ -14,7 +15,7 @@ Partial Public Class STAT_VVOD
 
         For i_Str = 0 To a_Old.GetUpperBound(0)
             For i_Gr = 0 To a_Old.GetUpperBound(1)
-                If a_Old(i_Str, i_Gr) <> a_DD(i_Str)(i_Gr) Then
+                If If(IsNumeric(a_Old(i_Str, i_Gr)) AndAlso IsNumeric(a_DD(i_Str)(i_Gr)), CDbl(a_Old(i_Str, i_Gr)) <> CDbl(a_DD(i_Str)(i_Gr)), a_Old(i_Str, i_Gr) <> a_DD(i_Str)(i_Gr)) Then
                     s_Err &= vbNewLine & _
                                 "стр." & i_Str + 1 & " гр." & i_Gr + 1 & " = " & _
                                 a_DD(i_Str)(i_Gr) & " ( было " & a_Old(i_Str, i_Gr) & " )"

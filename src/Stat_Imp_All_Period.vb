@@ -28,7 +28,7 @@ Public Class Stat_Imp_All_Period
 
         C_FILES = F_Dir(STAT.g_A_CNF, "IMPORT")
 
-        A_FileNames = System.IO.Directory.GetFiles(C_FILES, "*.txt")
+        A_FileNames = System.IO.Directory.GetFiles(C_FILES, "*.TXT")
 
         Tree_View.Nodes.Clear()
 

@@ -66,8 +66,8 @@ Public Class CalcTests
                           Dim page = Path.Combine(dir, "EXPORT", "1.HTM")
                           Dim t = Rows(page)
                           Assert.Equal({"12 2024."}, t(0))
-                          Assert.Equal({"Центральный район", "110", "100", "10,00"}, t(1))
-                          Assert.Equal({"Всего по области", "660", "600", "10,00"}, t(4))
+                          Assert.Equal({"Центральный район", "110", "100", "10,00"}, t(2))
+                          Assert.Equal({"Всего по области", "660", "600", "10,00"}, t(5))
                           Assert.EndsWith("1.HTM", Stubs.InternetExplorer.LastPage)
                           Assert.Empty(TestEnv.Messages)
                       End Sub)
@@ -81,20 +81,20 @@ Public Class CalcTests
                           Run(main, "Таблица")
                           Dim x = Sheet(Path.Combine(dir, "EXPORT", "Таблица.XLS"))
                           Assert.Equal("Численность, декабрь 2024", x(0)(0))
-                          Assert.Equal({"Северный район", "220", "200", "10"}, x(3))
-                          Assert.Equal("Всего по области", x(5)(0))
+                          Assert.Equal({"Северный район", "220", "200", "10"}, x(4))
+                          Assert.Equal("Всего по области", x(6)(0))
 
                           Run(main, "Сводка")
                           Dim h = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
                           Assert.Equal({"Район", "Текущий год", "Прошлый год", "Рост, %"}, h(0))
-                          Assert.Equal({"Южный район", "330", "300", "10,00"}, h(3))
-                          Assert.Equal(5, h.Count)
+                          Assert.Equal({"Южный район", "330", "300", "10,00"}, h(4))
+                          Assert.Equal(6, h.Count)
 
                           Run(main, "Справка")
                           Dim d = File.ReadAllLines(Path.Combine(dir, "EXPORT", "Справка.DOC"))
                           Assert.Equal("Численность, декабрь 2024", d(0).TrimStart(ChrW(&HFEFF)))
-                          Assert.Equal("Центральный район" & vbTab & "110" & vbTab & "100" & vbTab & "10,00", d(2))
-                          Assert.Equal("Всего по области" & vbTab & "660" & vbTab & "600" & vbTab & "10,00", d(5))
+                          Assert.Equal("Центральный район" & vbTab & "110" & vbTab & "100" & vbTab & "10,00", d(3))
+                          Assert.Equal("Всего по области" & vbTab & "660" & vbTab & "600" & vbTab & "10,00", d(6))
                       End Sub)
     End Sub
 
@@ -163,25 +163,25 @@ Public Class CalcTests
                           ' STR, MULTY_REG: a block of rows per unit.
                           Run(main, "Регионы")
                           x = Sheet(Path.Combine(exp, "Регионы.XLS"))
-                          Assert.Equal({"Южный район", "330", "60", "390"}, x(5))
-                          Assert.Equal({"Вторая", "300", "30", "330"}, x(8))
+                          Assert.Equal({"Южный район", "330", "60", "390"}, x(7))
+                          Assert.Equal({"Вторая", "300", "30", "330"}, x(10))
 
                           ' DAT, MULTY_X2 with a unit's share of the total (1\1\1\99) in each year.
                           Run(main, "ДатаX")
                           x = Sheet(Path.Combine(exp, "ДатаX.XLS"))
                           Assert.Equal({"Район", "2024", "", "", "2023"}, x(0))
-                          Assert.Equal({"Северный район", "220", "40", "33,3", "200", "32", "33,3"}, x(2))
+                          Assert.Equal({"Северный район", "220", "40", "33,3", "200", "32", "33,3"}, x(3))
 
                           ' DAT, MULTY_Y2: a row per unit and year.
                           Run(main, "ДатаY")
                           x = Sheet(Path.Combine(exp, "ДатаY.XLS"))
-                          Assert.Equal({"Центральный район", "110", "20", "16,7"}, x(1))
-                          Assert.Equal({"2023", "100", "16", "16,7"}, x(2))
+                          Assert.Equal({"Центральный район", "110", "20", "16,7"}, x(3))
+                          Assert.Equal({"2023", "100", "16", "16,7"}, x(4))
 
                           ' DAT, MULTY_X2 without a template: one page, the periods side by side.
                           File.Delete(Path.Combine(dir, "PASP", "ДатаX.XLS"))
                           Run(main, "ДатаX")
-                          Assert.Equal({"Всего по области", "660", "120", "100,0", "600", "96", "100,0"}, Rows(Path.Combine(exp, "1.HTM"))(4))
+                          Assert.Equal({"Всего по области", "660", "120", "100,0", "600", "96", "100,0"}, Rows(Path.Combine(exp, "1.HTM"))(5))
                           Assert.Empty(TestEnv.Messages)
                       End Sub)
     End Sub
@@ -192,18 +192,20 @@ Public Class CalcTests
         Dim exp = Path.Combine(dir, "EXPORT")
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
-                          ' Every query listed has an .HTM template; Итог's link is "FIX N_YYYY 12".
+                          ' Every query listed has an .HTM template; Итог's link is "FIX N_YYYY 12"; Раздел is an STR query of unit 2.
                           Run(main, "Задание")
                           Dim t = Rows(Path.Combine(exp, "_Задание.HTM"))
-                          Assert.Equal({"Центральный район", "110", "100", "10,00"}, t(1))
-                          Assert.Equal({"Всего по области", "660", "120"}, t(8))
+                          Assert.Equal({"Центральный район", "110", "100", "10,00"}, t(2))
+                          Assert.Equal({"Всего по области", "660", "120"}, t(10))
+                          Assert.Equal({"220", "40", "260"}, t.Last())
+                          Assert.Contains("<p>Северный район (Всего по области), декабрь 2024</p>", TestEnv.ReadText(Path.Combine(exp, "_Задание.HTM")))
                           Assert.Contains(TestEnv.Messages, Function(m) m.StartsWith("Пакетная выдача завершена"))
 
                           ' Every query listed has an .XLS template: one workbook, a sheet per query.
                           Run(main, "Книги")
                           Dim b = Book(Path.Combine(exp, "Книги.XLS"))
                           Assert.Equal({"Лист1", "Годы"}, b.Select(Function(s) s.Key).ToArray())
-                          Assert.Equal({"Северный район", "220", "200", "10"}, b(0).Value(3))
+                          Assert.Equal({"Северный район", "220", "200", "10"}, b(0).Value(4))
                           Assert.Equal({"Вторая", "100", "10", "110", "80", "10", "90", "70", "9", "79"}, b(1).Value(2))
                       End Sub)
     End Sub
@@ -215,13 +217,13 @@ Public Class CalcTests
                           Dim main = TestEnv.StartStat()
                           Run(main, "КАРТА Численность")
                           Dim t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
-                          Assert.Equal({"Северный район", "220", "40"}, t(2))
+                          Assert.Equal({"Северный район", "220", "40"}, t(3))
                           Assert.Equal(" Численность.PSP", main.g_NameMap)
-                          Assert.Equal("Центральный район ( 110 - 0% )", main.g_a_DD(0)(0))
-                          Assert.Same(Drawing.Brushes.Red, main.g_a_DD(0)(2))
-                          Assert.Same(Drawing.Brushes.Gray, main.g_a_DD(1)(2))
-                          Assert.Same(Drawing.Brushes.Green, main.g_a_DD(2)(2))
-                          Assert.Equal("660", main.g_a_DD(3)(2))
+                          Assert.Equal("Центральный район ( 110 - 0% )", main.g_a_DD(1)(0))
+                          Assert.Same(Drawing.Brushes.Red, main.g_a_DD(1)(2))
+                          Assert.Same(Drawing.Brushes.Gray, main.g_a_DD(2)(2))
+                          Assert.Same(Drawing.Brushes.Green, main.g_a_DD(3)(2))
+                          Assert.Equal("660", main.g_a_DD(4)(2))
                       End Sub)
     End Sub
 

@@ -78,24 +78,33 @@ Public Class CatalogTests
         Assert.Contains("002 - Новая форма", roots)
     End Sub
 
+    ''' <summary>A form already there is not offered again; a new one with the section grid left empty is not registered.</summary>
     <Fact>
     Public Sub ExistingFormIsNotAddedAgain()
         Dim dir = TestEnv.Prepare("catalog")
         Dim gridShown As Boolean = True
-        Run(Sub()
-                          Dim main = TestEnv.StartStat()
-                          TestCalls.WhenShown("STAT_FormAdd", Sub(f)
-                                                              Dim a = CType(f, STAT_FormAdd)
-                                                              a.TextBox2.Text = "001" : a.TextBox3.Text = "2024" : a.TextBox4.Text = "12" : a.TextBox5.Text = "12"
-                                                              TestCalls.CallPrivate(a, "TextBox5_LostFocus", a, EventArgs.Empty)
-                                                              gridShown = a.DataGrid_View.Visible Or a.Button1.Enabled
-                                                              f.Close()
-                                                          End Sub)
-                          main.Menu_FormAdd.PerformClick()
-                      End Sub)
+        Dim add = Sub(code As String, mm As String, press As Boolean)
+                      Run(Sub()
+                              Dim main = TestEnv.StartStat()
+                              TestCalls.WhenShown("STAT_FormAdd", Sub(f)
+                                                                      Dim a = CType(f, STAT_FormAdd)
+                                                                      a.TextBox2.Text = code : a.TextBox3.Text = "2024" : a.TextBox4.Text = mm : a.TextBox5.Text = "12"
+                                                                      TestCalls.CallPrivate(a, "TextBox5_LostFocus", a, EventArgs.Empty)
+                                                                      gridShown = a.DataGrid_View.Visible Or a.Button1.Enabled
+                                                                      If press Then a.Button1.PerformClick()
+                                                                      f.Close()
+                                                                  End Sub)
+                              main.Menu_FormAdd.PerformClick()
+                          End Sub)
+                  End Sub
+        add("001", "12", False)
         Assert.False(gridShown)
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Форма с заданной датой начала эксплуатации уже существует"))
         Assert.Equal(Directory.GetDirectories(Path.Combine(TestEnv.RepoDir(), "config", "FORM")).Length, Directory.GetDirectories(Path.Combine(dir, "FORM")).Length)
+        add("006", "6", True)
+        Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Не определена размерность раздела"))
+        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.Contains("Форма зарегистрирована"))
+        Assert.False(File.Exists(Path.Combine(dir, "FORM", "2024_06.006", "006_2406.TXT")))
     End Sub
 
     <Fact>
@@ -109,15 +118,15 @@ Public Class CatalogTests
                                                                     units = k.Data_SHIF.Rows.Count
                                                                     k.Combo_Box.Text = CStr(k.Combo_Box.Items(0))
                                                                     subset = CStr(k.Data_Grid.Rows(0).Cells(2).Value)
-                                                                    k.Data_SHIF.Rows(1).Cells(0).Value = True
-                                                                    TestCalls.CallPrivate(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+                                                                    k.Data_SHIF.Rows(2).Cells(0).Value = True
+                                                                    TestCalls.CallPrivate(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 2, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
                                                                     k.mnu_Перенести.PerformClick()
                                                                     k.mnu_Сохранить.PerformClick()
                                                                     f.Close()
                                                                 End Sub)
                           main.Menu_Классификатор_Редактировать.PerformClick()
                       End Sub)
-        Assert.Equal(4, units)
+        Assert.Equal(5, units)
         Assert.Equal("1", subset)
         Dim lines = TestEnv.ReadText(Path.Combine(dir, "SHIF", "SHIFA.TXT")).Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal({"1 ЦЕНТРАЛЬНЫЙ РАЙОН", "2 СЕВЕРНЫЙ РАЙОН"}, lines.Take(2).ToArray())
@@ -242,6 +251,13 @@ Public Class CatalogTests
         Assert.Contains("ФОРМА  001", html)
         Assert.Contains("Центральный район - раздел 01", html)
         Assert.Contains("21/20", html)
+        ' With an empty archive, the box names the archive folder.
+        Directory.Delete(Path.Combine(dir, "DAT", "_ARCHIVE"), True)
+        Directory.CreateDirectory(Path.Combine(dir, "DAT", "_ARCHIVE"))
+        TestEnv.Messages.Clear()
+        Run(Sub() TestEnv.StartStat().Menu_Сравнение.PerformClick())
+        Assert.Contains(TestEnv.Messages, Function(m) m.StartsWith("Нет данных !!!: ") AndAlso m.Contains("_ARCHIVE"))
+        Assert.Contains(TestEnv.Messages, Function(m) m.StartsWith("Нет архивных данных !!!"))
     End Sub
 
     <Fact>

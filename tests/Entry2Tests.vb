@@ -77,7 +77,7 @@ Public Class Entry2Tests
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
         File.WriteAllText(ini, File.ReadAllText(ini).Replace("YYYY=2024" & vbCrLf & "MM=12", "MM=12" & vbCrLf & "YYYY=2024"))
         InVV(Sub(vv)
-                 Assert.Equal(4, vv.Data_Grid.Rows.Count)
+                 Assert.Equal(5, vv.Data_Grid.Rows.Count)
                  ' Enabled when the list holds several forms.
                  TestCalls.CallPrivate(vv, "Menu_Spr_YYYYMM_Click", vv, EventArgs.Empty)
              End Sub)

@@ -51,13 +51,13 @@ Public Class EntryTests
         Dim dir = TestEnv.Prepare("entry")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          Assert.Equal({"1:|!!", "2:!!|!!", "3:!!|", "99:|"}, Marks(vv))
+                          Assert.Equal({"100:|", "1:|!!", "2:!!|!!", "3:!!|", "99:|"}, Marks(vv))
                           vv.Menu_TypeAbsent.PerformClick()
-                          Assert.Equal({"99:|"}, Marks(vv))
-                          ' Once every unit has reported, Отсутствующие shows an empty grid.
+                          Assert.Equal({"100:|", "99:|"}, Marks(vv))
+                          ' Once every unit of the summators has reported, Отсутствующие shows only the whole (in no summator).
                           File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "99.02"), "нет отметки" & vbCrLf)
                           vv.Menu_TypeAbsent.PerformClick()
-                          Assert.Equal(0, vv.Data_Grid.Rows.Count)
+                          Assert.Equal({"100:|"}, Marks(vv))
                           vv.Menu_TypeAll.PerformClick()
                           Assert.Equal("99:|---", Marks(vv).Last())
                           vv.Menu_Print.PerformClick()
@@ -73,20 +73,28 @@ Public Class EntryTests
         Dim dir = TestEnv.Prepare("entry")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          EnterTable(vv, 0, Sub(d)
+                          EnterTable(vv, 1, Sub(d)
                                                 EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
                                                 EntryEnv.TypeCell(d.Data_DD, 1, 0, "5")
                                                 EntryEnv.TypeCell(d.Data_DD, 1, 1, "1")
                                                 EntryEnv.TypeCell(d.Data_DD, 0, 2, "2,5")
-                                                Assert.Equal("15 5 2,5", Row(d.Data_DD, 2))
+                                                EntryEnv.TypeCell(d.Data_DD, 1, 2, "1,5")
+                                                Assert.Equal("15 5 4", Row(d.Data_DD, 2))
                                                 d.Menu_ExitWrite.PerformClick()
                                             End Sub)
-                          Assert.Equal("1:?|!!", Marks(vv)(0))
+                          Assert.Equal("1:?|!!", Marks(vv)(1))
                       End Sub)
-        Dim saved = "PR_? " & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 0 2,5" & vbCrLf & "2 5 1 0" & vbCrLf & "3 15 5 2,5" & vbCrLf
+        Dim saved = "PR_? " & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 0 2,5" & vbCrLf & "2 5 1 1,5" & vbCrLf & "3 15 5 4" & vbCrLf
         Assert.Equal(saved, Dat(dir, "1.01"))
         Assert.Equal(saved, TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "DAT", "DAT_2412.001", "ARCHIVE"), "1.01 - *").Single()))
         Assert.Empty(TestEnv.Messages)
+        ' Opened again unchanged, the whole 4 of the decimal column equals its formula; a stored total
+        ' that no longer fits it is reported.
+        For Each stored In {saved, saved.Replace("3 15 ", "3 16 ")}
+            File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "1.01"), stored)
+            TestEnv.RunUi(Sub() EnterTable(OpenVV(), 1, Sub(d) d.Menu_Exit_NotWrite.PerformClick()))
+        Next
+        Assert.Equal({"ВНИМАНИЕ !!!: Данные были изменены при перерасчете !!!" & vbCrLf & vbCrLf & "стр.3 гр.1 = 15 ( было 16 )"}, TestEnv.Messages)
     End Sub
 
     ''' <summary>Unit 2's saved table: decimals cut to .Dec, a row summing to zero, a .ZERO cell, and
@@ -96,7 +104,7 @@ Public Class EntryTests
         TestEnv.Prepare("entry")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          EnterTable(vv, 1, Sub(d)
+                          EnterTable(vv, 2, Sub(d)
                                                 Dim g = d.Data_DD
                                                 Assert.Equal({"80 0 1,2", "3 -3 0,0", "83 2 1,2"}, {Row(g, 0), Row(g, 1), Row(g, 2)})
                                                 Assert.Equal(Color.Yellow, g.Rows(1).Cells(2).Style.ForeColor)
@@ -120,7 +128,7 @@ Public Class EntryTests
                           vv.Txt_YYYY.Text = "2025"
                           vv.Txt_MM.Text = "1"
                           vv.Combo_FFF.Text = "001"
-                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(3)
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(2).Cells(3)
                           TestCalls.WhenShown("STAT_VVOD", Sub(f)
                                                                Dim d = CType(f, STAT_VVOD)
                                                                Assert.Equal(" |83 166", Row(d.Data_DD, 0) & "|" & Row(d.Data_DD, 1))
@@ -138,7 +146,7 @@ Public Class EntryTests
         Dim dir = TestEnv.Prepare("entry")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          EnterTable(vv, 0, Sub(d)
+                          EnterTable(vv, 1, Sub(d)
                                                 EntryEnv.TypeCell(d.Data_DD, 0, 0, "1о")
                                                 Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Нечисловое данное"))
                                                 EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
@@ -153,13 +161,13 @@ Public Class EntryTests
         Dim dir = TestEnv.Prepare("entry")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
                           vv.Data_Grid.Rows(2).Cells(0).Value = True
+                          vv.Data_Grid.Rows(3).Cells(0).Value = True
                           vv.Menu_Log.PerformClick()
-                          Assert.Equal({"2:++|??", "3:??|?0"}, Marks(vv).Skip(1).Take(2).ToArray())
+                          Assert.Equal({"2:++|??", "3:??|?0"}, Marks(vv).Skip(2).Take(2).ToArray())
                           ' An emptied file is reported as destroyed.
                           File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2412.001", "3.02"), "")
-                          vv.Data_Grid.Rows(1).Cells(0).Value = False
+                          vv.Data_Grid.Rows(2).Cells(0).Value = False
                           vv.Menu_Log.PerformClick()
                       End Sub)
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Разрушены данные") AndAlso m.EndsWith("3.02"))
@@ -187,7 +195,7 @@ Public Class EntryTests
         vv.Txt_YYYY.Text = "2025"
         vv.Txt_MM.Text = "1"
         vv.Combo_FFF.Text = "001"
-        vv.Data_Grid.Rows(1).Cells(0).Value = True
+        vv.Data_Grid.Rows(2).Cells(0).Value = True
         Return vv
     End Function
 
@@ -246,8 +254,8 @@ Public Class EntryTests
         AddToStatWin(dir, "MAIL_OUT" & vbCrLf & "obl-stat@mail.ru")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          Assert.Equal(4, vv.Data_Grid.Rows.Count)
-                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                          Assert.Equal(5, vv.Data_Grid.Rows.Count)
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(2).Cells(2)
                           vv.Menu_Exp.PerformClick()
                       End Sub)
         Dim exported = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.TXT"))
@@ -292,9 +300,9 @@ Public Class EntryTests
         AddToStatWin(dir, "ЗАЩИТА")
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
-                          vv.Menu_ReadOnly.PerformClick()
                           vv.Data_Grid.Rows(2).Cells(0).Value = True
+                          vv.Menu_ReadOnly.PerformClick()
+                          vv.Data_Grid.Rows(3).Cells(0).Value = True
                           vv.menu_Удалить.PerformClick()
                       End Sub)
         Assert.True(File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "2.01")) And File.Exists(Path.Combine(dir, "DAT", "DAT_2412.001", "2.02")))
@@ -324,7 +332,7 @@ Public Class EntryTests
                           vv.Menu_Arch.PerformClick()
                           File.WriteAllText(live, before.Replace("1 5 6", "1 5 7"))
                           vv.Menu_Arch_V.PerformClick()
-                          vv.Data_Grid.Rows(1).Cells(0).Value = True
+                          vv.Data_Grid.Rows(2).Cells(0).Value = True
                           vv.menu_Восстановление.PerformClick()
                       End Sub)
         Assert.Contains("<td>7/6</td>", TestEnv.ReadText(Path.Combine(dir, "TEMP", "001 - ЧИСЛЕННОСТЬ И ЗАНЯТОСТЬ.HTM")))
@@ -339,7 +347,7 @@ Public Class EntryTests
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
                           Assert.True(vv.Menu_Otchet.Enabled)
-                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(1).Cells(2)
+                          vv.Data_Grid.CurrentCell = vv.Data_Grid.Rows(2).Cells(2)
                           vv.Menu_WORD.PerformClick()
                       End Sub)
         Assert.Contains("Подразделение: Северный район", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_001_2412.DOC")))
@@ -362,9 +370,9 @@ Public Class EntryTests
                           TestCalls.WhenShown("Stat_Str", Sub(f)
                                                               Dim g = CType(f, Stat_Str)
                                                               Assert.Equal("Cтрока 2 // Строка вторая", g.Label_Str.Text)
-                                                              EntryEnv.TypeCell(g.Data_Grid, 0, 2, "4")
-                                                              EntryEnv.TypeCell(g.Data_Grid, 0, 4, "6")
-                                                              g.Data_Grid.Rows(0).Cells(0).Value = True
+                                                              EntryEnv.TypeCell(g.Data_Grid, 1, 2, "4")
+                                                              EntryEnv.TypeCell(g.Data_Grid, 1, 4, "6")
+                                                              g.Data_Grid.Rows(1).Cells(0).Value = True
                                                               g.Button_Save.PerformClick()
                                                           End Sub)
                           vv.Button_Str.PerformClick()
@@ -387,12 +395,12 @@ Public Class EntryTests
                                                                   g.Text_RR.Text = "1"
                                                                   g.Text_GR.Text = "2"
                                                                   g.Button_Load.PerformClick()
-                                                                  Assert.Equal({" 0 30 ", " -3 1 ", " 2  "}, {Row(g.Data_Grid, 0), Row(g.Data_Grid, 1), Row(g.Data_Grid, 2)})
-                                                                  EntryEnv.TypeCell(g.Data_Grid, 0, 0, "7")
-                                                                  EntryEnv.TypeCell(g.Data_Grid, 2, 1, "9")
+                                                                  Assert.Equal({"  0 30 ", "  -3 1 ", "  2  "}, {Row(g.Data_Grid, 0), Row(g.Data_Grid, 1), Row(g.Data_Grid, 2)})
+                                                                  EntryEnv.TypeCell(g.Data_Grid, 0, 1, "7")
+                                                                  EntryEnv.TypeCell(g.Data_Grid, 2, 2, "9")
                                                                   TestCalls.WhenShown("Form_CheckList", Sub(c)
                                                                                                             Dim cl = CType(c, Form_CheckList)
-                                                                                                            cl.Checked_List.SetItemChecked(3, False)
+                                                                                                            cl.Checked_List.SetItemChecked(4, False)
                                                                                                             cl.Button1.PerformClick()
                                                                                                         End Sub)
                                                                   g.menu_СохранитьИВыйти.PerformClick()

@@ -127,7 +127,7 @@ Public Class ExportTests
         Assert.Equal("PR_? " & Crlf & "! 0000 001 02 24 12 99" & Crlf & "1 1,75 3" & Crlf & "2 4 5" & Crlf,
                      TestEnv.ReadText(Dat(dir, "99.02")))
         Assert.Equal({"99.01", "99.02"}, Directory.GetFiles(archive).Select(Function(p) p.Substring(p.Length - 5)).OrderBy(Function(p) p).ToArray())
-        Assert.Equal({"1:+", "2:+", "3:+", "99:S"}, grid.Where(Function(g) g <> ":").OrderBy(Function(g) g).ToArray())
+        Assert.Equal({"1:+", "100:---", "2:+", "3:+", "99:S"}, grid.Where(Function(g) g <> ":").OrderBy(Function(g) g).ToArray())
     End Sub
 
     <Fact>
@@ -138,21 +138,23 @@ Public Class ExportTests
                           TestCalls.WhenShown("Form_SUMM", Sub(f)
                                                     Dim fs = CType(f, Form_SUMM)
                                                     fs.menu_Группу.PerformClick()
-                                                    ' Rows 0-3 are units 1, 2, 3, 99: 99 as a root, 2 below it, 3 below 2.
-                                                    RowDoubleClick(fs.Data_Grid, 3)
+                                                    ' Rows 0-4 are the whole (100, marked), units 1, 2, 3 and 99: 99 as a root, 1, 2 and 3 below it.
+                                                    RowDoubleClick(fs.Data_Grid, 4)
                                                     fs.Tree_View.SelectedNode = fs.Tree_View.Nodes(0)
-                                                    RowDoubleClick(fs.Data_Grid, 1)
-                                                    fs.Tree_View.SelectedNode = fs.Tree_View.Nodes(0).Nodes(0)
-                                                    RowDoubleClick(fs.Data_Grid, 2)
+                                                    For Each r In {0, 1, 2, 3}
+                                                        RowDoubleClick(fs.Data_Grid, r)
+                                                    Next
                                                     fs.menu_Сохранить.PerformClick()
                                                 End Sub)
                           main.menu_ФормированиеСумматоров.PerformClick()
                       End Sub)
         Assert.Null(TestCalls.Failure)
-                Assert.Equal("2:" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
-        Assert.Equal("99:" & Crlf & "2" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
-        ' The header is the first unit of SHIF.TXT, taken as the overall total.
-        Assert.Equal("1:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM3.TXT")))
+        ' What the dialog writes is the shipped summator, which Суммирование reads at the start
+        ' (SummationAddsMembersIntoTargetPerSectionAndArchivesOldTotals); the header is the first line of SHIF.TXT, the whole.
+        Assert.Equal("99:" & Crlf & "1" & Crlf & "2" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
+        Assert.Equal(TestEnv.ReadText(Path.Combine(TestEnv.RepoDir(), "config", "SHIF", "SUMM2.TXT")), TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
+        Assert.Equal("100:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM3.TXT")))
+        Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
     End Sub
 
     Private Shared Sub RowDoubleClick(g As DataGridView, row As Integer)

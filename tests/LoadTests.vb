@@ -93,11 +93,11 @@ Public Class LoadTests
         Menu("Menu_Load_allTXT_Click", "Stat_Imp_All_Period", Sub(f)
                                                                    Dim d = CType(f, Stat_Imp_All_Period)
                                                                    d.Check_Box.Checked = True
-                                                                   d.Tree_View.SelectedNode = Find(d.Tree_View.Nodes, "1_202412.txt")
+                                                                   d.Tree_View.SelectedNode = Find(d.Tree_View.Nodes, "1_202412.TXT")
                                                                    CallPrivate(d, "Tree_View_KeyPress", d.Tree_View, New KeyPressEventArgs(ControlChars.Cr))
                                                                End Sub)
         Assert.StartsWith("PR_++" & vbCrLf & "! 0000 001 01 24 12 1" & vbCrLf & "1 10 20 30", Dat(dir, "2412", "1.01"))
-        Assert.True(File.Exists(Path.Combine(dir, "IMPORT", "ARCHIVE", "1_202412.txt")))
+        Assert.True(File.Exists(Path.Combine(dir, "IMPORT", "ARCHIVE", "1_202412.TXT")))
     End Sub
 
     <Fact>
@@ -110,7 +110,7 @@ Public Class LoadTests
                           CallPrivate(main, "Menu_Load_allTXT_Click", main, EventArgs.Empty)
                           TestCalls.WhenShown("Stat_Imp_All_Period", Sub(f)
                                                                           Dim d = CType(f, Stat_Imp_All_Period)
-                                                                          d.Tree_View.SelectedNode = Find(d.Tree_View.Nodes, "3_202412.txt")
+                                                                          d.Tree_View.SelectedNode = Find(d.Tree_View.Nodes, "3_202412.TXT")
                                                                           CallPrivate(d, "Tree_View_NodeMouseDoubleClick", d.Tree_View, Nothing)
                                                                           Assert.NotNull(Find(d.Tree_View.Nodes, "раздел 02"))
                                                                       End Sub)

@@ -9,7 +9,7 @@ Public Class StartTests
                           Assert.Equal("12", main.Text_MM.Text)
                           Assert.Equal("2024", main.Text_YYYY.Text)
                           Assert.True(main.Text_MM.Enabled)
-                          Assert.Equal(4, main.g_A_Reg.Length)
+                          Assert.Equal(5, main.g_A_Reg.Length)
                           Assert.Equal("001", main.g_A_Form(0)(main.i_FORM_COD))
                           Assert.Equal(2, CType(main.g_A_Form(0)(main.i_FORM_RR), Object()).Length)
                           Assert.Equal(" >> .\PASP", main.Tree_View.Nodes(0).Text)

@@ -20,9 +20,13 @@ Public Class TreeTests
         Return node
     End Function
 
+    ''' <summary>The text the last InputBox offered.</summary>
+    Private Shared Offered As String
+
     ''' <summary>InputBox under Mono is a plain Form with one TextBox; the answer is typed and OK pressed.</summary>
     Private Shared Sub Answer(text As String)
         TestEnv.OnShown("Form", Sub(f)
+                                    Offered = f.Controls.OfType(Of TextBox)().First().Text
                                     f.Controls.OfType(Of TextBox)().First().Text = text
                                     f.DialogResult = DialogResult.OK
                                 End Sub)
@@ -38,7 +42,7 @@ Public Class TreeTests
                           Dim root = main.Tree_View.Nodes(0)
                           Pick(main, Child(root, "Численность по районам"))
                           Assert.True(main.Combo_Box.Visible)
-                          Assert.Equal(4, main.Combo_Box.Items.Count)
+                          Assert.Equal(5, main.Combo_Box.Items.Count)
                           Assert.Equal("2 - Северный район", main.Combo_Box.Text)
                           Assert.Equal(2, main.g_Cod_Reg)
 
@@ -46,6 +50,11 @@ Public Class TreeTests
                           Assert.True(main.Combo_Box.Visible)
                           Assert.Equal({" ВСЕ (shif.txt)", " ЦЕНТР И СЕВЕР (shif1.txt)"}, main.Combo_Box.Items.Cast(Of String)().ToArray())
                           Assert.Equal("SHIF1.TXT", main.g_Shif)
+
+                          ' COD * names no one unit: the box shows none.
+                          Pick(main, Child(root, "Пакет по районам"))
+                          Assert.True(main.Combo_Box.Visible)
+                          Assert.Equal("", main.Combo_Box.Text)
 
                           Dim folder = Open(main, Child(root, " >> Паспорта"))
                           Pick(main, Child(folder, "001_2412.01"))
@@ -120,6 +129,7 @@ Public Class TreeTests
                           Dim link = Pick(main, Child(folder, "задание"))
                           Answer("Пакет")
                           main.Menu_Rename.PerformClick()
+                          Assert.Equal("задание", Offered)
                           Assert.Equal("Пакет", link.Text)
                       End Sub)
         Assert.Equal({"Пакет.LINK", "Район Итого.PSP", "Сумма.DOC", "Сумма.HTM", "Сумма.PSP"},
