@@ -26,8 +26,9 @@ Public Class TreeTests
     ''' <summary>InputBox under Mono is a plain Form with one TextBox; the answer is typed and OK pressed.</summary>
     Private Shared Sub Answer(text As String)
         TestEnv.OnShown("Form", Sub(f)
-                                    Offered = f.Controls.OfType(Of TextBox)().First().Text
-                                    f.Controls.OfType(Of TextBox)().First().Text = text
+                                    Dim box = f.Controls.OfType(Of TextBox)().First()
+                                    Offered = box.Text
+                                    box.Text = text
                                     f.DialogResult = DialogResult.OK
                                 End Sub)
     End Sub
