@@ -70,6 +70,8 @@ Public Class Form_CheckList
             IO.File.WriteAllText(s_File, sr, System.Text.Encoding.Default)
         Catch ex As Exception
             s_Name = ex.Message
+            MsgBox(s_File & vbCrLf & vbCrLf & s_Name, MsgBoxStyle.Critical, "Ошибка при записи данных !!!")
+            b = True
         End Try
 
         Return b
@@ -85,6 +87,7 @@ Public Class Form_CheckList
         Dim sr_File, A_Val_S As String
         Dim v_Reg As DataGridViewRow
         Dim s_C As String = ""
+        Dim b_Err As Boolean = False
 
         Kol_Reg = CInt(Form_vv_1_gr.Text_RR.Text)
         i_0 = 0
@@ -115,6 +118,7 @@ Public Class Form_CheckList
             If Checked_List.GetItemCheckState(i_Reg) = CheckState.Checked Then
                 s_RR = STAT.g_A_Reg(i_Reg)(0)
                 sr_File = STAT.g_Dir_Dat & "\DAT_" & s_1 & s_MM & "." & s_FFF & "\" & s_RR & "." & N_Char(Kol_Reg)
+                b = False
                 If Not IO.File.Exists(sr_File) Then b = Write_0(a_Reg, sr_File, s_FFF, N_Char(Kol_Reg), s_1, s_MM, s_RR)
                 If b = False Then
                     A_Val_S = IO.File.ReadAllText(sr_File, System.Text.Encoding.Default)
@@ -126,7 +130,7 @@ Public Class Form_CheckList
                         s_File = Nothing
                         Txt_Split(s_File, A_Val_S, vbCrLf)
                         If s_File.Length > 0 Then
-                            Mod_DD(sr_File, s_File, Gr, i_Reg)
+                            If Mod_DD(sr_File, s_File, Gr, i_Reg) Then b_Err = True
                         End If
                     End If
                 End If
@@ -134,7 +138,7 @@ Public Class Form_CheckList
         Next i_Reg
         Form_vv_1_gr.Progress_Bar.Value = 0
 
-        Me.Close()
+        If Not b_Err Then Me.Close()
 
 
     End Sub
