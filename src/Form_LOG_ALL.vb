@@ -23,10 +23,9 @@ Public Class Form_LOG_ALL
                         a_Row(0) = CStr(.Rows(i_cou1).HeaderCell.Value)
                         a_Row(1) = CStr(.Rows(i_cou1).Cells(1).Value)
                         A_AddOS(a_REG, a_Row)
-                        ' Only the first ticked row is taken, so a_REG holds at most one {code,
-                        ' name} pair. If the grid is hidden or nothing is ticked, a_REG stays
+                        ' Every ticked row is taken, so a_REG holds one {code, name} pair per
+                        ' ticked row. If the grid is hidden or nothing is ticked, a_REG stays
                         ' Nothing.
-                        Exit For
                     End If
                 Next
             End If
@@ -123,6 +122,7 @@ Public Class Form_LOG_ALL
                 .Columns.Add(txt_Column)
             Next
 
+            If a_REG IsNot Nothing Then
             For i_cou1 = 0 To a_REG.GetUpperBound(0) Step 1
                 If b_Absent Then
                     b_Load = False
@@ -164,15 +164,17 @@ Public Class Form_LOG_ALL
                                 b_RR)
                 End If
             Next
+            End If
             i_tag1 = .Rows.Count
-            ' With exactly one row it is ticked automatically so If_Vibrano_LOG_ALL checks it
-            ' without user input. With no rows nothing is ticked and the "no department chosen"
-            ' message appears.
+            ' Every row is ticked automatically so If_Vibrano_LOG_ALL checks the units chosen in
+            ' STAT_VV without user input. With no rows nothing is ticked and the "no department
+            ' chosen" message appears.
             If i_tag1 > 1 Then
                 .TopLeftHeaderCell.Value = CStr(i_tag1)
-            ElseIf .Rows.Count = 1 Then
-                .Rows(0).Cells(0).Value = True
             End If
+            For i_Row = 0 To .Rows.Count - 1
+                .Rows(i_Row).Cells(0).Value = True
+            Next
             .Focus()
 
             ' The order matters: b_Err (True) goes in as b_Diag, so diagnostics always run, and
@@ -308,7 +310,7 @@ Public Class Form_LOG_ALL
 
             ' Only blank cells are filled through Write_0. Cells that already have values are left
             ' as they are.
-            If s_VV.Length = 0 Then 'Диагностики достаточно (отключаем ошибки для сравнения).
+            If Len(s_VV) = 0 Then 'Диагностики достаточно (отключаем ошибки для сравнения).
                 For j = 0 To A_Sort.GetUpperBound(0)
 
                     ' Data column i_col belongs to department number i_col - 1, because columns 0
