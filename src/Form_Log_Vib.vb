@@ -161,13 +161,14 @@ Public Class form_Log_Vib
                         System.IO.File.WriteAllText(s_FFF & "_" & s_YYMMDD & "." & s_Form_Sub & ".LOG", s_File_LOG, System.Text.Encoding.Default)
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical, "Ошибка при записи в файл !!!")
+                        b_Err = True
                         Exit For
                     End Try
                 Next
             End If
         End If
 
-        ' Returns True on a delete failure. If no base period is found it returns False without
+        ' Returns True on a delete or write failure. If no base period is found it returns False without
         ' writing any file.
         Write_LOG_Files = b_Err
     End Function
