@@ -21,7 +21,7 @@ Public Class Form_vv_1_gr
         End With
         ' Only forms whose base period is not later than the year and month chosen in STAT are
         ' offered.
-        F_ComboFFF(STAT.g_A_Form, STAT.Text_YYYY.Text, STAT_Cod.N_Char(CType(STAT.Text_MM.Text, Integer)))
+        If IsNumeric(STAT.Text_MM.Text) Then F_ComboFFF(STAT.g_A_Form, STAT.Text_YYYY.Text, STAT_Cod.N_Char(CType(STAT.Text_MM.Text, Integer)))
     End Sub
     '
     Public Function F_ComboFFF(ByVal a_Form() As Object, _
@@ -124,8 +124,8 @@ Public Class Form_vv_1_gr
         Dim r_Reg() As Integer
 
         s_dop = STAT.Text_YYYY.Text
-        s_YY = s_dop.Substring(2, 2)
-        s_MM = STAT_Cod.N_Char(CType(STAT.Text_MM.Text, Integer))
+        If s_dop.Length >= 4 Then s_YY = s_dop.Substring(2, 2) Else s_YY = ""
+        If IsNumeric(STAT.Text_MM.Text) Then s_MM = STAT_Cod.N_Char(CType(STAT.Text_MM.Text, Integer)) Else s_MM = ""
         r_Form = Nothing
         r_Reg = Nothing
         '
@@ -138,6 +138,7 @@ Public Class Form_vv_1_gr
         If s_FFF.Length = 3 AndAlso _
             (IsNumeric(s_FFF) And _
              IsNumeric(STAT.Text_YYYY.Text) And _
+             s_dop.Length >= 4 And _
              IsNumeric(STAT.Text_MM.Text) And _
              IsNumeric(Text_RR.Text) And _
              IsNumeric(Text_GR.Text)) Then
@@ -209,7 +210,7 @@ Public Class Form_vv_1_gr
                 Text = "ГРАФА " & CStr(i_NN)
             Else
                 ' Column i_NN is 1-based, so its caption is description line i_NN - 1.
-                If i_NN < A_Reg.Length Then
+                If i_NN <= A_Reg.Length Then
                     Text = "ГРАФА " & CStr(i_NN) & " - " & A_Reg(i_NN - 1)
                 Else
                     Text = "ГРАФА " & CStr(i_NN)
