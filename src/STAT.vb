@@ -103,7 +103,7 @@ Public Class STAT
     ''' Enter runs the selected query, the same as "Выполнить".
     ''' </summary>
     Private Sub Tree_View_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles Tree_View.KeyPress
-        If e.KeyChar = ChrW(13) Then
+        If e.KeyChar = ChrW(13) AndAlso IsNothing(Tree_View.SelectedNode) = False Then
             STAT_Calc.Pasp_Calc(Tree_View.SelectedNode.Text)
         End If
     End Sub
@@ -241,11 +241,13 @@ Public Class STAT
     Private Sub Menu_Reorg_Click(sender As System.Object, e As System.EventArgs) Handles Menu_Reorg.Click
         Dim oNode_P, oNode As System.Windows.Forms.TreeNode, sDir As String
         oNode = Tree_View.SelectedNode
-        sDir = oNode.Tag
-        If Directory.Exists(sDir) Then
-            oNode.Collapse()
-        Else
-            oNode_P = oNode.Parent : sDir = oNode_P.Tag : oNode_P.Collapse()
+        If IsNothing(oNode) = False Then
+            sDir = oNode.Tag
+            If Directory.Exists(sDir) Then
+                oNode.Collapse()
+            ElseIf IsNothing(oNode.Parent) = False Then
+                oNode_P = oNode.Parent : sDir = oNode_P.Tag : oNode_P.Collapse()
+            End If
         End If
         Stat_Reorg.ShowDialog()
     End Sub
@@ -256,11 +258,13 @@ Public Class STAT
     Private Sub Menu_Copy_Click(sender As System.Object, e As System.EventArgs) Handles Menu_Copy.Click
         Dim oNode_P, oNode As System.Windows.Forms.TreeNode, sDir As String
         oNode = Tree_View.SelectedNode
-        sDir = oNode.Tag
-        If Directory.Exists(sDir) Then
-            oNode.Collapse()
-        Else
-            oNode_P = oNode.Parent : sDir = oNode_P.Tag : oNode_P.Collapse()
+        If IsNothing(oNode) = False Then
+            sDir = oNode.Tag
+            If Directory.Exists(sDir) Then
+                oNode.Collapse()
+            ElseIf IsNothing(oNode.Parent) = False Then
+                oNode_P = oNode.Parent : sDir = oNode_P.Tag : oNode_P.Collapse()
+            End If
         End If
         Stat_Copy.ShowDialog()
 
@@ -309,6 +313,7 @@ Public Class STAT
     Private Sub Menu_EditDoc_Click(sender As System.Object, e As System.EventArgs) Handles Menu_EditDoc.Click
         Dim S_Fname As String
         Dim co_Excel As Object = Nothing, wDoc As Object = Nothing
+        If IsNothing(Tree_View.SelectedNode) OrElse IsNothing(Tree_View.SelectedNode.Tag) Then MsgBox("Не выделен запрос !!!", MsgBoxStyle.Information) : Exit Sub
         S_Fname = Tree_View.SelectedNode.Tag : co_Excel = Nothing : wDoc = Nothing
         ' Drops the last 4 characters of the tag (a dot and a 3-letter extension). A .DOC file is
         ' preferred, then .XLS, then .HTM. Excel is shown even if neither of its files exists.
@@ -502,7 +507,11 @@ Public Class STAT
         Dim oBrowserApp As Object
         ' The empty file is written first, so an unwritable path ends the function before the page
         ' is built.
-        System.IO.File.WriteAllText(s_HTM, "", System.Text.Encoding.Default)
+        Try
+            System.IO.File.WriteAllText(s_HTM, "", System.Text.Encoding.Default)
+        Catch ex As Exception
+            Return False
+        End Try
         If Not (File.Exists(s_HTM)) Then Return False
         Dim s_0 As String = s : Dim sHtmlPage As String = "<html>" & "<head>" & "<meta http-equiv='Content-Language' content='ru'>" & "<meta http-equiv='Content-Type' content='text/html; charset=windows-1251'>" & "<meta name='GENERATOR' content='Microsoft FrontPage 4.0'>" & "<meta name='ProgId' content='FrontPage.Editor.Document'>" & "<title>СРАВНЕНИЕ ДАННЫХ С АРХИВОМ.</title>" & "</head>" & "<body>" & "<div align='left'>" & "<table border='1' cellspacing='1'>"
         For i_ = 0 To aa.GetUpperBound(0)
