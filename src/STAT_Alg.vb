@@ -73,11 +73,13 @@ Public Class STAT_Alg
                 For N_J = 0 To l_t_Rec.GetUpperBound(0)
                     s_Cod = l_t_Rec(N_J)(0)
                     N_F = A_Scan1(l_a_Reg, s_Cod)
-                    .Rows(N_F).Cells(N_X).Value = "S"
+                    If N_F >= 0 Then
+                        .Rows(N_F).Cells(N_X).Value = "S"
 
-                    .Rows(N_F).Cells(N_X).Style.BackColor = Color.Blue
-                    ' The blue name cell marks the row as a result code of some total.
-                    .Rows(N_F).Cells(0).Style.BackColor = Color.Blue
+                        .Rows(N_F).Cells(N_X).Style.BackColor = Color.Blue
+                        ' The blue name cell marks the row as a result code of some total.
+                        .Rows(N_F).Cells(0).Style.BackColor = Color.Blue
+                    End If
 
                     l_LCM_Typ = l_t_Rec(N_J)(1)
                     For N_X2 = 0 To l_LCM_Typ.GetUpperBound(0)
@@ -165,14 +167,14 @@ Public Class STAT_Alg
                 End If
                 ' The last line of the file stores the record that is still open, since no later
                 ' header will do it.
-                If N_Err = l_St.GetUpperBound(0) Then
+                If N_Err = l_St.GetUpperBound(0) AndAlso Not IsNothing(l_TT) Then
                     l_X = {St_Fun, l_TT}
                     A_AddOO(l_a_Sum, l_X)
                 End If
             Next N_Err
             ' Once Error_b is set, either by F_A_Reg or by a bad record, this file and every later
             ' one are left out of a_ALL.
-            If Not Error_b Then
+            If Not Error_b AndAlso Not IsNothing(l_a_Sum) Then
                 A_AddOO(a_ALL, l_a_Sum)
             End If
         Next i
