@@ -33,6 +33,7 @@ Partial Module STAT_Calc
         o_Word = CreateObject("Word.Application")
         b_Err = Сopy_DOC(s_File)
 
+        If b_Err = True Then o_Word.Quit()
         If b_Err = False Then
             o_Word.Visible = True
             o_Doc = o_Word.Documents.Open(s_File)
@@ -132,6 +133,7 @@ M0:     If (IsNothing(o_Doc) = False) Then o_Doc.Save()
         s_Formul = s_Formul.Replace(".", ",")
 
         l_Err = V_IF(s_Formul)
+        If l_Err Then GoTo M1
 
         If Is_Del_Null(s_Formul) = True Then
             s_Err = s_Err_Else
@@ -267,6 +269,7 @@ M1:
                     o_BOOK.close()
                 End If
             Catch ex As Exception
+                b_Err = True
             End Try
             '++++++
         End If
@@ -300,23 +303,23 @@ M1:
                     Case 0
                         'Выборка из ГРАФИКА и вставка из ГРАФИКА 
                         'Допускается 2-е измерение text : <1\1> <1\1>
-                        b_Err = DD_Rang_(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type)
+                        b_Err = DD_Rang_(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type) Or b_Err
                         '----------
                     Case 1
                         'Выборка из <ИТОГОВОЙ ЧАСТИ> и вставка в <ГРАФИКЕ>
-                        b_Err = DD_Rang_(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type)
+                        b_Err = DD_Rang_(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type) Or b_Err
                         '----------
                     Case 2
                         'Спр. PASP_GROUP
-                        b_Err = DD_Rang_2(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type)
+                        b_Err = DD_Rang_2(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type) Or b_Err
                         '----------
                     Case 3
                         'Форма 1.1
-                        b_Err = DD_Rang_3(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type)
+                        b_Err = DD_Rang_3(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type) Or b_Err
                         '----------
                     Case 4
                         'MonY1
-                        b_Err = DD_Rang_4(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type)
+                        b_Err = DD_Rang_4(a_DD, a_Rang(i)(0), a_Rang(i)(1), i_Type, a1, s_Type) Or b_Err
                         '----------
                 End Select
             Next

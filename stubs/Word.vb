@@ -6,6 +6,10 @@
 Public Class WordApplication
     Public Property Visible As Boolean
     Public ReadOnly Property Documents As New WordDocuments
+
+    Public Sub Quit()
+        Visible = False
+    End Sub
 End Class
 
 Public Class WordDocuments
