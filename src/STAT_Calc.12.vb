@@ -327,6 +327,7 @@ L_Exit:
 L_Final:
         Else
             MsgBox("Отсутствует файл" & vbCrLf & vbCrLf & s_File_EXL, MsgBoxStyle.Critical, "Запрос не выполняется !!!")
+            Err_ = True
         End If
         If Not IsNothing(xlSheet_Star) Then
             xlSheet_Star.clear()
@@ -509,9 +510,11 @@ L_Exit:
                         STAT_Cod.A_AddS(a_Str_Cod, s_Cod_Reg)
                     Next j
                 Next i
-                For j = 0 To a_Str_.Length - 1
-                    STAT_Cod.A_AddS(a_Str_Cod, a_Str_(j))
-                Next j
+                If Not IsNothing(a_Str_) Then
+                    For j = 0 To a_Str_.Length - 1
+                        STAT_Cod.A_AddS(a_Str_Cod, a_Str_(j))
+                    Next j
+                End If
                 For j = 0 To a_Str_Cod.Length - 1
                     s_TXT = s_TXT & a_Str_Cod(j) & vbCrLf
                 Next j
