@@ -55,7 +55,7 @@ Partial Module STAT_Calc
                     s2 = ""
                     ' Sorted doubles are padded back to the column's widest fraction so they can
                     ' match the cell text, e.g. with i_Str = 2, "5" becomes "5,00". Cells whose
-                    ' text differs from this form get no rank.
+                    ' text differs from this form are matched by their numeric value.
                     If i_Str > 0 Then
                         s2 = Left("000000000", i_Str)
                         i_Pos = s1.IndexOf(",")
@@ -66,13 +66,13 @@ Partial Module STAT_Calc
                         Else
                             s = s1.Substring(s1.IndexOf(",") + 1)
                             If s.Length < i_Str Then
-                                s = s & "000" : s = s.Substring(0, i_Str)
+                                s = s.PadRight(i_Str, "0"c)
                                 s1 = s1.Substring(0, s1.IndexOf(",") + 1) & s
                             End If
                         End If
                     End If
                     For i_Int2 = 0 To a_DD.GetUpperBound(0)
-                        If a_DD(i_Int2)(i1 + 1) = s1 Then
+                        If a_DD(i_Int2)(i1 + 1) = s1 OrElse (IsNumeric(a_DD(i_Int2)(i1 + 1)) AndAlso CDbl(a_DD(i_Int2)(i1 + 1)) = dd(i)) Then
                             ss1 = a_DD(i_Int2)(1)
                             If A_ScanS(a_Not_Calc, ss1) = -1 Then
                                 ' Dense ranking: all rows with this value get the same rank, and
@@ -169,13 +169,13 @@ Partial Module STAT_Calc
                         Else
                             s = s1.Substring(s1.IndexOf(",") + 1)
                             If s.Length < i_Str Then
-                                s = s & "000" : s = s.Substring(0, i_Str)
+                                s = s.PadRight(i_Str, "0"c)
                                 s1 = s1.Substring(0, s1.IndexOf(",") + 1) & s
                             End If
                         End If
                     End If
                     For i_Int2 = 0 To a_DD.GetUpperBound(0)
-                        If a_DD(i_Int2)(i1 + 1) = s1 Then
+                        If a_DD(i_Int2)(i1 + 1) = s1 OrElse (IsNumeric(a_DD(i_Int2)(i1 + 1)) AndAlso CDbl(a_DD(i_Int2)(i1 + 1)) = dd(i)) Then
                             ss1 = a_DD(i_Int2)(1)
                             If A_ScanS(a_Not_Calc, ss1) = -1 Then
                                 ' Ordinal ranking: equal values get consecutive ranks in table
@@ -295,14 +295,14 @@ Partial Module STAT_Calc
                         Else
                             s = s1.Substring(s1.IndexOf(",") + 1)
                             If s.Length < i_Str Then
-                                s = s & "000" : s = s.Substring(0, i_Str)
+                                s = s.PadRight(i_Str, "0"c)
                                 s1 = s1.Substring(0, s1.IndexOf(",") + 1) & s
                             End If
                         End If
                     End If
                     i_Try = 0 : i_Col = Nothing
                     For i_Int2 = 0 To a_DD.GetUpperBound(0)
-                        If a_DD(i_Int2)(i1 + 1) = s1 Then
+                        If a_DD(i_Int2)(i1 + 1) = s1 OrElse (IsNumeric(a_DD(i_Int2)(i1 + 1)) AndAlso CDbl(a_DD(i_Int2)(i1 + 1)) = dd(i)) Then
                             i_Try = i_Try + 1
                             ss1 = a_DD(i_Int2)(1)
                             If A_ScanS(a_Not_Calc, ss1) = -1 Then
@@ -435,8 +435,7 @@ Partial Module STAT_Calc
         Dim t_Del As Boolean = True
         For i = 0 To i_Len
             If Left(a_Str(i), 3) = "DAT" Then
-                ' Only a DAT entry returning True stops the loop. For the other entries, each
-                ' result overwrites the last one.
+                ' Any entry returning True stops the loop.
                 F_A_Formul = Add_A_Formul(a_Form, a_Str, a_Formul, i, i_Len, t_Del, a_Link)
                 If F_A_Formul Then
                     Exit For
@@ -444,6 +443,9 @@ Partial Module STAT_Calc
             Else
                 F_A_Formul = Add_A_All(i, i_Len, a_Form, a_Str, a_Link, a_Formul, a_Rang, _
                                        a_Ind, a_Dec, a_Summ, a_Mid, a_Sort, a_VV, a_Del, a_SSort)
+                If F_A_Formul Then
+                    Exit For
+                End If
             End If
         Next
 
@@ -464,10 +466,13 @@ Partial Module STAT_Calc
         Dim i As Integer
         Dim s, s1 As String
         s = "" : s1 = ""
-        ' SORT as the last entry has no column after it, so column 1 is used whatever the sign.
+        ' SORT as the last entry has no column after it, so column 1 is used, negative when descending.
         If ii = i_Len Then
             If s_Sign = "+" Or s_Sign = "-" Then
                 i = 1
+                If s_Sign = "-" Then
+                    i = -1
+                End If
                 Call AAdd_I(a_sort, i)
             End If
         Else
