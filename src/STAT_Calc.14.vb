@@ -47,9 +47,8 @@ Partial Module STAT_Calc
         Dim a_DD_Sort() As Object = Nothing
 
 
-        ' The text is upper-cased, so "sort" matches too; a match at position 0 is not taken,
-        ' since the test is > 0.
-        If s_Content.IndexOf("SORT") > 0 Then
+        ' The text is upper-cased, so "sort" matches too.
+        If s_Content.IndexOf("SORT") >= 0 Then
             s_KOD = F_Str(s_Content, "SORT", s_Content)
             s_Content = s_Content.Trim
             ' An empty remainder after SORT defaults the sort column to 1.
@@ -60,9 +59,9 @@ Partial Module STAT_Calc
                 ' order is ascending.
                 If s_Content.Substring(0, 1) = "-" Then
                     Bool_1st = True
+                    s_Content = s_Content.Substring(1).Trim
                 End If
-                s_KOD = F_Str(s_Content, vbCrLf, s_Content)
-                s_KOD = F_Str(s_Content, vbCrLf, s_Content)
+                s_Content = F_Str(s_Content & vbCrLf, vbCrLf, s_KOD).Trim
             End If
 
             If Is_Digit(s_Content) Then
@@ -358,8 +357,10 @@ Partial Module STAT_Calc
             OOO_WORK = Nothing
 
             'Процедура закрытия Excel
-            o_Excel_Quit(Write1_To_XLS, b_LINK_Xls, OOO_FILE, OOO, OOO_WORK_STR, OOO_WORK_SHIF)
+            Write1_To_XLS = o_Excel_Quit(Write1_To_XLS, b_LINK_Xls, OOO_FILE, OOO, OOO_WORK_STR, OOO_WORK_SHIF)
 
+        Else
+            OOO_FILE.Quit()
         End If
     End Function
 
@@ -507,6 +508,8 @@ Partial Module STAT_Calc
                         Calc_1 = Calc_1_New( _
                                         a_Shif, a_ZAG, a_DD_Data, i_Graf, _
                                         s_File_Pasp)
+
+                        If Calc_1 Then Exit For
 
                         ' Once a_Pok is set here, output goes through the a_Pok branch below with
                         ' the widened column count.
@@ -695,7 +698,7 @@ Partial Module STAT_Calc
                     End If
 
                 Else
-                    s_Res = F_DD_FROM_FILE(s_DirDat, s_YEAR, s_MOUNTH, s_FFF, s_KOD, s_RR, s_STR, s_GR)
+                    s_Res = F_DD_FROM_FILE(s_DirDat, s_YEAR, s_MOUNTH, s_FFF, s_Yes, s_RR, s_STR, s_GR)
                 End If
 
                 'найден новый код
