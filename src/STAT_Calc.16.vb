@@ -22,12 +22,12 @@ Partial Module STAT_Calc
             o_Range = o_Rows.rows(ii + 1)
             For jj = 1 To o_Range.cells.count
                 s_text = "" & o_Range.cells(jj).value
-                ' A cell holding both placeholders only gets the period replaced, because of
-                ' ElseIf.
+                ' A cell holding both placeholders gets both of them replaced.
                 If s_text.IndexOf("отчетный_период") >= 0 Then
                     s_text = Replace(s_text, "отчетный_период", Name_Mes(STAT.Text_MM.Text) + " " + STAT.Text_YYYY.Text)
                     o_Range.cells(jj).value = s_text
-                ElseIf s_text.IndexOf("наименование_региона") >= 0 Then
+                End If
+                If s_text.IndexOf("наименование_региона") >= 0 Then
                     s_text = Replace(s_text, "наименование_региона", s_Reg)
                     o_Range.cells(jj).value = s_text
                 End If
@@ -74,7 +74,7 @@ Partial Module STAT_Calc
 
             ' Reset for each breakdown, so a division error in one breakdown only skips that
             ' breakdown.
-            i_Scan = -1 : err_st = False
+            i_Scan = -1 : err_st = False : zero_right = False
             cod_pok = a_Calc(jj)(0)
             a_Clc = a_Calc(jj)(1)
             If IsArray(a_Calc(jj)(2)) Then
@@ -191,7 +191,7 @@ Partial Module STAT_Calc
                 ss = Trim(a_FP(ii))
                 If Len(ss) > 0 Then
                     jj = InStrRev(ss, ")")
-                    If jj = 0 Then 'в строке нет ")", тогда просто добавляем строку и идем далее
+                    If jj = 0 Or ii = 0 Then 'в строке нет ")", тогда просто добавляем строку и идем далее
                         S_F = S_F & ss
                     Else
                         ss_right = Mid(ss, jj + 1) 'правая часть
@@ -309,6 +309,7 @@ Partial Module STAT_Calc
 
         '---------------------------------- - обрабатываем формулу ----------------------
         b_Err = V_IF(s_Formul)
+        If b_Err Then Return b_Err
         '----------------------------------- Расчет, проверка ---------------------------
 
         If Is_Del_Null(s_Formul) Then ' - есть "///" (деление на ноль)?
@@ -340,8 +341,7 @@ Partial Module STAT_Calc
                     End If
                 End If
 
-                ' Rounding is skipped whenever an error is flagged, including an error returned by
-                ' V_IF, so the raw result is written.
+                ' Rounding is skipped whenever an error is flagged, so the raw result is written.
                 If Not b_Err Then
                     If Not Left(val_, 1) = "*" Then
 
