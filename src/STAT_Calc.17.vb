@@ -29,6 +29,7 @@ Partial Module STAT_Calc
         a_D = Nothing
         s = Nothing
         b_Err = Open_Sheet(s_File, o_Ap, O000, OO0)
+        If b_Err Then o_Ap.Quit()
         If Not b_Err Then
 
             With OO0
@@ -132,6 +133,12 @@ Partial Module STAT_Calc
                 Catch ex As Exception
                     b_Err = True
                     MsgBox(s_File, 16, "Ошибка при сохранении рабочей книги !!!")
+                    Try
+                        o_Ap.Quit()
+                        o_Ap = Nothing
+                    Catch ex2 As Exception
+
+                    End Try
                 End Try
                 If Not b_Err Then
 
