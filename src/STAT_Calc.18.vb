@@ -168,7 +168,7 @@ Partial Module STAT_Calc
                     k3 = DD_Rang(a_DD_I, CType(a_Main(i_A_IND), Object()), i_Graf, "IND")
                 End If
 
-                nn = nn + i
+                nn = nn + a_Reg.GetUpperBound(0) + 1
 
 
                 A_AddOO(a_DD_all, a_DD_I)
@@ -310,6 +310,7 @@ Partial Module STAT_Calc
         Dim a_Form_RRR() As Object
         Dim kn As Boolean
 
+        ii = -1
         l = 0
         Do
             a = aa(l)
@@ -356,8 +357,8 @@ Partial Module STAT_Calc
 
         Loop
 
-        ' ii starts at 0, so a header on the very first line is never expanded.
-        If ii > 0 Then
+        ' ii stays -1 when no header is found.
+        If ii >= 0 Then
 
             a_Po = a_Link(0)
             s = a_Po(i_LINK_POZBASEPER)
@@ -486,19 +487,18 @@ Partial Module STAT_Calc
                             Else
                                 sR = wtx.Substring(wtx.IndexOf(",") + 1)
                                 If sR.Length < k Then
-                                    sR = sR & "000"
+                                    sR = sR & s
                                     sR = sR.Substring(0, k)
                                     wtx = wtx.Substring(0, wtx.IndexOf(",") + 1) & sR
                                 End If
                             End If
 
                         End If
-                        ' Rows are matched by exact text, so the value rebuilt from the Double
-                        ' must equal the stored cell character for character. That is why it is
-                        ' first padded to k decimals.
+                        ' Rows are matched by the value's text, first padded to k decimals, or
+                        ' by its numeric value.
                         l = 0
                         For i = 0 To a_DD.GetUpperBound(0)
-                            If a_DD(i)(i1 + 1) = wtx Then
+                            If a_DD(i)(i1 + 1) = wtx OrElse (IsNumeric(a_DD(i)(i1 + 1)) AndAlso CDbl(a_DD(i)(i1 + 1)) = CDbl(a2(j))) Then
                                 s_Z = a_DD(i)(1)
                                 If A_ScanS(a_Not_Calc, s_Z) = -1 Then
                                     l = l + 1
@@ -574,7 +574,7 @@ Partial Module STAT_Calc
                             Else
                                 sR = wtx.Substring(wtx.IndexOf(",") + 1)
                                 If sR.Length < k Then
-                                    sR = sR & "000"
+                                    sR = sR & s
                                     sR = sR.Substring(0, k)
                                     wtx = wtx.Substring(0, wtx.IndexOf(",") + 1) & sR
                                 End If
@@ -583,7 +583,7 @@ Partial Module STAT_Calc
                         End If
                         l = 0
                         For i = 0 To a_DD.GetUpperBound(0)
-                            If a_DD(i)(i1 + 1) = wtx Then
+                            If a_DD(i)(i1 + 1) = wtx OrElse (IsNumeric(a_DD(i)(i1 + 1)) AndAlso CDbl(a_DD(i)(i1 + 1)) = CDbl(a2(j))) Then
                                 s_Z = a_DD(i)(1)
                                 If A_ScanS(a_Not_Calc, s_Z) = -1 Then
                                     l = l + 1
