@@ -224,7 +224,7 @@ Partial Module STAT_Calc
                 AS_Ins(a_Str, "", i_Str)
             End If
         Next
-        i_Len = i_Len + i_Rec
+        i_Len = i_Len + i_Rec - 1
     End Function
     ''' <summary>
     ''' The link's POZBASEPER field is the index of a form. a_SG receives that form's first RR entry
@@ -265,8 +265,8 @@ Partial Module STAT_Calc
                              ByRef a_N_Str() As String, ByRef a_VV() As String) As Boolean
 
         Dim b_Err As Boolean = V_Str_I(a_Form, a_Str, a_Link)
-        b_Err = Add_A_VV2(a_Str, a_VV)
-        b_Err = F_A_Str_All(a_Str, a_Str_All, a_N_Str)
+        b_Err = b_Err OrElse Add_A_VV2(a_Str, a_VV)
+        b_Err = b_Err OrElse F_A_Str_All(a_Str, a_Str_All, a_N_Str)
         Return b_Err
     End Function
     ''' <summary>
@@ -299,7 +299,7 @@ Partial Module STAT_Calc
                     Do
                         s_Str = a_Str(i)
                         If Left(s_Str, 3) = "STR" Then
-                            If Len(a(0)) = 0 Then
+                            If IsNothing(a) OrElse Len(a(0)) = 0 Then
                                 MsgBox("Не выделен блок формул !!!", 16, "ВНИМАНИЕ !!!")
                                 Return True
                             Else
