@@ -113,7 +113,7 @@ border:none;mso-border-alt:solid windowtext .5pt;mso-padding-alt:0cm 5.4pt 0cm 5
         For j = 2 To a_DD(0).GetUpperBound(0)
             pr_Txt = pr_Txt & "<td></td>"
         Next
-        a_Txt = a_Txt & pr_Txt & "<tr>"
+        a_Txt = a_Txt & pr_Txt & "</tr>"
 
 
         For i = 0 To a_DD.GetUpperBound(0)
@@ -155,6 +155,7 @@ style='font-size:8.0pt;mso-bidi-font-size:12.0pt;mso-ansi-language:EN-US'>1_1<u2
             MsgBox(s_File, MsgBoxStyle.Critical, "Ошибка при записи в файл !!!")
             ' Only a write failure sets True.
             Write_Html2_ = True
+            Exit Function
         End Try
 
         IE_Navigate(s_File)
@@ -382,7 +383,6 @@ style='font-size:8.0pt;mso-bidi-font-size:12.0pt;mso-ansi-language:EN-US'>1_1<u2
                             s_rv = F_Str(V_Param, vbCrLf, V_Param)
                             A_AddS(a_Data, s_rv)
 
-                            If V_Param.Length = 0 Then Exit While
                             a_Data_v = s_rv.Split(Chr(32))
                             ' Each data line must split on single spaces into one more field than
                             ' the section has columns; e.g. 4 columns need 5 fields. Doubled
@@ -392,8 +392,10 @@ style='font-size:8.0pt;mso-bidi-font-size:12.0pt;mso-ansi-language:EN-US'>1_1<u2
                                 ' Недопустимое число граф !!!
                                 AADD_A_Imp(a_Imp, serr9, ss & " - " & s_rv)
                                 lError = True
+                                V_Param = ""
                                 Exit While
                             End If
+                            If V_Param.Length = 0 Then Exit While
                         End While
 
                         If Not lError Then
@@ -443,7 +445,7 @@ border:none;mso-border-alt:solid windowtext .5pt;mso-padding-alt:0cm 5.4pt 0cm 5
         For j = 2 To a_DD(0).GetUpperBound(0)
             pr_Txt = pr_Txt & "<td></td>"
         Next
-        a_Txt = a_Txt & pr_Txt & "<tr>"
+        a_Txt = a_Txt & pr_Txt & "</tr>"
 
 
         For i = 0 To a_DD.GetUpperBound(0)
