@@ -234,7 +234,7 @@ Partial Module STAT_Calc
                 For i_D = 0 To a_DD.GetUpperBound(0)
                     s_Reg = a_DD(i_D)(1)
                     i_Reg = A_Scan(a_Coord, s_Reg)
-                    If i_Reg >= 0 Then
+                    If i_Reg >= 0 AndAlso IsNumeric(a_DD(i_D)(2)) Then
                         d_All = a_DD(i_D)(2)
                         d_Max = dMax(d_All, d_Max)
                         d_Min = dMin(d_All, d_Min)
@@ -258,10 +258,10 @@ Partial Module STAT_Calc
                     If i_Reg >= 0 Then
                         ' The number is read before column 2 is overwritten with a brush, and the
                         ' label on the next lines is built from it first.
-                        d_All = STAT.g_a_DD(i_D)(2)
+                        d_All = If(IsNumeric(STAT.g_a_DD(i_D)(2)), STAT.g_a_DD(i_D)(2), d_Min)
 
                         'Подготовить проценты
-                        d_Proc = Math.Round(100 * (d_All - d_Min) / (d_Dif), 1)
+                        d_Proc = If(d_Dif = 0, 0, Math.Round(100 * (d_All - d_Min) / (d_Dif), 1))
                         STAT.g_a_DD(i_D)(0) = STAT.g_a_DD(i_D)(0) & " ( " & STAT.g_a_DD(i_D)(2) & " - " & d_Proc & "% )"
                         STAT.g_a_DD(i_D)(1) = a_Coord(i_Reg)
 
@@ -316,6 +316,14 @@ Partial Module STAT_Calc
                                     s_C = aa(ii).Trim
                                     If s_C.Length > 0 Then
                                         If s_C.IndexOf(" ") = -1 Or ii = aa.GetUpperBound(0) Then
+                                            If s_C.IndexOf(" ") <> -1 Then
+                                                If IsNothing(aa_L) Then
+                                                    ReDim aa_L(0)
+                                                Else
+                                                    ReDim Preserve aa_L(aa_L.GetUpperBound(0) + 1)
+                                                End If
+                                                aa_L(aa_L.GetUpperBound(0)) = s_C
+                                            End If
                                             '------------------------------------------------------------------------------------
                                             'Разместить в массиве
                                             a = (New Object() {s_N, s_C1, aa_L})
