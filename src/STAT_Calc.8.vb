@@ -82,7 +82,7 @@ Partial Module STAT_Calc
             o_Range = o_Shif.Range("A" & (i_Str + 1))                   ' - найдем строку
             ' Turns a column number into letters. For example, jj=3 gives "C" and jj=30 gives
             ' "AD".
-            If jj > 25 Then
+            If jj > 26 Then
                 ss = "A" & Chr(38 + jj) & ii
             Else
                 ss = Chr(64 + jj) & ii
@@ -116,12 +116,13 @@ Partial Module STAT_Calc
                 s_Shif = F_Dir_From_Cnf(a_Cnf, "SHIF")
                 If Len(s_Shif) = 0 Then
                     s_Shif = IO.Directory.GetCurrentDirectory() & "\SHIF\"
-                    Exit Do
+                    If UCase(Right(s_F, 4)) <> ".TXT" Then s_F = s_F & ".TXT"
+                    s_F = s_Shif & s_F
                 Else
                     s_Shif = s_Shif & "\"
-                    ' The test is case-sensitive, so a name ending in ".txt" gets ".TXT" added on
-                    ' top.
-                    If Right(s_F, 4) <> ".TXT" Then s_F = s_F & ".TXT"
+                    ' The test ignores case, so a name ending in ".txt" keeps its extension as
+                    ' it is.
+                    If UCase(Right(s_F, 4)) <> ".TXT" Then s_F = s_F & ".TXT"
                     s_F = s_Shif & s_F
                 End If
                 If IO.File.Exists(s_F) Then
@@ -198,6 +199,13 @@ Partial Module STAT_Calc
             End If
         End If
     End Function
+    Private Function F_Col_Name(ByVal n As Integer) As String
+        F_Col_Name = ""
+        Do While n > 0
+            F_Col_Name = Chr(65 + (n - 1) Mod 26) & F_Col_Name
+            n = (n - 1) \ 26
+        Loop
+    End Function
     ''' <summary>
     ''' Column layout, first region: copies the template block i_Multy widths to the right and
     ''' returns the block width.
@@ -206,7 +214,7 @@ Partial Module STAT_Calc
         Dim a1 As String
         Dim a2 As String
         Dim b As Integer
-        ' Chr(64 + n) gives a single letter, so every column here must be 26 or less.
+        ' Chr(64 + n) gives a single letter, so the template columns must be 26 or less.
         a1 = Chr(64 + i_Col_Start) & "1"                                ' И.с.начала
         o_Range1 = o_sheet.usedrange
         ' Row count of the used range, which is the last row only if that range starts at row 1.
@@ -217,8 +225,8 @@ Partial Module STAT_Calc
         b = i_Col_End - i_Col_Start + 1                                 ' Ширина
         ' Example: template columns 3..5 give b=3, and with i_Multy=2 the copy goes to columns
         ' I..K.
-        a1 = Chr(64 + i_Col_Start + (i_Multy * b)) & "1"
-        a2 = Chr(64 + i_Col_End + (i_Multy * b)) & i_Row_End
+        a1 = F_Col_Name(i_Col_Start + (i_Multy * b)) & "1"
+        a2 = F_Col_Name(i_Col_End + (i_Multy * b)) & i_Row_End
         o_Range = o_sheet.range(a1, a2)
         o_Range1.copy(o_Range)
         ' The first region writes over the template itself. The copy left in o_Range stays clean
@@ -232,8 +240,8 @@ Partial Module STAT_Calc
         Dim a2 As String
         F_Step_RegXI = False
         ' Block i_Step starts i_Step*i_Graf columns to the right of the template.
-        a1 = Chr(64 + i_Col_Start + (i_Step * i_Graf)) & "1"
-        a2 = Chr(64 + i_Col_End + (i_Step * i_Graf)) & i_Row_End
+        a1 = F_Col_Name(i_Col_Start + (i_Step * i_Graf)) & "1"
+        a2 = F_Col_Name(i_Col_End + (i_Step * i_Graf)) & i_Row_End
         o_Range2 = o_sheet.range(a1, a2)                                ' Столбец
         o_Range.copy(o_Range2)
         ' The header is set after the copy so the copy does not overwrite it.
@@ -336,6 +344,7 @@ Partial Module STAT_Calc
                 i_Col_Start = F_Col_Start(WorkSheet, i_Col_End)         ' И.с.конца
                 i_Row_Start = F_Row_Start(WorkSheet, i_Col_End)
                 Calc2_MULTY_Reg = F__A_Str_All(a_Form, a_Str, a_Shif, a_Link, aa, oo1)
+                If Calc2_MULTY_Reg Then Exit Function
                 Dim f As String = ""
                 For i = 0 To a_Str.GetUpperBound(0)
                     f = a_Str(i)
@@ -350,6 +359,7 @@ Partial Module STAT_Calc
                     If IO.File.Exists(s_File_Xls) Then
                         a_Reg = Nothing
                         Calc2_MULTY_Reg = F_A_Reg(a_Reg, s_File_Xls)
+                        If Calc2_MULTY_Reg Then Exit Function
                     End If
                 End If
                 ' a_Reg must hold at least one region. Each row gives the code at (0) and the name
@@ -399,6 +409,7 @@ Partial Module STAT_Calc
             End If
         Else
             MsgBox("Отсутствует файл" & vbCrLf & vbCrLf & s_File_Xls, MsgBoxStyle.Critical, "Запрос не выполняется !!!")
+            Calc2_MULTY_Reg = True
         End If
         ' In column layout o_Range is the last region's filled block, so it is cleared only for
         ' MULTY_REG.
