@@ -42,16 +42,16 @@ Partial Module STAT_Calc
         ii_Dd2 = o_Arr1.Length - 2
         o_Arr1 = Nothing
         If (s_Multy = "MULTY_REG") Then
-            If (strAll.IndexOf("SORT") > 0) Then
+            If (strAll.IndexOf("SORT") >= 0) Then
                 s_Range = F_Str(strAll, "SORT", strAll)
                 strAll = strAll.Trim
                 ' A leading minus after SORT selects descending order.
                 If strAll.Substring(0, 1) = "-" Then
                     Sort_Decrease = True
-                    strAll = strAll.Substring(1)
+                    strAll = strAll.Substring(1).Trim
                 End If
                 s_Range = F_Str(strAll, vbCrLf, strAll)
-                s_Range = F_Str(strAll, vbCrLf, strAll).ToString.Trim
+                strAll = s_Range.ToString.Trim
                 If (strAll.Length = 0) Then
                     i_Str_Sort = 1 : i_Col_Sort = 1
                 ElseIf Is_Digit(strAll) = True Then '             одно число  - номер циклической графы
@@ -101,7 +101,7 @@ Partial Module STAT_Calc
                             strAll = a_DD(i2)(i_Str_Sort - 1)(i_Col_Sort + 1)
                             If Is_Digit(strAll) Then
                                 zn_Sort = CDbl(strAll)
-                                If zn_Sort = zn_Var Then
+                                If zn_Sort = zn_Var AndAlso (i1 = Arr1.Length - 1 OrElse Arr1(i1 + 1) <> zn_Var) Then
                                     A_AddOO(Arr2, a_DD(i2))
                                     A_AddOO(Arr, a_Reg(i2))
                                 End If
@@ -115,7 +115,7 @@ Partial Module STAT_Calc
                             strAll = a_DD(i2)(i_Str_Sort - 1)(i_Col_Sort + 1)
                             If Is_Digit(strAll) Then
                                 zn_Sort = CDbl(strAll)
-                                If zn_Sort = zn_Var Then
+                                If zn_Sort = zn_Var AndAlso (i1 = 0 OrElse Arr1(i1 - 1) <> zn_Var) Then
                                     A_AddOO(Arr2, a_DD(i2))
                                     A_AddOO(Arr, a_Reg(i2))
                                 End If
@@ -309,11 +309,15 @@ Partial Module STAT_Calc
                 ' backwards leaves them in list order. For A, B, C the book goes A,C and then
                 ' A,B,C.
                 For i = a_Names.Length - 1 To 1 Step -1
+                    If Calc_LINK_Xls Then Exit For
                     s_Name = a_Names(i)
                     s_Str = s_Str + s_Name + vbCrLf
                     s_File2 = s_Dir + "\" + s_Name + ".XLS"
                     Calc_LINK_Xls = Open_XLS(s_File2, o_Excel, o_Book2, o_Sheet2)
-                    If Calc_LINK_Xls Then Exit For
+                    If Calc_LINK_Xls Then
+                        o_Book.close()
+                        Exit For
+                    End If
                     ' Sheet names are cut to 22 characters, inside Excel's 31-character limit.
                     If s_Name.Length > 22 Then s_Name = s_Name.Substring(0, 22)
                     Try
@@ -321,6 +325,8 @@ Partial Module STAT_Calc
                     Catch ex As Exception
                         MsgBox(ex.Message, vbCritical, s_Name)
                         Calc_LINK_Xls = True
+                        o_Book2.close()
+                        o_Book.close()
                         Exit For
                     End Try
                     If Not Calc_LINK_Xls Then
@@ -330,6 +336,8 @@ Partial Module STAT_Calc
                         Catch ex As Exception
                             MsgBox(ex.Message, vbCritical, s_Name)
                             Calc_LINK_Xls = True
+                            o_Book2.close()
+                            o_Book.close()
                             Exit For
                         End Try
                     End If
