@@ -200,6 +200,7 @@ Public Class STAT_ChCod
             a_Dir = Nothing
             Progress_Bar.ForeColor = Color.Blue
             For Each tr In Tree_View.Nodes
+                If Directory.Exists(Dir_Arch & "\" & tr.Text) Then
                 ' progress counts back down from stage 1's total, so the bar empties during stage
                 ' 2.
                 progress -= 1
@@ -209,8 +210,9 @@ Public Class STAT_ChCod
                 Button1.Refresh()
                 Dir_In = STAT.g_Dir_Dat & "\" & Dir_In
                 ' a_Dir is passed ByRef and gathers the names of folders rebuilt without error.
-                Change_Cod = Change_Cod_(Dir_In, Dir_Arch & "\" & tr.Text, a_Reg, a_Cod, tr, a_Dir)
+                Change_Cod = Change_Cod_(Dir_In, Dir_Arch & "\" & tr.Text, a_Reg, a_Cod, tr, a_Dir) Or Change_Cod
                 Progress_Bar.Value = progress
+                End If
             Next
 
             '******** 4 - й этап  Перенос CORR_COD.TXT ********************
