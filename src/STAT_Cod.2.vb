@@ -863,6 +863,7 @@ Partial Module STAT_Cod
             End Try
 
             If Not MenuPaket Then MsgBox(s_File, MsgBoxStyle.Information, "Задание для пакетной выдачи записано !!!")
+            If MenuPaket Then Exit Function
 
             ' Добавляем Задание на Пакетную Выдачу в Дерево  
             K = s_File.LastIndexOf(".") : o_Node_Add(o_Node, s_File, K, ".LINK")
@@ -914,8 +915,8 @@ Partial Module STAT_Cod
                     ' "C:\R\- 7 - новый запрос.PSP" becomes "- 7 - новый запрос".
                     s_NN_File = Mid(s_NN, i_Poz + 2)
                     s_NN_File = Mid(s_NN_File, 1, s_NN_File.Length - 4)
-                    ' Only names starting with '-' are counted. Pasp_Create adds that prefix only
-                    ' while the previous maximum is at most 99.
+                    ' Only names starting with '-' are counted. Pasp_Create adds that prefix to
+                    ' every new name.
                     If s_NN_File.Substring(0, 1) = "-" Then
                         s_Name = s_NN_File.Substring(1).Trim
 
@@ -949,10 +950,10 @@ Partial Module STAT_Cod
         Dim s_NN As String
 
         ' The prefix depends on the previous maximum. i_Max 3 gives "- 4 - новый запрос", 42 gives
-        ' "-43 - новый запрос", and 120 gives "121 - новый запрос".
+        ' "-43 - новый запрос", and 120 gives "-121 - новый запрос".
         If i_Max > 9 Then
             If i_Max > 99 Then
-                s_NN = (i_Max + 1) & " - новый запрос"
+                s_NN = "-" & (i_Max + 1) & " - новый запрос"
             Else
                 s_NN = "-" & (i_Max + 1) & " - новый запрос"
             End If
