@@ -175,6 +175,8 @@ Partial Module STAT_Cod
                 ' The .PSP file moves first. Its .HTM, .XLS and .DOC companions with the same base
                 ' name follow it only if this move succeeds.
                 IO.File.Move(FILE_PASP_OLD, FILE_PASP_NEW & ".PSP")
+                TREE_NODE.Text = INPUT
+                TREE_NODE.Tag = FILE_PASP_NEW & ".PSP"
             Catch ex As Exception
                 MenuRename = True
                 MsgBox(FILE_PASP_OLD, MsgBoxStyle.Critical, "Ошибка при переименовании файла !!!")
@@ -236,6 +238,10 @@ END_Function:
         Dim TREE_NODE As TreeNode
         MenuRazdel = False
         TREE_NODE = STAT.Tree_View.SelectedNode
+        If IsNothing(TREE_NODE) Then
+            MsgBox("Выделите раздел !!!", MsgBoxStyle.Information)
+            GoTo End_Function
+        End If
         PAR = TREE_NODE.Tag
         PAR1 = InputBox$("", _
                          "Введите наименование раздела", "")
@@ -271,6 +277,10 @@ End_Function:
         Dim i As Integer
         MenuRazdel_Ren = False
         TREE_NODE = STAT.Tree_View.SelectedNode
+        If IsNothing(TREE_NODE) Then
+            MsgBox("Выделите раздел !!!", MsgBoxStyle.Information)
+            GoTo end_Function
+        End If
         ' The root node maps to the base folder and may not be renamed.
         If IsNothing(TREE_NODE.Parent) Then
             MsgBox("Корневой раздел переименовывать запрещено !!!", _
@@ -426,6 +436,10 @@ end_Function:
         Dim Folder_New As String
         MenuRazdel_Del = False
         O_Node = STAT.Tree_View.SelectedNode
+        If IsNothing(O_Node) Then
+            MsgBox("Выделите раздел !!!", MsgBoxStyle.Information)
+            GoTo end_Function
+        End If
         O_Node_Par = O_Node.Parent
         If IsNothing(O_Node_Par) Then
             MsgBox("Корневой раздел удалять запрещено !!!", _
@@ -497,6 +511,7 @@ end_Function:
         If n_INI.Length > 0 And n_INI.ToUpper <> Directory.GetCurrentDirectory.ToUpper Then
             If Not Directory.Exists(n_INI) Then
                 MsgBox(n_INI, MsgBoxStyle.Critical, "Отсутствует директорий !!!")
+                F_A_Cnf = True
                 GoTo end_F_A_Cnf
             End If
             n_INI1 = n_INI & "\STAT_WIN.INI"
@@ -510,7 +525,7 @@ end_Function:
             A_Cnf_Add(A_CNF_DEF_Ar, A_CNF_DEF)
             Mod_A_Cnf(A_CNF_DEF_Ar, a_Cnf)
         Else
-            n_INI1 = n_INI & "\STAT_WIN.INI"
+            n_INI1 = Directory.GetCurrentDirectory & "\STAT_WIN.INI"
             A_CNF_DEF = Nothing
             F_A_Cnf = A_From_File(A_CNF_DEF, n_INI1)
             If F_A_Cnf Then
