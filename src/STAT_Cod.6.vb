@@ -608,7 +608,7 @@ Partial Module STAT_Cod
                 End If
 
                 s_Path = F_Str(s_Data, ".", s_Data)
-                If s_Path.Length = 2 Then
+                If s_Path.Length = 2 AndAlso IsNumeric(s_Path) Then
                     If IsNumeric(s_Path) Then
                         ' This returns True once the name has a two-digit numeric section, even
                         ' when the form is uncatalogued or the template is missing. That True
@@ -720,10 +720,13 @@ Partial Module STAT_Cod
                                           i_Right, i_Col)
                     End If
                 End If
+            Else
+                n_Error = True
             End If
 
         Else
             MsgBox(s_Pasp_Txt_Dir, MsgBoxStyle.Critical, "Отсутствует файл описателей !!!")
+            n_Error = True
 
         End If
 
