@@ -53,7 +53,7 @@ Partial Module STAT_Cod
             ' With a NOW key present, the month is the one before the current month by the clock,
             ' e.g. 4 in May. Without it, the month comes from MM in section STAT_WIN.
             If V_Found_(STAT.g_A_CNF, "NOW") Then
-                STAT.Text_MM.Text = Now.Month - 1
+                STAT.Text_MM.Text = Now.AddMonths(-1).Month
             Else
                 STAT.Text_MM.Text = Parameter_From_Cnf(STAT.g_A_CNF, "MM", "STAT_WIN").Trim
             End If
@@ -177,7 +177,11 @@ Partial Module STAT_Cod
     End Function
 
     Private Function A_Cnf_Add_(ByRef a_Cnf As Object(), ByRef aa() As Object, ByRef aaa() As String) As Boolean
-        ReDim Preserve a_Cnf(a_Cnf.GetUpperBound(0) + 1)
+        If IsNothing(a_Cnf) Then
+            ReDim a_Cnf(0)
+        Else
+            ReDim Preserve a_Cnf(a_Cnf.GetUpperBound(0) + 1)
+        End If
         aa(1) = aaa : a_Cnf(a_Cnf.GetUpperBound(0)) = aa
     End Function
 
@@ -253,13 +257,14 @@ Partial Module STAT_Cod
         For i As Integer = 0 To a_Cnf.GetUpperBound(0)
             s_Key = a_Cnf(i)(0)
             aa = a_Cnf(i)(1)
-            If AScan_S_Near(aa, "SUM") Then v_Sum = True : Exit For
+            If IsNothing(aa) = False AndAlso AScan_S_Near(aa, "SUM") Then v_Sum = True : Exit For
         Next
         ' If no line starts with SUM and no line has a numeric part before "-" with text after it,
         ' the VV and Serv menus are disabled.
         If v_Sum = False Then
             For i As Integer = 0 To a_Cnf.GetUpperBound(0)
                 aa = a_Cnf(i)(1)
+                If IsNothing(aa) Then Continue For
                 For j As Integer = 0 To aa.GetUpperBound(0)
                     s_Num = "" : s_Key = F_Str(aa(j), "-", s_Num)
                     If IsNumeric(s_Key) = True And s_Num.Length > 0 Then
@@ -284,6 +289,7 @@ Partial Module STAT_Cod
             If s_Key.Length > 4 Then
                 If Left(s_Key, 4) = "DIR_" Then
                     aa_Dir = aa(j)(1)
+                    If IsNothing(aa_Dir) Then Continue For
                     For i As Integer = 0 To aa_Dir.GetUpperBound(0)
                         ss_Dir = aa_Dir(i)
                         If Directory.Exists(ss_Dir) = False Then
@@ -305,7 +311,7 @@ Partial Module STAT_Cod
     Public Function Param_Cnf(ByRef a_Cnf As Object(), ByVal s_Section As String) As String
         Param_Cnf = ""
         For j As Integer = 0 To a_Cnf.GetUpperBound(0)
-            If a_Cnf(j)(0) = s_Section Then
+            If a_Cnf(j)(0) = s_Section AndAlso Not IsNothing(a_Cnf(j)(1)) Then
                 Param_Cnf = a_Cnf(j)(1)(0)
                 Exit For
             End If
@@ -466,7 +472,7 @@ Partial Module STAT_Cod
             If a(0).ToString().Length > 0 Then
                 Dim s_Key As String = a(0)
                 aa = a(1)
-                If s_Key = "DIR_" + ss Then F_Dir_From_Cnf = aa(0) : Exit For
+                If s_Key = "DIR_" + ss AndAlso Not IsNothing(aa) Then F_Dir_From_Cnf = aa(0) : Exit For
             End If
         Next
         Dim s As String
