@@ -123,12 +123,12 @@ Public Class STAT_FFF
             For i_Row = 0 To a_Form.GetUpperBound(0)
                 If s_NewText = a_Form(i_Row)(STAT.i_FORM_COD) Then
                     s_Read = a_Form(i_Row)(STAT.i_FORM_BASE_PER)
+                    sPeriod = F_s_Period(a_Form(i_Row)(STAT.i_FORM_PERIOD))
+                    If sPeriod.Length > 0 Then
+                        s_Read &= " ( " + sPeriod + " )"
+                    End If
                     i_Cod = STAT_Cod.A_ScanS(aWork, s_Read)
                     If i_Cod = -1 Then
-                        sPeriod = F_s_Period(a_Form(i_Row)(STAT.i_FORM_PERIOD))
-                        If sPeriod.Length > 0 Then
-                            s_Read &= " ( " + sPeriod + " )"
-                        End If
                         STAT_Cod.A_AddS(aWork, s_Read)
                     End If
                 End If
