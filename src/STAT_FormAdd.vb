@@ -220,6 +220,11 @@ Public Class STAT_FormAdd
             s_NN = TextBox2.Text.Trim 'код
             s_YYYY = TextBox3.Text.Trim 'год
             s_MM = N_Char(CInt(TextBox4.Text.Trim)) 'месяц
+            If Form_Found(STAT.g_A_Form, s_NN, s_YYYY, TextBox4.Text.Trim) Then
+                MsgBox("Форма с заданной датой начала эксплуатации уже существует !!!", _
+                       MsgBoxStyle.Critical, "Редактирование параметров запрещено !!!")
+                Exit Sub
+            End If
             ' The folder name joins year, month and code. CreateDirectory does nothing if the
             ' folder exists, and WriteAllText then overwrites the files in it.
             s_DIR = s_FORM_CNF & "\" & s_YYYY & "_" & s_MM & "." & s_NN
@@ -227,6 +232,7 @@ Public Class STAT_FormAdd
                 Directory.CreateDirectory(s_DIR)
             Catch ex As Exception
                 l_ERR = True
+                MsgBox("Ошибка при регистрации формы !!!", MsgBoxStyle.Critical)
             End Try
 
             If Not l_ERR Then
@@ -262,6 +268,7 @@ Public Class STAT_FormAdd
                                 File.WriteAllText(s_FILE, s_BUF, System.Text.Encoding.Default)
                             Catch ex As Exception
                                 l_ERR = True
+                                MsgBox("Ошибка при регистрации формы !!!", MsgBoxStyle.Critical)
                                 Exit For
                             End Try
                         Else
