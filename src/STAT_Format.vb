@@ -26,7 +26,7 @@ Public Class STAT_Format
                 If IsNumeric(s_cod) Then
                     s_year_mon = "" : s = F_Str(s, "DAT_", s_year_mon)
                     If IsNumeric(s_year_mon) And s_year_mon.Length = 4 Then
-                        If CType(s_year_mon, Int32) > 50000 Then s = "19" & s_year_mon.Substring(0, 2) & s_year_mon.Substring(2, 2) _
+                        If CType(s_year_mon, Int32) > 5000 Then s = "19" & s_year_mon.Substring(0, 2) & " " & s_year_mon.Substring(2, 2) _
                            Else s = "20" & s_year_mon.Substring(0, 2) & " " & s_year_mon.Substring(2, 2)
                         Index = A_Scan1(STAT.g_A_Form, s_cod)
                         If Index = -1 Then
@@ -174,6 +174,7 @@ Public Class STAT_Format
         Dim s As String = Text_Filter.Text.Trim()
         ' Lengths from one to five leave the tree as it was, so partial input does not rebuild it.
         If s.Length = 0 Then F_TREE("") Else If s.Length = 6 Then F_TREE(s)
+        If s.Length = 0 OrElse s.Length = 6 Then Button1.Enabled = Tree_View.Nodes.Count > 0
     End Sub
     '===============================================================================================
     Private Function F_() As Boolean
