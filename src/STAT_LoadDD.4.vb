@@ -492,7 +492,7 @@ Partial Public Class Stat_LoadDD
                 End If
             End If
             '-----------------------------------
-        ElseIf keys.ToUpper = "R" Then
+        ElseIf keys.ToUpper = "R" AndAlso IsNothing(s_File) = False Then
             '-----------------------------------
             s_Cat = F_Dir(STAT.g_A_CNF, "IMPORT")
             s_File = s_File.Substring(s_File.LastIndexOfAny("\/".ToCharArray) + 1)
