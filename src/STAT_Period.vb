@@ -34,7 +34,7 @@ Public Class STAT_Period
         Dim s_MM As String = Text_MM.Text
         Dim s_YYYY As String = Text_YYYY.Text
 
-        If IsNumeric(s_MM) And IsNumeric(s_YYYY) Then
+        If IsValidMonth(s_MM) And IsValidYear(s_YYYY) Then
 
             Dim s_cnf As String = ""
             Dim intUb_Sect As Integer
@@ -108,7 +108,7 @@ Public Class STAT_Period
         Else
 
             ' When both fields are non-numeric, only the month error is shown.
-            If IsNumeric(s_MM) Then
+            If IsValidMonth(s_MM) Then
                 MsgBox("Нечисловое значение года !!!", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "ОШИБКА !!!")
             Else
                 MsgBox("Нечисловое значение месяца !!!", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "ОШИБКА !!!")
@@ -117,6 +117,18 @@ Public Class STAT_Period
         End If
 
     End Sub
+
+    Private Function IsValidMonth(ByVal s As String) As Boolean
+        If Not IsNumeric(s) Then Return False
+        Dim d As Double = CDbl(s)
+        Return d = Math.Floor(d) AndAlso d >= 1 AndAlso d <= 12
+    End Function
+
+    Private Function IsValidYear(ByVal s As String) As Boolean
+        If Not IsNumeric(s) OrElse s.Trim.Length <> 4 Then Return False
+        Dim d As Double = CDbl(s)
+        Return d = Math.Floor(d) AndAlso d >= 0
+    End Function
 
     ''' <summary>
     ''' e.Cancel is never set, so these messages do not keep focus in the field. FormClosed repeats
