@@ -64,7 +64,7 @@ Public Class STAT_VArch
             ' is used. Otherwise the two archived copies are compared.
             If str_Tmp = s_Prev Then
                 DataGrid_View.Visible = False
-            ElseIf s_Prev.Length = 0 Then
+            ElseIf s_Prev.Length = 0 OrElse Not System.IO.File.Exists(Label1.Text & " - " & s_Prev) Then
                 View_Retro()
             Else
                 With DataGrid_View
@@ -122,8 +122,8 @@ Public Class STAT_VArch
                         str_Tmp = System.IO.File.ReadAllText(sFile_Rasn, System.Text.Encoding.Default)
                         Txt_Split(arr_Tmp2, str_Tmp, vbCrLf)
 
-                        ' Lines are paired by position, not by row number, so the earlier copy
-                        ' needs at least as many lines as the chosen one.
+                        ' Lines are paired by position, not by row number. A line missing from
+                        ' the earlier copy counts as all zeros.
                         For ий = 0 To arr_Tmp2.Length - 1
                             str_Tmp = arr_Tmp2(ий)
                             str_Tmp = str_Tmp.Trim
@@ -134,7 +134,11 @@ Public Class STAT_VArch
 
                             strRazn = arr_Tmp4(0)
 
-                            str_Tmp = arr_Tmp1(ий)
+                            If Not IsNothing(arr_Tmp1) AndAlso ий < arr_Tmp1.Length Then
+                                str_Tmp = arr_Tmp1(ий)
+                            Else
+                                str_Tmp = ""
+                            End If
                             str_Tmp = str_Tmp.Trim
                             arr_Tmp3 = str_Tmp.Split(New Char() {" "c})
 
