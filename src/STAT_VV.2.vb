@@ -553,6 +553,7 @@ Partial Public Class STAT_VV
                                 Catch ex As Exception
                                     ' A failed attribute change stops the whole pass. Files locked
                                     ' so far stay locked and no summary message is shown.
+                                    MsgBox(ex.Message, MsgBoxStyle.Critical, s_RR)
                                     b_Error = True
                                     Exit For
                                 End Try
@@ -642,6 +643,7 @@ Partial Public Class STAT_VV
                                     .Rows(iRow).Cells(1).Style.BackColor = Color.Gray
                                     .Rows(iRow).Cells(1).Style.ForeColor = Color.White
                                 Catch ex As Exception
+                                    MsgBox(ex.Message, MsgBoxStyle.Critical, s_RR)
                                     b_Error = True
                                     Exit For
                                 End Try
