@@ -274,7 +274,7 @@ Partial Public Class STAT_VV
                             n = s_D
 
                             ' Section n is stored in slot n-1 of a_DD.
-                            If n <= a_DD.GetUpperBound(0) Then
+                            If n >= 1 AndAlso n <= a_DD.GetUpperBound(0) Then
 
                                 aa = a_DD(n - 1)
 
@@ -363,7 +363,7 @@ xmlns='http://www.w3.org/TR/REC-html40'>
 <style id='Лист Microsoft Office Excel_9907_Styles'>
 <!--table
 {mso-displayed-decimal-separator:'\,';
-mso(-displayed - thousand - separator) ' ';}
+mso-displayed-thousand-separator:' ';}
 .xl159907
 {padding-top:1px;
 padding-right:1px;
@@ -584,9 +584,11 @@ collapse;table-layout:fixed;width:261pt'>
             Try
                 ' The meta tag declares windows-1251 while Encoding.Default writes the system ANSI
                 ' code page, so the text reads correctly only where that page is 1251. Write
-                ' errors are ignored, and the page at this path is opened regardless.
+                ' errors are reported, and the page is opened only after a successful write.
                 System.IO.File.WriteAllText(s_Dir & "\SPR.htm", s_T1, System.Text.Encoding.Default)
             Catch ex As Exception
+                MsgBox(s_Dir & "\SPR.htm" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Ошибка при экспорте данных !!!")
+                Exit Sub
             End Try
 
             IE_Navigate(s_Dir & "\SPR.htm")
