@@ -45,13 +45,15 @@ Partial Public Class STAT_VV
                         '
                         Try
                             ' If Delete throws, the counter is not incremented and the Catch ends
-                            ' the whole pass. Tables deleted before that stay deleted, and no
-                            ' summary message is shown.
+                            ' the whole pass. Tables deleted before that stay deleted, and the
+                            ' error is shown with the counts reached so far.
                             File.Delete(s_SRCTBL) : i_NUM_TAB = i_NUM_TAB + 1
                             Me.Data_Grid.Rows(i_ROW).Cells(i_COL).Value = "" : Me.Data_Grid.Rows(i_ROW).Cells(i_COL).Style.BackColor = Color.Gray
                             '
                             Me.Data_Grid.Rows(i_ROW).Cells(1).Style.BackColor = Color.White : Me.Data_Grid.Rows(i_ROW).Cells(1).Style.ForeColor = Color.Black
-                        Catch ex As Exception : b_ERR = True : Exit For
+                        Catch ex As Exception : b_ERR = True
+                            MsgBox(s_SRCTBL & vbNewLine & ex.Message & vbNewLine & "Удалено отчетов = " & CStr(i_NUM_OTCHET) & ", таблиц = " & CStr(i_NUM_TAB), MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
+                            Exit For
                         End Try
                     End If
                     If b_ERR = True Then : Exit For : End If
@@ -96,6 +98,7 @@ Partial Public Class STAT_VV
     '
     Private Sub menu_УдалениеАрх_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_УдалениеАрх.Click
         Dim b_DEL As Boolean = False
+        Dim s_FAIL As String = ""
         Dim s_PATH As String = STAT.g_Dir_Dat : Dim s As String = Me.Text
         '===============================
         Dim s_AP1() As String = Directory.GetDirectories(s_PATH)
@@ -111,18 +114,19 @@ Partial Public Class STAT_VV
                 s_AP2 = Directory.GetDirectories(s_PATH)
                 If s_AP2.Length > 0 Then
                     For i As Integer = 0 To s_AP2.Length - 1
-                        ' A folder that cannot be deleted is passed over silently. b_DEL becomes
-                        ' True once any deletion succeeds.
-                        Try : Directory.Delete(s_AP2(i), True) : b_DEL = True : Catch ex As Exception : End Try
+                        ' A folder that cannot be deleted is listed and reported after the scan.
+                        ' b_DEL becomes True once any deletion succeeds.
+                        Try : Directory.Delete(s_AP2(i), True) : b_DEL = True : Catch ex As Exception : s_FAIL = s_FAIL & s_AP2(i) & ": " & ex.Message & vbNewLine : End Try
                     Next
                 End If
             Next
         Else : MsgBox(s_PATH, MsgBoxStyle.Information, "Нет данных !!!")
         End If
         '===============================
+        If s_FAIL.Length > 0 Then : MsgBox(s_FAIL, MsgBoxStyle.Critical, "ВНИМАНИЕ !!!") : End If
         If b_DEL = True Then
             MsgBox("Архивные папки удалены !!!", MsgBoxStyle.Information)
-        Else
+        ElseIf s_FAIL.Length = 0 Then
             MsgBox("Архивных папкок не обнаружено !!!", MsgBoxStyle.Information)
         End If
         Me.Text = s
@@ -199,7 +203,7 @@ Partial Public Class STAT_VV
 "<style id='Лист Microsoft Office Excel_9907_Styles'>" & vbNewLine & _
 "<!--table" & vbNewLine & _
 "{mso-displayed-decimal-separator:'\,';" & vbNewLine & _
-"mso(-displayed - thousand - separator) ' ';}" & vbNewLine & _
+"mso-displayed-thousand-separator:' ';}" & vbNewLine & _
 ".xl159907" & vbNewLine & _
 "{padding-top:1px;" & vbNewLine & _
 "padding-right:1px;" & vbNewLine & _
@@ -433,7 +437,7 @@ Partial Public Class STAT_VV
         s_DOG = F_TXT_HTM_(a_SPR, a_FORM, s, s_MM)
         '
         s_FILE_OTCHET = F_Dir(STAT.g_A_CNF, "EXPORT") & "\" & "SPR_" & s & s_MM & ".HTM"
-        ' Any failure in writing or opening the page is dropped without a message. The caption is
+        ' Any failure in writing or opening the page is shown in a message. The caption is
         ' still restored below.
         Try
             ' Encoding.Default is the system ANSI code page, while the page declares windows-1251.
@@ -444,6 +448,7 @@ Partial Public Class STAT_VV
             v.navigate(s_FILE_OTCHET)
             If Not v.Visible = True Then : v.Visible = True : End If
         Catch ex As Exception
+            MsgBox(s_FILE_OTCHET & vbNewLine & ex.Message, MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
         End Try
         Me.Text = s_TEXT
     End Sub
