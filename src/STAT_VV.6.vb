@@ -29,6 +29,7 @@ Partial Public Class STAT_VV
             s_TXT = ""
             Dim s_msg As String = "Не введены данные по форме " + s_FFF + " (" + s_Name + ")"
             MsgBox(s_msg, vbCritical, "ВНИМАНИЕ !!!")
+            ADD_S_TXT = True
             Exit Function
         End If
 
@@ -41,17 +42,19 @@ Partial Public Class STAT_VV
                 Dim s_msg As String = "Разрушены данные по форме " + s_FFF + " (" + s_Name + ")"
                 MsgBox(s_msg, vbCritical, "ВНИМАНИЕ !!!")
                 s_TXT = ""
+                ADD_S_TXT = True
                 Exit For
             End If
             F_Str(s_file, PR_, s_file)
             s_NumRow = F_Str(s_file, vbCrLf, s_file)
             s_NumRow = s_NumRow.Trim()
             ' "?" or "0" after the PR_ marker means the part was never checked. That aborts the
-            ' export, and clearing s_TXT is how the caller learns of it.
+            ' export, and returning True is how the caller learns of it.
             If s_NumRow = "?" Or s_NumRow = "0" Then
                 Dim s_msg As String = "Не проверены данные по форме " + s_FFF + " (" + s_Name + ")"
                 MsgBox(s_msg, vbCritical, "ВНИМАНИЕ !!!")
                 s_TXT = ""
+                ADD_S_TXT = True
                 Exit For
             End If
             s_TXT = s_TXT + s_file + vbCrLf
@@ -176,8 +179,7 @@ LABEL_EXP_088:
             s_FFF = s_FFF.Trim
             ' s_TXT accumulates across all forms. Any failing form empties it, and the whole
             ' export stops without writing a file.
-            ADD_S_TXT(s_TXT, s_FFF, S_NumRow, s_YYMM)
-            If s_TXT.Length = 0 Then Exit Sub
+            If ADD_S_TXT(s_TXT, s_FFF, S_NumRow, s_YYMM) Then Exit Sub
         Next
         If s_TXT.Length > 0 Then
             s_File_EXP = F_Dir(STAT.g_A_CNF, "EXPORT") + "\" + S_wild + "_" + s_YY + N_Char(s_MM) + ".TXT"
@@ -365,14 +367,15 @@ LABEL_VV_SUM_111:
             For j = 0 To sa1.GetUpperBound(0)
                 ' Token 0 is the row code, so a mismatch there means the rows are out of order
                 ' rather than a value change.
-                If sa2(j) <> sa1(j) Then
+                Dim s_Tok2 As String = If(j <= sa2.GetUpperBound(0), sa2(j), "")
+                If s_Tok2 <> sa1(j) Then
                     If j = 0 Then
                         DD = True
                         MsgBox("Нарушено чередование строк в архивном файле !!!", vbCritical, s_File)
                         GoTo ДАЛЕЕ_СТОП
                     Else
                         b_Same = False
-                        s_Err = s_Err + " " + sa1(j) + "/" + sa2(j)
+                        s_Err = s_Err + " " + sa1(j) + "/" + s_Tok2
                     End If
                 Else
                     If j > 0 Then s_Err = s_Err + " +"
