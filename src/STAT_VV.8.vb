@@ -18,8 +18,8 @@ Partial Public Class STAT_VV
                 s = s_Shif.Substring(s_Shif.LastIndexOf("-") + 1) : s = s.Trim : If s.Length > 0 AndAlso IsNumeric(s) Then A_AddS(a_Shif, s)
             End If
         Next : If IsNothing(a_Shif) Then s_Max = "001" : Return s_Max
-        ' The sort compares the values as text, not as numbers.
-        If a_Shif.Length > 1 Then Array.Sort(a_Shif)
+        ' The sort compares the values as numbers, not as text.
+        If a_Shif.Length > 1 Then Array.Sort(a_Shif, Function(x As String, y As String) CDbl(x).CompareTo(CDbl(y)))
         s_Max = a_Shif(a_Shif.Length - 1)
         s_Max = N_Char_(CInt(s_Max) + 1, 3)
         Return s_Max
@@ -262,8 +262,8 @@ Partial Public Class STAT_VV
         Dim i As Integer
         With Data_Grid
             ' If there is no current cell, the late-bound call throws. The error is swallowed, and
-            ' row 0 is refreshed instead.
-            Try : row_index = sender.currentcell.rowindex : Catch ex As Exception : End Try
+            ' no row is refreshed.
+            Try : row_index = sender.currentcell.rowindex : Catch ex As Exception : Exit Sub : End Try
             s_Cod = .Rows(row_index).HeaderCell.Value
             ' The values are re-read on each selection, so changes made elsewhere show up for the
             ' selected row.
