@@ -181,7 +181,7 @@ Partial Public Class STAT_VVOD
                 ss1 = UCase(aa(i2))
                 ' A near match compares ss with the start of the upper-cased entry, so ss must
                 ' already be upper case.
-                If ss1.Substring(0, Len(ss)) <> ss Then Continue For
+                If Len(ss1) < Len(ss) OrElse ss1.Substring(0, Len(ss)) <> ss Then Continue For
                 i1 = True : Exit For
             End If
             If aa(i2) = ss Then
@@ -332,6 +332,7 @@ Partial Public Class STAT_VVOD
                     End If
                     ss = ss_str.Substring(0, i_Kod - 1)
                     ss_str = Mid(ss_str, i_Kod + 1)
+                    iii = 1
                     ss_nn = ""
                     ss_link = STAT_Cod.NN(ss_str, ss_nn)
 
