@@ -40,7 +40,7 @@ Partial Public Class STAT_VVOD
                         s_Num = NN(s_Str, s_Temp)
                         ' VV numbers are 1-based. With three global references, VV3 takes aa(2)
                         ' and VV4 is rejected.
-                        If Val(s_Num) > UBound(aa) + 1 Then
+                        If Val(s_Num) < 1 Or Val(s_Num) > UBound(aa) + 1 Then
                             MsgBox("Недопустимое значение ссылки (" & s_Num & ") на глобальную виртуальную графу -> " & a1(i)(j)(0) & "=" & a1(i)(j)(1))
                             b_Err = True
                             Exit Do
@@ -183,7 +183,7 @@ Partial Public Class STAT_VVOD
                 Else
                     s_Info = ""
                     i_Grafa = Val(NN(s_Temp, s_Info))
-                    If i_Grafa = 0 And i_Type = 0 Then
+                    If i_Grafa = 0 Then
                         MsgBox("Нулевое значение номера графы в блоке определения точности вычислений")
                         Return True
                     End If
@@ -217,6 +217,11 @@ Partial Public Class STAT_VVOD
                                         Exit Do
                                     End If
                                 End If
+                                ' Steps over the NOT_CALC code lines (Add_Not_Calc takes ll ByVal).
+                                Do While ll < UBound(a_Str) AndAlso STAT_Cod.Is_Digit(a_Str(ll))
+                                    ll += 1
+                                Loop
+                                If STAT_Cod.Is_Digit(a_Str(ll)) Then Exit Do
                             End If
                         Else
                             ' Steps back so the caller's next step reads this non-numeric word as
@@ -260,7 +265,7 @@ Partial Public Class STAT_VVOD
             MsgBox("Не определен номер глобальной виртуальной ссылки !!!")
         Else
             s_VV = Trim(s_VV)
-            If s_VV.Substring(0, 1) = "=" Then
+            If s_VV.StartsWith("=") Then
                 s_VV = LTrim(Mid(s_VV, 2))
             End If
             If Len(s_VV) = 0 Then
@@ -322,6 +327,7 @@ Partial Public Class STAT_VVOD
                             Else
                                 s_Temp = s_Str.Substring(0, lii - 1)
                                 s_Str = Mid(s_Str, lii + 1)
+                                l_Poz = 1
                                 s_Info = ""
                                 Dim s As String
                                 s = NN(s_Str, s_Info)
@@ -457,7 +463,7 @@ Partial Public Class STAT_VVOD
         Dim lll_Len As Long
         Dim lll As Long
         lll_Len = UBound(aa)
-        If VarType(aa(0, 0)) = VariantType.Integer Then
+        If i_Poz = 0 Then
             For lll = 0 To lll_Len
                 aa(lll, 0) = iii
             Next
@@ -593,10 +599,9 @@ Partial Public Class STAT_VVOD
     End Sub
 
     Private Sub Menu_MoveRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Menu_MoveRight.Click
-        ' Both items are flipped together, so exactly one of them stays checked as long as exactly
-        ' one was checked to start with.
-        Menu_MoveRight.Checked = Not Menu_MoveRight.Checked
-        Menu_MoveDown.Checked = Not Menu_MoveDown.Checked
+        ' Move-right is checked and move-down cleared, so exactly one of them stays checked.
+        Menu_MoveRight.Checked = True
+        Menu_MoveDown.Checked = False
         ' The KEY_DOWN file in the EXPORT folder marks downward movement. Moving right removes it,
         ' and File.Delete does not fail when the file is already absent.
         Dim s_FileName As String = F_Dir(STAT.g_A_CNF, "EXPORT") & "\KEY_DOWN"
@@ -613,8 +618,8 @@ Partial Public Class STAT_VVOD
     End Sub
 
     Private Sub Menu_MoveDown_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Menu_MoveDown.Click
-        Menu_MoveRight.Checked = Not Menu_MoveRight.Checked
-        Menu_MoveDown.Checked = Not Menu_MoveDown.Checked
+        Menu_MoveRight.Checked = False
+        Menu_MoveDown.Checked = True
         Dim s_FileName As String = F_Dir(STAT.g_A_CNF, "EXPORT") & "\KEY_DOWN"
         Try
             ' File.Create returns an open stream. Disposing it releases the handle so the file can
