@@ -132,7 +132,7 @@ Partial Public Class STAT_VVOD
             ' When no space is left, ss holds only the last token, which is read by NN_Back only
             ' if it is the wanted one.
             If i = 0 Then
-                If ii <> i_Gr + 1 Then Exit For
+                If ii <> i_Gr + 1 Then f_DDD_ = "0" : Exit For
                 f_DDD_ = NN_Back(ss)
                 Exit For
             Else
@@ -151,26 +151,26 @@ Partial Public Class STAT_VVOD
 
         For ll = 0 To l_Len
 
-            If a_Str(ll).Substring(0, 3) = "DAT" Then
+            If Mid(a_Str(ll), 1, 3) = "DAT" Then
 
                 b_Error = Add_A_Formul(a_DD, a_Str, a_Formul, ll, l_Len, b_Empty_Formul, a_Link)
                 ' Add_A_Formul leaves ll on the last line it took, so the next pass starts after
                 ' the DAT block.
-                If b_Error Then Exit For Else Continue For
+                If b_Error Then Exit For Else b_Empty_Formul = False : Continue For
             End If
 
             '--- Добавление ссылки на вводимую таблицу ! ! !
-            If a_Str(ll).Substring(0, 2) = "VV" Then
+            If Mid(a_Str(ll), 1, 2) = "VV" Then
                 b_Error = Add_A_VV(a_Str, ll, l_Len, a_VV)
                 If b_Error Then Exit For
             End If
             '---- Добавление десятичных знаком + код ссылки
-            If a_Str(ll).Substring(0, 3) = "DEC" Then
+            If Mid(a_Str(ll), 1, 3) = "DEC" Then
                 b_Error = Add_A_DEC(a_Str, ll, l_Len, a_Dec, 0)
                 If b_Error Then Exit For
             End If
 
-            If a_Str(ll).Substring(0, 4) = "RANG" Then
+            If Mid(a_Str(ll), 1, 4) = "RANG" Then
                 ' The number after the keyword is passed on, and 1 is used when it is missing or
                 ' zero. "RANG3" gives 3, "RANG" gives 1. IND works the same way.
                 i_Decimal = Val(Mid(a_Str(ll), 5)) : i_Decimal = IIf(i_Decimal = 0, 1, i_Decimal)
@@ -178,27 +178,27 @@ Partial Public Class STAT_VVOD
                 If b_Error Then Exit For
             End If
 
-            If a_Str(ll).Substring(0, 3) = "IND" Then
+            If Mid(a_Str(ll), 1, 3) = "IND" Then
                 i_Decimal = Val(Mid(a_Str(ll), 4)) : i_Decimal = IIf(i_Decimal = 0, 1, i_Decimal)
                 b_Error = Add_A_DEC(a_Str, ll, l_Len, a_Ind, i_Decimal)
                 If b_Error Then Exit For
             End If
 
-            If a_Str(ll).Substring(0, 3) = "SUM" Then
+            If Mid(a_Str(ll), 1, 3) = "SUM" Then
                 b_Error = Add_A_Cod(a_Str, ll, l_Len, a_Summ, "SUMM")
                 If b_Error Then Exit For
             End If
 
-            If a_Str(ll).Substring(0, 3) = "MID" Then
+            If Mid(a_Str(ll), 1, 3) = "MID" Then
                 b_Error = Add_A_Cod(a_Str, ll, l_Len, a_Mid, "MID")
                 If b_Error Then Exit For
             End If
-            If a_Str(ll).Substring(0, 3) = "DEL" Then
+            If Mid(a_Str(ll), 1, 3) = "DEL" Then
                 b_Error = Add_A_Cod(a_Str, ll, l_Len, a_Del, "DEL")
                 If b_Error Then Exit For
             End If
 
-            If a_Str(ll).Substring(0, 4) = "SORT" Then
+            If Mid(a_Str(ll), 1, 4) = "SORT" Then
                 Dim s_Mess As String
                 ' A bare "SORT" means "+". Otherwise the text after the keyword is passed on.
                 If Trim(Len(a_Str(ll))) = 4 Then s_Mess = "+" Else s_Mess = Trim(Mid(a_Str(ll), 5))
@@ -246,7 +246,7 @@ Partial Public Class STAT_VVOD
             s_Str_I = a_Str(ll)
             ' A line that starts with "V" but is not "VV" is a V formula. It is gathered apart and
             ' merged into the numbered formulas after the loop.
-            If s_Str_I.Substring(0, 1) = "V" And Mid(s_Str_I, 2) <> "V" Then
+            If s_Str_I.Substring(0, 1) = "V" And Mid(s_Str_I, 2, 1) <> "V" Then
                 s_Str_V = Mid(s_Str_I, 2) : Add_A_Formul = Add_A_Formul_I(s_Str_V, a_Str, a_Formul_V, ll, l_Len, Add_V_Empty, Add_V_Error)
                 If Add_V_Error Or Add_A_Formul Then Exit Do Else Continue Do
             End If
