@@ -168,7 +168,7 @@ Partial Public Class STAT_VVOD
                                     End Try
                                 Next
 
-                                If d_Val <> 0 Then
+                                If d_Val <> 0 AndAlso Not b_Err Then
 
                                     o_Row = Data_DD.Rows(v - 1)
 
@@ -188,10 +188,10 @@ Partial Public Class STAT_VVOD
                                                 i_Dec = a_Dec(v - 1)(j)
                                                 If Value.IndexOf(",") >= 0 Then
                                                     s_ax = Value.Substring(0, Value.IndexOf(","))
-                                                    ' The fraction is padded with "000" and cut to i_Dec
+                                                    ' The fraction is padded with zeros and cut to i_Dec
                                                     ' digits. With 2 decimals, "3,5" becomes "3,50" and
                                                     ' "3,456" becomes "3,45".
-                                                    s_Cell = Value.Substring(Value.IndexOf(",") + 1) & "000"
+                                                    s_Cell = Value.Substring(Value.IndexOf(",") + 1).PadRight(i_Dec, "0"c)
                                                     s_Cell = s_Cell.Substring(0, i_Dec)
                                                     Value = s_ax & "," & s_Cell
                                                 Else
@@ -240,7 +240,7 @@ Partial Public Class STAT_VVOD
                     Next
                 Next
 
-                b_Err = Re_Calc(a_DD, a_Calc, a_N_Str)
+                b_Err = Re_Calc(a_DD, a_Calc, a_N_Str) Or b_Err
                 V_ReCalc(a_DD, a_Val)
 
             End If
@@ -517,7 +517,7 @@ Partial Public Class STAT_VVOD
 
                         If Not b_Err Then
                             If b_Inf Then
-                                MsgBox("Данные сохранены !!!", MsgBoxStyle.Critical, vbNullString)
+                                MsgBox("Данные сохранены !!!", MsgBoxStyle.Information, vbNullString)
                             End If
 
                         End If
