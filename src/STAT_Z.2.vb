@@ -111,7 +111,7 @@ Partial Public Class STAT_Z
                 A_Shb2_Pok(aaaa, aa, aa1, i)
             End If
         Next
-        If Not Pasp2_Save Then
+        If Not IsNothing(aaaa) AndAlso Not IsNothing(aa) Then
             Dim bbb As Boolean = Add_A2_Pasp(aaaa, aa, g_a_Pasp)
 
             If b_Save Then
@@ -124,6 +124,7 @@ Partial Public Class STAT_Z
             End If
         Else
             MsgBox("Запрос не сохранен !!!", MsgBoxStyle.Critical, "ОШИБКА !!!")
+            Pasp2_Save = True
         End If
     End Function
     ''' <summary>
