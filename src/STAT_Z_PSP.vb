@@ -20,11 +20,13 @@ Partial Public Class STAT_Z
             s_File = My.Computer.FileSystem.SpecialDirectories.Temp & _
                 "\" & s
             Try
-                IO.File.Create(s_File)
+                IO.File.Create(s_File, 1, IO.FileOptions.DeleteOnClose).Close()
             Catch ex As Exception
                 MsgBox("Недействительное имя файла !!!", MsgBoxStyle.Critical, s)
                 Write_Pasp = True
             End Try
+        Else
+            Write_Pasp = True
         End If
 
         If Not Write_Pasp Then
@@ -56,7 +58,7 @@ Partial Public Class STAT_Z
                 Lbl.Text = ""
                 Btn_Save.Text = "Сохранить"
                 Tree_View.Nodes.Clear()
-                Write_Pasp = F_Tree_Form(g_a_Form)
+                Write_Pasp = F_Tree_Form(g_a_Form) Or Write_Pasp
             Else
                 MsgBox("Ошибка записи в файл !!!", MsgBoxStyle.Critical, s)
             End If
