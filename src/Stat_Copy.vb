@@ -126,7 +126,13 @@ Public Class Stat_Copy
         Dim s_Item2 As String
 
         '*** Директорий
-        For Each s_Item1 In System.IO.Directory.GetDirectories(s_Dir)
+        Dim a_Dirs() As String = Nothing
+        Try
+            a_Dirs = System.IO.Directory.GetDirectories(s_Dir)
+        Catch ex As UnauthorizedAccessException
+            a_Dirs = New String() {}
+        End Try
+        For Each s_Item1 In a_Dirs
             i = s_Item1.LastIndexOfAny("\/".ToCharArray)
             ' Mid is 1-based, so i + 2 starts just after the last backslash: "C:\A\B" has i = 4
             ' and gives "B".
@@ -218,7 +224,7 @@ Public Class Stat_Copy
                     s_Dir1_Item = s_Dir1 & "\" & s_Item
                     s_Dir2_Item = s_Dir2 & "\" & s_Item
                     If Check_Box.CheckState <> CheckState.Unchecked Then
-                        ' Directory.Move fails when the destination exists, so an existing target
+                        ' MoveDirectory fails when the destination exists, so an existing target
                         ' folder is deleted first. A non-empty folder cannot be deleted this way,
                         ' and then the move is abandoned with a message.
                         If System.IO.Directory.Exists(s_Dir2_Item) Then
@@ -232,7 +238,7 @@ Public Class Stat_Copy
                         End If
                         If Not b_Else Then
                             Try
-                                System.IO.Directory.Move(s_Dir1_Item, s_Dir2_Item)
+                                My.Computer.FileSystem.MoveDirectory(s_Dir1_Item, s_Dir2_Item)
                             Catch ex As Exception
                                 MsgBox(s_Dir1_Item, MsgBoxStyle.Critical, "Ошибка при переносе директория !!!")
                                 b_Else = True
@@ -266,9 +272,9 @@ Public Class Stat_Copy
                         For i = 0 To a_Dir.GetUpperBound(0)
                             Dim s_File, s_Item1 As String
                             s_File = a_Dir(i)
-                            s_Item1 = s_File.Substring(s_File.LastIndexOf("."))
+                            s_Item1 = System.IO.Path.GetFileName(s_File)
                             Try
-                                System.IO.File.Copy(s_File, s_Dir2_Item & s_Item1, True)
+                                System.IO.File.Copy(s_File, s_Dir2 & "\" & s_Item1, True)
                             Catch ex As Exception
                                 MsgBox(s_File, MsgBoxStyle.Critical, "Ошибка при копировании файла !!!")
                                 b_Else = True
