@@ -44,7 +44,9 @@ Public Class Stat_Imp
                             If i_RRRR >= 0 Then
                                 ' Report nodes read "Name ( code )". Import_Node relies on this
                                 ' shape to cut the code back out of the text.
-                                s_Text = STAT.g_A_Reg(i_RRRR)(1) & " ( " & s_Text & " )"
+                                s_Text = CStr(STAT.g_A_Reg(i_RRRR)(1)).Replace("(", "").Replace(")", "") & " ( " & s_Text & " )"
+                            Else
+                                s_Text = s_Text & " ( " & s_Text & " )"
                             End If
 
                             ' Several tables can share one report, so each report gets a single
