@@ -796,6 +796,7 @@ Public Class Stat_Imp_All_Period
                             ' first. If deletion fails, the file stays in IMPORT.
                             System.IO.File.Delete(s_FileName_Archive)
                         Catch ex As Exception
+                            MsgBox(ex.Message, MsgBoxStyle.Critical, s_FileName_Archive)
                             Result = True
                         End Try
                     End If
@@ -803,6 +804,7 @@ Public Class Stat_Imp_All_Period
                         Try
                             System.IO.File.Move(s_FileName, s_FileName_Archive)
                         Catch ex As Exception
+                            MsgBox(ex.Message, MsgBoxStyle.Critical, s_FileName_Archive)
                             Result = True
                         End Try
                     End If
