@@ -516,7 +516,7 @@ Public Class Stat_Import
                 ReDim a_Perem_Lst(1)
                 a_Perem_Lst(0) = s_Cod
                 a_Perem_Lst(1) = a_Cod
-                STAT_Cod.A_AddOO(a_Perem, a_Perem_Lst)
+                a_Perem(i_Scan_Cod) = a_Perem_Lst
                 '
                 a_Perem(i_Scan_Cod)(1) = a_Cod
                 a_Imp(i_Scan_FFF)(1) = a_Perem
@@ -787,11 +787,8 @@ Public Class Stat_Import
                                 s_Cod_Lst = ""
                                 Do
                                     s_Cod_Lst = STAT_Cod.F_Str(s_Txt_Tmp, vbCrLf, s_Txt_Tmp)
-                                    ' Each line is stored before it is checked; the line that
-                                    ' empties the remainder is stored without the column check.
+                                    ' Each line is stored before it is checked.
                                     STAT_Cod.A_AddS(s_DD_Lst, s_Cod_Lst)
-                                    '
-                                    If s_Txt_Tmp.Length = 0 Then Exit Do
                                     '
                                     s_Col = s_Cod_Lst.Split(" "c)
                                     ' A line needs one more space-separated field than s_Line has
@@ -799,8 +796,11 @@ Public Class Stat_Import
                                     If s_Col.GetUpperBound(0) <> s_Line.GetUpperBound(0) + 1 Then
                                         AADD_A_Imp(a_Imp, s_Inf_Num_Col, ss & " - " & s_Cod_Lst)
                                         b_Fl = True
+                                        s_Txt_Tmp = ""
                                         Exit Do
                                     End If
+                                    '
+                                    If s_Txt_Tmp.Length = 0 Then Exit Do
                                     '
                                 Loop
                                 '
