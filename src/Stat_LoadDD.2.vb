@@ -36,15 +36,16 @@ Partial Public Class Stat_LoadDD
         Dim i As Integer : Dim j As Integer : Dim s As Integer = s_File.LastIndexOf(".") : Dim S_Name As String
         ' With b_New, the sheet number is the single character just before the extension ("X5.txt"
         ' gives "5"). Otherwise it is everything after the last dot ("X.12" gives "12").
-        If b_New = True Then : S_Name = s_File.Substring(0, s) : s = s_File.LastIndexOf(".")
-            If s = -1 Then : MsgBox("Не выделен номер листа !!!", MsgBoxStyle.Critical, s_File) : XLS_A_Cnv = True : Else : S_Name = S_Name.Substring(s - 1) : End If : Else : S_Name = s_File.Substring(s + 1)
+        If b_New = True Then : s = s_File.LastIndexOf(".")
+            If s = -1 Then : MsgBox("Не выделен номер листа !!!", MsgBoxStyle.Critical, s_File) : XLS_A_Cnv = True : Else : S_Name = s_File.Substring(0, s) : S_Name = S_Name.Substring(s - 1) : End If : Else : S_Name = s_File.Substring(s + 1)
         End If
-        If IsNumeric(S_Name) = False Then : MsgBox("Нечисловое значение номера листа !!!", MsgBoxStyle.Critical, s_File) : XLS_A_Cnv = True : End If
+        If XLS_A_Cnv = False AndAlso IsNumeric(S_Name) = False Then : MsgBox("Нечисловое значение номера листа !!!", MsgBoxStyle.Critical, s_File) : XLS_A_Cnv = True : End If
         If XLS_A_Cnv = False Then
             Dim n As Integer : n = S_Name : S_Name = System.IO.File.ReadAllText(s_File, System.Text.Encoding.Default).Trim.ToUpper() & vbCrLf : S_Name = STAT_Cod.Del_All_(S_Name) : Dim b_Start As Char
             ' Leading characters are skipped up to the first letter, so the mapping must start
             ' with a cell reference.
-            While True : b_Start = S_Name.Substring(0, 1) : If Char.IsLetter(b_Start) = True Then : Exit While : Else : S_Name = S_Name.Substring(1) : End If : End While
+            While True : If S_Name.Length = 0 Then : MsgBox("Нет ссылок на ячейки !!!", MsgBoxStyle.Critical, s_File) : XLS_A_Cnv = True : Exit Function : End If
+                b_Start = S_Name.Substring(0, 1) : If Char.IsLetter(b_Start) = True Then : Exit While : Else : S_Name = S_Name.Substring(1) : End If : End While
             Dim a_S() As String = Nothing : Call STAT_Cod.Txt_Split(a_S, S_Name, vbCrLf) : Dim a_Cnv_() As String : Dim a_Lst() As Object = Nothing : Dim a_Txt() As Object = Nothing : Dim a_T() As String
             For j = 0 To a_S.GetUpperBound(0)
                 ' A blank line closes a group of references. Each non-blank line is split on
@@ -76,7 +77,7 @@ Partial Public Class Stat_LoadDD
 
     Private Function DD_Read(ByRef s_DD As String, ByVal s_File As String, ByVal a_SG() As Object, ByVal s_Str As String, ByVal s_Gr As String) As Boolean
 
-        Dim s_Txt As String : s_Txt = System.IO.File.ReadAllText(s_File).Trim : If s_Txt.Length = 0 Then : MsgBox("Разрушен файл данных !!!", MsgBoxStyle.Critical, s_File) : Exit Function
+        Dim s_Txt As String : s_Txt = System.IO.File.ReadAllText(s_File).Trim : If s_Txt.Length = 0 Then : MsgBox("Разрушен файл данных !!!", MsgBoxStyle.Critical, s_File) : DD_Read = True : Exit Function
         End If : Dim a_S() As String = a_SG(0) : Dim a_G() As String = a_SG(1) : s_Txt = STAT_Cod.Del_All(s_Txt) & vbCr : Dim s_L() As String = Nothing : Call STAT_Cod.Txt_Split(s_L, s_Txt, vbCrLf) : Dim a_DD() As String : Dim i As Integer
         For i = 0 To s_L.GetUpperBound(0)
             ' Only lines starting with a digit are data rows. Token 0 is the row number, so column
@@ -118,7 +119,7 @@ Partial Public Class Stat_LoadDD
 
         Dim i As Integer : Dim j As Integer : Dim s_T As String : Dim s_H As String : Dim Sr() As String = Nothing : Dim b_S As Boolean : Dim b_G As Boolean
         For i = 0 To a_Txt.GetUpperBound(0)
-            s_T = a_Txt(i) : If s_T.Substring(0, 2) = "//" Then
+            s_T = a_Txt(i) : If s_T.StartsWith("//") Then
                 Sr = Nothing : Call STAT_Cod.Txt_Split(Sr, s_T, vbCrLf) : b_S = False : b_G = False
                 For j = 0 To Sr.GetUpperBound(0)
                     s_H = Sr(j)
