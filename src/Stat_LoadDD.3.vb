@@ -17,7 +17,7 @@ Partial Public Class Stat_LoadDD
             s_Line = a_Txt(i_S)
             ' Lines must have at least two characters. Only comment lines starting with // are
             ' rewritten.
-            If s_Line.Substring(0, 2) = "//" Then
+            If s_Line.StartsWith("//") Then
                 If (s_Line.IndexOf("SUMM_S") >= 0 Or s_Line.IndexOf("SUMM_G") >= 0) Then
                     a_Str = Nothing : Txt_Split(a_Str, s_Line, vbCrLf)
                     For i_N = 0 To a_Str.GetUpperBound(0)
@@ -71,9 +71,9 @@ Partial Public Class Stat_LoadDD
         ElseIf i2 = 0 Then
             ' "Конечная позиция суммарного диапазона = 0"
             MsgBox("Конечная позиция суммарного диапазона = 0 !!!", MsgBoxStyle.Critical, s_Formul) : b_Err = True
-        ElseIf i1 = 0 Then
-            ' "Конечная позиция суммарного диапазона = 0"
-            MsgBox("Конечная позиция суммарного диапазона = 0 !!!", MsgBoxStyle.Critical, s_Formul) : b_Err = True
+        ElseIf i2 > i_N Then
+            ' "Конечная позиция суммарного диапазона > количества строк"
+            MsgBox("Конечная позиция суммарного диапазона > количества строк !!!", MsgBoxStyle.Critical, s_Formul) : b_Err = True
         ElseIf i_NN > i_C Then
             ' "Номер графы больше допустимого значения"
             MsgBox("Номер графы больше допустимого значения !!!", _
@@ -102,9 +102,9 @@ Partial Public Class Stat_LoadDD
         ElseIf i2 = 0 Then
             ' "Конечная позиция суммарного диапазона = 0"
             MsgBox("Конечная позиция суммарного диапазона = 0 !!!", MsgBoxStyle.Critical, s_Formul) : b_Err = True
-        ElseIf i1 = 0 Then
-            ' "Конечная позиция суммарного диапазона = 0"
-            MsgBox("Конечная позиция суммарного диапазона = 0 !!!", MsgBoxStyle.Critical, s_Formul) : b_Err = True
+        ElseIf i2 > i_C Then
+            ' "Конечная позиция суммарного диапазона > количества граф"
+            MsgBox("Конечная позиция суммарного диапазона > количества граф !!!", MsgBoxStyle.Critical, s_Formul) : b_Err = True
         ElseIf i_NN > i_N Then
             ' "Номер строки больше допустимого значения"
             MsgBox("Номер строки больше допустимого значения !!!", _
@@ -341,7 +341,7 @@ Partial Public Class Stat_LoadDD
             a_Equal = Nothing : a_Equal_I = Nothing
         End If
         ' True only when at least one part was compared and no part differed.
-        Is_Equal = b_Err
+        Is_Equal = b_Err And Not c_Err
     End Function
     Private Function Is_Absent(ByVal s_Cod As String, ByVal s_FFF As String, ByVal s_YYMM As String, ByRef o_Node As TreeNode) As Boolean
         Dim c_Res As Boolean = False, s_Path As String, i_Step As Integer = 1
