@@ -37,7 +37,7 @@ Partial Public Class Stat_LoadDD
             Try
                 ' b_Value picks the raw cell value. Otherwise the displayed text is used.
                 If b_Value = True Then
-                    s_Val = o_Sheet.Range(s_Ref).value().ToString
+                    s_Val = If(o_Sheet.Range(s_Ref).value(), 0).ToString
                 Else
                     s_Val = o_Sheet.Range(s_Ref).Text
                 End If
@@ -162,9 +162,9 @@ Partial Public Class Stat_LoadDD
                 If s_Temp.Length > 0 Then
                     If s_Temp.Length > 2 Then
                         If Not s_Temp.Substring(0, 2) = "//" Then
-                            ' A block fails when its colon is first or lies past index 7. "A12:
-                            ' ..." passes, with the colon at index 3.
-                            If s_Temp.IndexOf(":") = 0 Or s_Temp.IndexOf(":") > 7 Then
+                            ' A block fails when it has no colon, its colon is first or it lies
+                            ' past index 7. "A12: ..." passes, with the colon at index 3.
+                            If s_Temp.IndexOf(":") < 1 Or s_Temp.IndexOf(":") > 7 Then
                                 MsgBox("В блоке логического контроля отсутствует описание проверки !!!", MsgBoxStyle.Critical, s_Temp)
                                 Return_Err = True
                                 Exit For
