@@ -370,7 +370,7 @@ Partial Public Class Stat_LoadDD
                         sT_Cod = F_Str(s_File, "_", sT_File)
                         c_Txt = sT_File.Split(".")
 
-                        If a_Txt.Length > 0 Then
+                        If c_Txt.Length > 1 Then
                             sT = c_Txt(1)
                             ' Only a positive two-digit number counts, so "00" and "5" never
                             ' match. AndAlso keeps CInt from running on text that is not numeric.
@@ -471,7 +471,7 @@ Partial Public Class Stat_LoadDD
 
                                 s = a_Txt(i).Trim
                                 If s.Length > 0 Then
-                                    If s.Substring(0, 2) = "//" Then
+                                    If s.StartsWith("//") Then
                                         ' -- блоки формул
                                         ' ПЕРВЫЙ ТЕСТ
                                         If s.IndexOf("OLD(") > 0 Then
