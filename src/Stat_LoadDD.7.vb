@@ -36,7 +36,7 @@ Partial Class Stat_LoadDD
         For i = 0 To a_F1.GetUpperBound(0)
             ' Rows match by exact text or by integer value, so "01" and "1" select the same row.
             ' The first match wins.
-            If (a_F1(i)(0) = s_RR_I) Or (Int(a_F1(i)(0)) = Int(s_RR_I)) Then
+            If (a_F1(i)(0) = s_RR_I) OrElse ((s_RR_I.Length > 0) AndAlso (Int(a_F1(i)(0)) = Int(s_RR_I))) Then
                 a_Row = a_F1(i)(1)
                 a_F2 = a_F1(i)(2)
                 Exit For
@@ -353,7 +353,7 @@ Partial Class Stat_LoadDD
         a_F2 = Nothing
         a_Row = Nothing
         For i = 0 To a_F1.GetUpperBound(0)
-            If (a_F1(i)(0) = s_RR_I) Or (Int(a_F1(i)(0)) = Int(s_RR_I)) Then
+            If (a_F1(i)(0) = s_RR_I) OrElse ((s_RR_I.Length > 0) AndAlso (Int(a_F1(i)(0)) = Int(s_RR_I))) Then
                 a_Row = a_F1(i)(1)
                 a_F2 = a_F1(i)(2)
                 Exit For
@@ -563,7 +563,7 @@ Partial Class Stat_LoadDD
                                           "остаток_ПР_ГОДА", s_YYMM_Form_Proh)
                         s_TXT_Row = s_TXT_Row.Replace(s_OLD_str_FFF, s_OLD_str_FFF_Future)
                         s_TXT = s_TXT_Row
-                    Else
+                    ElseIf s_OLD_str_FFF_Future.Length > 0 Then
                         FF_Found = STAT_Cod.Found_BasePer(a_Form, CStr(CInt(s_YYYY) - 1), "12", s_OLD_str_FFF_Future.Substring(0, 3), s_YYMM_Form_Proh)
                         If FF_Found Then
                             ' The selector puts the mirrored row number before the form code, the
