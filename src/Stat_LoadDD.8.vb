@@ -192,7 +192,7 @@ Partial Public Class Stat_LoadDD
         ' s_Per is taken from characters 3-4 of the header in a_Sel(5) and becomes part of the
         ' .ALT file name.
         s_RR = a_Sel(0) : s_Zag = a_Sel(5) : s_Form = "" : s_Per = s_Zag : s_MM_PP = "" : s_YY_PP = "" : s_YYYY_PP = ""
-        If s_Zag.Length > 2 Then
+        If s_Zag.Length > 4 Then
             s_Per = s_Zag.Substring(3, 2)
         End If
         ' The form is the one of the entry's data folder (a_Sel(2) ends in DAT_YYMM.FFF), the
@@ -330,6 +330,7 @@ Partial Public Class Stat_LoadDD
                                     s_File_NEW = s_Path_NEW & "\" & s_Cod & "." & a_Temp(5)
                                     If System.IO.File.Exists(s_File_NEW) Then
                                         b_Err = DD_Read(s_DD, s_File_NEW, a_Temp(1), s_Site_NEW, s_Graf_NEW)
+                                        If b_Err Then Exit Do
                                     Else
                                         ' A missing linked file is not treated as an error. b_Err
                                         ' stays False, so the formula becomes empty while the
