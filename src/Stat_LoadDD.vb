@@ -463,7 +463,7 @@ Partial Public Class Stat_LoadDD
         ' before any G line.
         For i = 0 To a_Txt.GetUpperBound(0)
             s_Txt = a_Txt(i)
-            If s_Txt.Substring(0, 2) = "//" Then
+            If s_Txt.StartsWith("//") Then
                 a_Str = Nothing
                 Call STAT_Cod.Txt_Split(a_Str, s_Txt, vbCrLf)
                 For k = 0 To a_Str.GetUpperBound(0)
@@ -492,6 +492,9 @@ Partial Public Class Stat_LoadDD
                         End If
                     End If
                 Next k
+                If b_Err Then
+                    Exit For
+                End If
             End If
         Next i
 
@@ -593,8 +596,7 @@ Partial Public Class Stat_LoadDD
             End Try
         End If
 
-        ' A directory that cannot be created only shows a message. The result stays False, and
-        ' only XLS_Write_DD_ can set it.
+        ' A directory that cannot be created shows a message and sets the result to True.
         If IO.Directory.Exists(s_Dir) Then
             s_Dir = s_Dir & "\DAT_" & s_YY & s_MM & "." & s_FFF
             If Not IO.Directory.Exists(s_Dir) Then
@@ -609,9 +611,11 @@ Partial Public Class Stat_LoadDD
                 b_Err = XLS_Write_DD_(a_DD, s_Cod, s_FFF, s_YY, s_MM, s_Dir, a_True)
             Else
                 MsgBox("Не найден директорий !!!", MsgBoxStyle.Critical, s_Dir)
+                b_Err = True
             End If
         Else
             MsgBox("Не найден директорий !!!", MsgBoxStyle.Critical, s_Dir)
+            b_Err = True
         End If
 
         Return b_Err
