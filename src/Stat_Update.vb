@@ -86,7 +86,13 @@ Public Class Stat_Update
                 Dim s_Dir_Form As String
                 Dim i_Pzs As Integer
                 Dim i_Dir As Integer
-                For Each s_Dir_Form In System.IO.Directory.GetDirectories(s_Dir)
+                Dim a_Dirs() As String = Nothing
+                Try
+                    a_Dirs = System.IO.Directory.GetDirectories(s_Dir)
+                Catch ex As UnauthorizedAccessException
+                    a_Dirs = New String() {}
+                End Try
+                For Each s_Dir_Form In a_Dirs
                     ' Mid is 1-based, so +2 skips the backslash and takes the folder name.
                     i_Pzs = s_Dir_Form.LastIndexOfAny("\/".ToCharArray) : s_AD2 = Mid(s_Dir_Form, i_Pzs + 2)
                     ' Folders for which Node_Exist returns True are not added again.
@@ -209,10 +215,11 @@ Public Class Stat_Update
                                         My.Computer.FileSystem.CopyDirectory(s_Dir_Form, _
                                         s_Dir_Form & " - " & STAT_Calc.F_Now())
                                     Catch ex As Exception
-                                        ' A failed backup only shows a message; the package copy
-                                        ' below still runs.
+                                        ' A failed backup shows a message and the package copy
+                                        ' below is not run.
                                         MsgBox(s_Dir_Form, MsgBoxStyle.Critical, _
                                         "Ошибка при создании резервной копии директория с настройками !!!")
+                                        Return b_Out
                                     End Try : End If
                                 ' --------------------------------------------------------
                                 Try
@@ -220,6 +227,9 @@ Public Class Stat_Update
                                     ' only in the target are kept.
                                     My.Computer.FileSystem.CopyDirectory(CStr(o_Node.Tag), _
                                     s_Dir_Form, True)
+                                    o_Node.ForeColor = Color.DarkRed
+                                    STAT.g_A_Form = Nothing
+                                    STAT_Cod.F_A_Form(STAT.g_A_CNF, STAT.g_A_Form, STAT.g_Dir_Form)
                                     MsgBox(o_Node.Tag, MsgBoxStyle.Information, _
                                     "Настройки скопированы !!!")
                                 Catch ex As Exception
