@@ -271,6 +271,7 @@ Partial Module STAT_Calc
             End If
         Else
             MsgBox("Отсутствует файл" & vbCrLf & vbCrLf & s_File_XLS, MsgBoxStyle.Critical, "Запрос не выполняется !!!")
+            rzlt = True
         End If
 
 
@@ -302,15 +303,15 @@ Partial Module STAT_Calc
         ' The used-range row count is taken as the last row number. This is only correct when the
         ' used range starts at row 1.
         i_Row_End = o_Range1.rows.count
-        ' Chr(64 + n) is a column letter only for n from 1 to 26, so 2 * i_Col_End must not be
-        ' more than 26.
+        ' Chr(64 + n) is a column letter only for n from 1 to 26, so i_Col_End must not be more
+        ' than 26.
         Dim s_End As String = Chr(64 + i_Col_End) & CStr(i_Row_End)
 
         o_Range1 = o_Sheet.range(s_Start, s_End)
         i_Step_row = 1
         s_Start = "A" & CStr(i_Row_Start)
-        s_Start = Chr(64 + i_Col_End + 1) & CStr(i_Row_Start)
-        s_End = Chr(64 + 2 * i_Col_End) & CStr(i_Row_End)
+        s_Start = F_Col_Name(i_Col_End + 1) & CStr(i_Row_Start)
+        s_End = F_Col_Name(2 * i_Col_End) & CStr(i_Row_End)
 
         o_Range = o_Sheet.range(s_Start, s_End)
         ' A copy of the unfilled block is kept to the right of it. Later years copy this clean
@@ -378,7 +379,7 @@ Partial Module STAT_Calc
 
         rzlt = Сopy_DOC(s_File)
         If rzlt Then
-
+            o_Word.Quit()
         Else
             o_Word.Visible = True
             o_doc = o_Word.Documents.Open(s_File)

@@ -93,8 +93,8 @@ Partial Module STAT_Calc
 
         ' The block is placed i_Multy widths to the right. For example, B..D (i_Graf 3) with
         ' i_Multy 2 lands on H..J.
-        s_Address = Chr(64 + i_Col_Start + i_Multy * i_Graf) & "1"
-        s_Address1 = Chr(64 + i_Col_End + i_Multy * i_Graf) & i_Row_End
+        s_Address = F_Col_Name(i_Col_Start + i_Multy * i_Graf) & "1"
+        s_Address1 = F_Col_Name(i_Col_End + i_Multy * i_Graf) & i_Row_End
         o_Range = o_Sheet.range(s_Address, s_Address1)
 
         o_Range1.copy(o_Range)
@@ -119,8 +119,8 @@ Partial Module STAT_Calc
         Dim s_Address As String
         Dim s_Address1 As String
 
-        s_Address = Chr(64 + i_Col_Start + (i_Step - 1) * i_Graf) & "1"
-        s_Address1 = Chr(64 + i_Col_End + (i_Step - 1) * i_Graf) & i_Row_End
+        s_Address = F_Col_Name(i_Col_Start + (i_Step - 1) * i_Graf) & "1"
+        s_Address1 = F_Col_Name(i_Col_End + (i_Step - 1) * i_Graf) & i_Row_End
         ' This writes back into the year box, so each call goes one year back from the previous one.
         STAT.Text_YYYY.Text = CInt(STAT.Text_YYYY.Text) - 1
         o_Range2 = o_Sheet.range(s_Address, s_Address1)
