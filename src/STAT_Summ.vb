@@ -723,7 +723,7 @@ Public Class STAT_Summ
                                             ' count: with 3 sections, files of sections 1 to 3 are
                                             ' summed and a file of section 4 is skipped without a
                                             ' message.
-                                            If i_COD <= a_DD.GetUpperBound(0) Then
+                                            If i_COD >= 1 AndAlso i_COD <= a_DD.GetUpperBound(0) Then
                                                 a_DAT = a_DD(i_COD - 1)
                                                 ' a_DAT refers to the same array held in a_DD, so
                                                 ' the additions made by Add_DD land in the matrix
