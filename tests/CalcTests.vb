@@ -237,6 +237,8 @@ Public Class CalcTests
     <Fact>
     Public Sub FormulaRulesLinksShiftsIfDecRangSortAndDivisionByZero()
         Dim dir = TestEnv.Prepare("calc")
+        ' Ranks of a DEC 6 column whose values have fewer decimals (27,5).
+        File.WriteAllText(Path.Combine(dir, "PASP", "Ранг.PSP"), "1: 001 01" & vbCrLf & "DAT" & vbCrLf & "1= 1\1\1/4" & vbCrLf & "2= 0" & vbCrLf & "DEC" & vbCrLf & "1 6" & vbCrLf & "RANG" & vbCrLf & "1 2" & vbCrLf)
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           Run(main, "Правила")
@@ -251,6 +253,10 @@ Public Class CalcTests
                           Assert.Equal(3, t.Count)
                           Assert.Equal({"Центральный район", "130", "10", "3", "2"}, t(1))
                           Assert.Equal({"Южный район", "390", "30", "", "1"}, t(2))
+
+                          Run(main, "Ранг")
+                          t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
+                          Assert.Equal({"Центральный район", "27,5000", "1"}, t(2))
                           Assert.Empty(TestEnv.Messages)
                       End Sub)
     End Sub

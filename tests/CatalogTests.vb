@@ -132,9 +132,12 @@ Public Class CatalogTests
         Assert.Equal({"1 ЦЕНТРАЛЬНЫЙ РАЙОН", "2 СЕВЕРНЫЙ РАЙОН"}, lines.Take(2).ToArray())
     End Sub
 
-    <Fact>
-    Public Sub PastYearClassifierShowsItsSummationAlgorithm()
-        TestEnv.Prepare("catalog")
+    <Theory>
+    <InlineData("99:" & vbCrLf & " 1" & vbCrLf & " 2" & vbCrLf, "Центральный район=+|Северный район=+|Всего по области=S")>
+    <InlineData("98:" & vbCrLf & " 1" & vbCrLf & " 2" & vbCrLf, "Центральный район=+|Северный район=+|Всего по области=-")>
+    Public Sub PastYearClassifierShowsItsSummationAlgorithm(summ As String, expected As String)
+        ' The second SUMM.TXT totals into 98, a code this year's classifier lacks.
+        File.WriteAllText(Path.Combine(TestEnv.Prepare("catalog"), "SHIF", "2023_12", "SUMM.TXT"), summ)
         Dim caption = "", codes = "", alg = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
@@ -153,7 +156,7 @@ Public Class CatalogTests
                       End Sub)
         Assert.EndsWith("2023_12\SHIF.TXT", caption)
         Assert.StartsWith("1|2 (5)|99", codes)
-        Assert.StartsWith("Центральный район=+|Северный район=+|Всего по области=S", alg)
+        Assert.StartsWith(expected, alg)
     End Sub
 
     <Fact>

@@ -206,13 +206,17 @@ Public Class EntryTests
         Dim dir = TestEnv.Prepare("entry")
         Dim dat = Path.Combine(dir, "DAT", "DAT_2412.001")
         CopyToJanuary(dir)
+        File.WriteAllText(Path.Combine(dir, "DAT", "DAT_2501.001", "3.01"), File.ReadAllText(Path.Combine(dat, "3.01")).Replace(" 24 12 ", " 25 01 ").Replace("3 83 ", "3 84 "))
         TestEnv.RunUi(Sub()
                           Dim vv = OpenInJanuary()
+                          ' Every unit ticked in STAT_VV is checked, not only the first.
+                          vv.Data_Grid.Rows(3).Cells(0).Value = True
                           TestCalls.WhenShown("Form_LOG_ALL", Sub(f) CType(f, Form_LOG_ALL).Button_LOG_ALL.PerformClick())
                           vv.Menu_LOG_ALL.PerformClick()
                           Done("Form_LOG_ALL")
                       End Sub)
         Assert.StartsWith("PR_??", TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01")))
+        Assert.StartsWith("PR_??", TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "3.01")))
         Assert.StartsWith("PR_!!", TestEnv.ReadText(Path.Combine(dat, "2.01")))
         ' With MAIL_OUT, an interactive check mails no protocol (there is no address).
         Assert.Empty(TestEnv.Messages)
@@ -330,12 +334,15 @@ Public Class EntryTests
         TestEnv.RunUi(Sub()
                           Dim vv = OpenVV()
                           vv.Menu_Arch.PerformClick()
-                          File.WriteAllText(live, before.Replace("1 5 6", "1 5 7"))
+                          ' A row longer in the live copy than in the archive is compared too.
+                          File.WriteAllText(live, before.Replace("1 5 6", "1 5 7").Replace("2 7 8", "2 7 8 9"))
                           vv.Menu_Arch_V.PerformClick()
                           vv.Data_Grid.Rows(2).Cells(0).Value = True
                           vv.menu_Восстановление.PerformClick()
                       End Sub)
-        Assert.Contains("<td>7/6</td>", TestEnv.ReadText(Path.Combine(dir, "TEMP", "001 - ЧИСЛЕННОСТЬ И ЗАНЯТОСТЬ.HTM")))
+        Dim page = TestEnv.ReadText(Path.Combine(dir, "TEMP", "001 - ЧИСЛЕННОСТЬ И ЗАНЯТОСТЬ.HTM"))
+        Assert.Contains("<td>7/6</td>", page)
+        Assert.Contains("<td>9/</td>", page)
         Assert.Equal(before, File.ReadAllText(live))
         Assert.Contains(TestEnv.Messages, Function(m) m.Contains("Данные восстановлены"))
     End Sub

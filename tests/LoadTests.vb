@@ -71,6 +71,14 @@ Public Class LoadTests
     End Sub
 
     <Fact>
+    Public Sub SumOfRowsPastTheLastIsReported()
+        Dim dir = TestEnv.Prepare("load")
+        File.AppendAllText(Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.LOG"), "// ВСЕ" & vbCrLf & "SUMM_S(1,3,1) >= 0" & vbCrLf & "// ЛИШНЯЯ" & vbCrLf & "SUMM_S(1,4,1) >= 0" & vbCrLf)
+        Menu("Menu_Load_1_Click", "Stat_LoadDD", Sub(f) Open(CType(f, Stat_LoadDD).Tree_View, "1_001_2412"))
+        Assert.Equal({"SUMM_S(1,4,1) >= 0: Конечная позиция суммарного диапазона > количества строк !!!"}, TestEnv.Messages)
+    End Sub
+
+    <Fact>
     Public Sub RejectedFilesAreNotLoaded()
         Dim dir = TestEnv.Prepare("load")
         Menu("Menu_Load_1_Click", "Stat_LoadDD", Sub(f)
