@@ -1,7 +1,7 @@
 Imports WindowsApplication1
 
 ''' <summary>
-''' Catalogue, classifier and service dialogs (J17-J20, J23, J33, J34, J36, J37, J39), each opened
+''' Catalogue, classifier and service dialogs, each opened
 ''' from the main window's menu on tests/data/catalog.
 ''' </summary>
 Public Class CatalogTests

@@ -389,7 +389,7 @@ Public Class EntryTests
                      TestEnv.ReadText(Path.Combine(dir, "DAT", "DAT_2501.001", "1.01")))
     End Sub
 
-    ''' <summary>J40: column 2 of section 01 for all units; a unit whose file lacks the row shows it empty;
+    ''' <summary>Column 2 of section 01 for all units; a unit whose file lacks the row shows it empty;
     ''' Сохранить и выйти writes the ticked units (a new file gets a PR_ line).</summary>
     <Fact>
     Public Sub OneColumnForAllUnits()

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports WindowsApplication1
 
 ''' <summary>
-''' Export (J30, J31), summation (J32), summators (J21) and unit deletion (J38) on tests/data/export:
+''' Export, summation, summators and unit deletion on tests/data/export:
 ''' DAT\DAT_2412.001 holds form 001 reports of units 1 and 2 (sections 01 and 02) and of unit 3
 ''' (section 01 only, all zeros); config/SHIF/SUMM2.TXT sums 1, 2, 3 into 99.
 ''' A report file DAT\DAT_YYMM.FFF\&lt;code&gt;.NN (NN the section) is CRLF text: a status line
