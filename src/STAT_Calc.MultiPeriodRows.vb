@@ -377,7 +377,7 @@ Partial Module STAT_Calc
 
         o_Word = CreateObject("Word.Application")
 
-        rzlt = Сopy_DOC(s_File)
+        rzlt = Copy_DOC(s_File)
         If rzlt Then
             o_Word.Quit()
         Else

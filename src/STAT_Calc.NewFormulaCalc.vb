@@ -9,18 +9,18 @@ Partial Module STAT_Calc
         Dim b_Err As Boolean = False
 
         Dim ii, j, k, l, N As Integer
-        Dim O000, OO0 As Object
+        Dim o_Book, o_Sheet As Object
 
         Dim s As String
         Dim a_D() As Object
 
-        OO0 = Nothing
+        o_Sheet = Nothing
 
         Dim o_Xlp As Object, o_Ap As Object
         Dim o_Area As Object, o_Cel As Object
         Dim s_Form As String
 
-        O000 = Nothing
+        o_Book = Nothing
         o_Xlp = Nothing
         o_Cel = Nothing
         o_Ap = Nothing
@@ -28,11 +28,11 @@ Partial Module STAT_Calc
         o_Ap = CreateObject("Excel.Application")
         a_D = Nothing
         s = Nothing
-        b_Err = Open_Sheet(s_File, o_Ap, O000, OO0)
+        b_Err = Open_Sheet(s_File, o_Ap, o_Book, o_Sheet)
         If b_Err Then o_Ap.Quit()
         If Not b_Err Then
 
-            With OO0
+            With o_Sheet
 
                 If Not In_A_Cnf(STAT.g_A_CNF, "NOT_RENAME_LIST", "STAT_WIN") Then
                     ' Excel limits sheet names to 31 characters, so longer region names are cut to
@@ -128,8 +128,8 @@ Partial Module STAT_Calc
                 End Try
             Else
                 Try
-                    O000.Save()
-                    If b_LINK_Xls Then O000.close()
+                    o_Book.Save()
+                    If b_LINK_Xls Then o_Book.close()
                 Catch ex As Exception
                     b_Err = True
                     MsgBox(s_File, 16, "Ошибка при сохранении рабочей книги !!!")

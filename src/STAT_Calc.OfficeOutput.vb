@@ -31,7 +31,7 @@ Partial Module STAT_Calc
 
 
         o_Word = CreateObject("Word.Application")
-        b_Err = Сopy_DOC(s_File)
+        b_Err = Copy_DOC(s_File)
 
         If b_Err = True Then o_Word.Quit()
         If b_Err = False Then

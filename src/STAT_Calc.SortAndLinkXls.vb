@@ -374,7 +374,7 @@ Partial Module STAT_Calc
             End If
         End If
     End Function
-    Private Function Сopy_DOC(ByRef s_File As String) As Boolean
+    Private Function Copy_DOC(ByRef s_File As String) As Boolean
         Dim s_Dir As String = F_Dir(My.Forms.STAT.g_A_CNF, "EXPORT")
         If s_Dir.Length > 0 Then
             ' The copy keeps the file name and overwrites any existing file, and s_File then
@@ -386,7 +386,7 @@ Partial Module STAT_Calc
                 s_File = s_File_New
             Catch ex As Exception
                 MsgBox(s_File, vbCritical, "Ошибка при копировании образа запроса !!!")
-                Сopy_DOC = True
+                Copy_DOC = True
             End Try
         End If
     End Function

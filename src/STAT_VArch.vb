@@ -15,7 +15,7 @@ Public Class STAT_VArch
         Combo_Box.Text = ""
         Combo_Box.Items.Clear()
 
-        Dim über, i As Integer
+        Dim i_Dash, i As Integer
         Dim sDir_Data, sFile_data As String
 
         ' Label1.Text must hold the full path and file-name prefix of the report, with at least
@@ -32,11 +32,11 @@ Public Class STAT_VArch
         ' GetFiles returned.
         For i = arr_Files.Length - 1 To 0 Step -1
             str = arr_Files(i)
-            über = str.LastIndexOf("-")
+            i_Dash = str.LastIndexOf("-")
             ' Only the text after the last hyphen, trimmed, becomes a list item. Files without a
             ' hyphen are skipped.
-            If über > 0 Then
-                str = str.Substring(über + 1)
+            If i_Dash > 0 Then
+                str = str.Substring(i_Dash + 1)
                 Combo_Box.Items.Add(str.Trim)
             End If
         Next i
@@ -70,7 +70,7 @@ Public Class STAT_VArch
                 With DataGrid_View
                     .Visible = True
 
-                    Dim йЛ, ий, рЛ, йГ, hL As Integer
+                    Dim i_ColCount, k, i_RowCount, i_Row, i_Col As Integer
                     Dim dRazn As Double
                     Dim Dg_TextCol As DataGridViewTextBoxColumn
                     Dim Dg_Row As DataGridViewRow
@@ -83,16 +83,16 @@ Public Class STAT_VArch
                     ' Проверка наличия файла
                     If System.IO.File.Exists(sFile_Rasn) Then
 
-                        йЛ = STAT_VVOD.Data_DD.Rows(0).Cells.Count
+                        i_ColCount = STAT_VVOD.Data_DD.Rows(0).Cells.Count
                         ' Columns are added only when the grid has fewer than the source row has
                         ' cells. They are appended, not replaced.
                         If DataGrid_View.Visible Then
-                            If .ColumnCount < йЛ Then
-                                For ий = 0 To йЛ - 1
+                            If .ColumnCount < i_ColCount Then
+                                For k = 0 To i_ColCount - 1
                                     Dg_TextCol = New DataGridViewTextBoxColumn()
                                     Dg_TextCol.SortMode = DataGridViewColumnSortMode.NotSortable
                                     Dg_TextCol.Width = 77
-                                    Dg_TextCol.HeaderText = "графа " & ий + 1
+                                    Dg_TextCol.HeaderText = "графа " & k + 1
                                     .Columns.Add(Dg_TextCol)
                                 Next
                             End If
@@ -102,15 +102,15 @@ Public Class STAT_VArch
                         .Visible = False
 
 
-                        рЛ = STAT_VVOD.Data_DD.RowCount
+                        i_RowCount = STAT_VVOD.Data_DD.RowCount
                         .RowCount = 0
                         .RowHeadersWidth = 77
 
                         ' Add rows and set values.
-                        For ий = 0 To рЛ - 1
+                        For k = 0 To i_RowCount - 1
                             ' There is one row per row of the current data, with 1-based headers.
                             Dg_Row = New DataGridViewRow()
-                            Dg_Row.HeaderCell.Value = CStr(ий + 1)
+                            Dg_Row.HeaderCell.Value = CStr(k + 1)
                             .Rows.Add(Dg_Row)
                         Next
 
@@ -124,8 +124,8 @@ Public Class STAT_VArch
 
                         ' Lines are paired by position, not by row number. A line missing from
                         ' the earlier copy counts as all zeros.
-                        For ий = 0 To arr_Tmp2.Length - 1
-                            str_Tmp = arr_Tmp2(ий)
+                        For k = 0 To arr_Tmp2.Length - 1
+                            str_Tmp = arr_Tmp2(k)
                             str_Tmp = str_Tmp.Trim
                             ' Each line is split on single spaces. The first token is the 1-based
                             ' row number, and token n goes to column n-1. Two spaces in a row give
@@ -134,8 +134,8 @@ Public Class STAT_VArch
 
                             strRazn = arr_Tmp4(0)
 
-                            If Not IsNothing(arr_Tmp1) AndAlso ий < arr_Tmp1.Length Then
-                                str_Tmp = arr_Tmp1(ий)
+                            If Not IsNothing(arr_Tmp1) AndAlso k < arr_Tmp1.Length Then
+                                str_Tmp = arr_Tmp1(k)
                             Else
                                 str_Tmp = ""
                             End If
@@ -147,14 +147,14 @@ Public Class STAT_VArch
                             If IsNumeric(strRazn) Then
                                 ' Lines with a non-numeric first token, or a row number beyond the
                                 ' grid, are ignored.
-                                If CInt(strRazn) <= рЛ Then
-                                    йГ = CInt(strRazn) ' номер строки
-                                    For hL = 1 To йЛ
-                                        If hL < arr_Tmp4.Length Then
-                                            strRazn = arr_Tmp4(hL)
+                                If CInt(strRazn) <= i_RowCount Then
+                                    i_Row = CInt(strRazn) ' номер строки
+                                    For i_Col = 1 To i_ColCount
+                                        If i_Col < arr_Tmp4.Length Then
+                                            strRazn = arr_Tmp4(i_Col)
                                             If strRazn.Length = 0 Then strRazn = "0"
-                                            If hL < arr_Tmp3.Length Then
-                                                uPrev = arr_Tmp3(hL)
+                                            If i_Col < arr_Tmp3.Length Then
+                                                uPrev = arr_Tmp3(i_Col)
                                             Else
                                                 uPrev = Nothing
                                             End If
@@ -172,25 +172,25 @@ Public Class STAT_VArch
                                                 ' in cyan.
                                                 dRazn = CDbl(strRazn) - CDbl(uPrev)
                                                 If dRazn > 0 Then
-                                                    .Rows(йГ - 1).Cells(hL - 1).Style.BackColor = Color.Green
-                                                    .Rows(йГ - 1).Cells(hL - 1).Style.ForeColor = Color.White
-                                                    .Rows(йГ - 1).Cells(hL - 1).Value = "+ " & CStr(dRazn)
+                                                    .Rows(i_Row - 1).Cells(i_Col - 1).Style.BackColor = Color.Green
+                                                    .Rows(i_Row - 1).Cells(i_Col - 1).Style.ForeColor = Color.White
+                                                    .Rows(i_Row - 1).Cells(i_Col - 1).Value = "+ " & CStr(dRazn)
                                                     bool = True
                                                 ElseIf dRazn < 0 Then
-                                                    .Rows(йГ - 1).Cells(hL - 1).Style.BackColor = Color.Cyan
-                                                    .Rows(йГ - 1).Cells(hL - 1).Value = CStr(dRazn)
+                                                    .Rows(i_Row - 1).Cells(i_Col - 1).Style.BackColor = Color.Cyan
+                                                    .Rows(i_Row - 1).Cells(i_Col - 1).Value = CStr(dRazn)
                                                     bool = True
                                                 ElseIf dRazn = 0 Then
                                                     ' An unchanged cell keeps an empty value and only
                                                     ' gets a white background.
-                                                    .Rows(йГ - 1).Cells(hL - 1).Style.BackColor = Color.White
+                                                    .Rows(i_Row - 1).Cells(i_Col - 1).Style.BackColor = Color.White
                                                 End If
                                             End If
                                         End If
                                     Next
                                 End If
                             End If
-                        Next ий
+                        Next k
 
                         .Visible = True
 
@@ -223,7 +223,7 @@ Public Class STAT_VArch
 
         With DataGrid_View
 
-            Dim йЛ, ий, рЛ, йГ, hL As Integer
+            Dim i_ColCount, k, i_RowCount, i_Row, i_Col As Integer
             Dim dRazn As Double
             Dim Dg_TextCol As DataGridViewTextBoxColumn
             Dim Dg_Row As DataGridViewRow
@@ -236,14 +236,14 @@ Public Class STAT_VArch
                 Exit Function
             End If
 
-            йЛ = STAT_VVOD.Data_DD.Rows(0).Cells.Count
+            i_ColCount = STAT_VVOD.Data_DD.Rows(0).Cells.Count
             If DataGrid_View.Visible Then
-                If .ColumnCount < йЛ Then
-                    For ий = 0 To йЛ - 1
+                If .ColumnCount < i_ColCount Then
+                    For k = 0 To i_ColCount - 1
                         Dg_TextCol = New DataGridViewTextBoxColumn()
                         Dg_TextCol.SortMode = DataGridViewColumnSortMode.NotSortable
                         Dg_TextCol.Width = 77
-                        Dg_TextCol.HeaderText = "графа " & ий + 1
+                        Dg_TextCol.HeaderText = "графа " & k + 1
                         .Columns.Add(Dg_TextCol)
                     Next
                 End If
@@ -251,14 +251,14 @@ Public Class STAT_VArch
             .Visible = False
 
 
-            рЛ = STAT_VVOD.Data_DD.RowCount
+            i_RowCount = STAT_VVOD.Data_DD.RowCount
             .RowCount = 0
             .RowHeadersWidth = 77
 
             ' Add rows and set values.
-            For ий = 0 To рЛ - 1
+            For k = 0 To i_RowCount - 1
                 Dg_Row = New DataGridViewRow()
-                Dg_Row.HeaderCell.Value = CStr(ий + 1)
+                Dg_Row.HeaderCell.Value = CStr(k + 1)
                 .Rows.Add(Dg_Row)
             Next
 
@@ -267,22 +267,22 @@ Public Class STAT_VArch
             Dim strRazn As String = System.IO.File.ReadAllText(sFile_Rasn, System.Text.Encoding.Default)
             Txt_Split(arr_Tmp1, strRazn, vbCrLf)
 
-            For ий = 0 To arr_Tmp1.Length - 1
-                strRazn = arr_Tmp1(ий)
+            For k = 0 To arr_Tmp1.Length - 1
+                strRazn = arr_Tmp1(k)
                 strRazn = strRazn.Trim
                 Dim Массив_id() As String = strRazn.Split(New Char() {" "c})
 
                 strRazn = Массив_id(0)
                 If IsNumeric(strRazn) Then
-                    If CInt(strRazn) <= рЛ Then
-                        йГ = CInt(strRazn) ' номер строки
-                        For hL = 1 To йЛ
-                            If hL < Массив_id.Length Then
-                                strRazn = Массив_id(hL)
+                    If CInt(strRazn) <= i_RowCount Then
+                        i_Row = CInt(strRazn) ' номер строки
+                        For i_Col = 1 To i_ColCount
+                            If i_Col < Массив_id.Length Then
+                                strRazn = Массив_id(i_Col)
                                 If strRazn.Length = 0 Then strRazn = "0"
 
                                 ' An empty or missing live cell counts as 0.
-                                uCurrent = CStr(STAT_VVOD.Data_DD.Rows.Item(йГ - 1).Cells(hL - 1).Value)
+                                uCurrent = CStr(STAT_VVOD.Data_DD.Rows.Item(i_Row - 1).Cells(i_Col - 1).Value)
 
                                 If IsNothing(uCurrent) Then
                                     uCurrent = "0"
@@ -297,23 +297,23 @@ Public Class STAT_VArch
                                     ' 18 shows "+ 2".
                                     dRazn = CDbl(uCurrent) - CDbl(strRazn)
                                     If dRazn > 0 Then
-                                        .Rows(йГ - 1).Cells(hL - 1).Style.BackColor = Color.Green
-                                        .Rows(йГ - 1).Cells(hL - 1).Style.ForeColor = Color.White
-                                        .Rows(йГ - 1).Cells(hL - 1).Value = "+ " & CStr(dRazn)
+                                        .Rows(i_Row - 1).Cells(i_Col - 1).Style.BackColor = Color.Green
+                                        .Rows(i_Row - 1).Cells(i_Col - 1).Style.ForeColor = Color.White
+                                        .Rows(i_Row - 1).Cells(i_Col - 1).Value = "+ " & CStr(dRazn)
                                         bool = True
                                     ElseIf dRazn < 0 Then
-                                        .Rows(йГ - 1).Cells(hL - 1).Style.BackColor = Color.Cyan
-                                        .Rows(йГ - 1).Cells(hL - 1).Value = CStr(dRazn)
+                                        .Rows(i_Row - 1).Cells(i_Col - 1).Style.BackColor = Color.Cyan
+                                        .Rows(i_Row - 1).Cells(i_Col - 1).Value = CStr(dRazn)
                                         bool = True
                                     ElseIf dRazn = 0 Then
-                                        .Rows(йГ - 1).Cells(hL - 1).Style.BackColor = Color.White
+                                        .Rows(i_Row - 1).Cells(i_Col - 1).Style.BackColor = Color.White
                                     End If
                                 End If
                             End If
                         Next
                     End If
                 End If
-            Next ий
+            Next k
 
             .Visible = True
 
