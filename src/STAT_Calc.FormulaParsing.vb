@@ -33,7 +33,7 @@ Partial Module STAT_Calc
                                 ' Zero is rejected. So are the table's own column count and
                                 ' anything above it.
                                 If CInt(s_Nom) = 0 Or CInt(s_Nom) >= i_Graf Then
-                                    MsgBox("Неверная ссылка на графу формируемой таблицы !!!", 16, s_Form)
+                                    MsgBox("Неверная ссылка на графу формируемой таблицы !!!", MsgBoxStyle.Critical, s_Form)
                                     V_G = True
                                     Exit Do
                                 End If
@@ -116,10 +116,10 @@ Partial Module STAT_Calc
         ' single 0.
         If ii = i_Len Then
             If s_Info = "SUMM" Then
-                MsgBox("Не перечислены графы суммирования !!!", 16, "ВНИМАНИЕ !!!")
+                MsgBox("Не перечислены графы суммирования !!!", MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
                 Return True
             ElseIf s_Info = "MID" Then
-                MsgBox("Не перечислены графы расчета средних значений !!!", 16, "ВНИМАНИЕ !!!")
+                MsgBox("Не перечислены графы расчета средних значений !!!", MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
                 Return True
             End If
             If s_Info = "DEL" Then
@@ -156,7 +156,7 @@ Partial Module STAT_Calc
         s = Mid(s, 3)
         Dim N As Integer = Val(NN(s, s))
         If N = 0 Then
-            MsgBox("Не определен номер глобальной виртуальной ссылки !!!", 16, aa(ii))
+            MsgBox("Не определен номер глобальной виртуальной ссылки !!!", MsgBoxStyle.Critical, aa(ii))
             Return True
         Else
             s = s.Trim
@@ -164,7 +164,7 @@ Partial Module STAT_Calc
                 s = Mid(s, 2).Trim
             End If
             If Len(s) = 0 Then
-                MsgBox("Не определена глобальная виртуальная ссылка !!!", 16, aa(ii))
+                MsgBox("Не определена глобальная виртуальная ссылка !!!", MsgBoxStyle.Critical, aa(ii))
                 Return True
             Else
                 AAdd_S(aaa, s)
@@ -182,12 +182,12 @@ Partial Module STAT_Calc
         Dim s_LH As String = NN(ss, ss)
         ss = ss.Trim
         If Left(ss, 1) <> "=" Then
-            MsgBox("Неверная формула -> " & a_Str(ii), 16, "ОШИБКА !!!")
+            MsgBox("Неверная формула -> " & a_Str(ii), MsgBoxStyle.Critical, "ОШИБКА !!!")
             Add_A_Formul_I = True
         Else
             ss = Mid(ss, 2).Trim
             If Len(ss) = 0 Then
-                MsgBox("Не задана формула -> " & a_Str(ii), 16, "ОШИБКА !!!")
+                MsgBox("Не задана формула -> " & a_Str(ii), MsgBoxStyle.Critical, "ОШИБКА !!!")
                 Add_A_Formul_I = True
             Else
                 a(i_FORMUL_N) = s_LH
@@ -286,12 +286,12 @@ Partial Module STAT_Calc
             End If
             Dim Nom As String = Trim(Mid(s_Str, 4))
             If Len(Nom) = 0 Then
-                MsgBox("Недействительное значение идентификатора строки формируемой таблицы -> " & s_Str, 16, "ВНИМАНИЕ !!!")
+                MsgBox("Недействительное значение идентификатора строки формируемой таблицы -> " & s_Str, MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
                 Return True
             Else
                 b_Flag = False
                 If i = n Then
-                    MsgBox("Не выделен блок формул !!!", 16, "ВНИМАНИЕ !!!")
+                    MsgBox("Не выделен блок формул !!!", MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
                     Return True
                 Else
                     i = i + 1
@@ -300,7 +300,7 @@ Partial Module STAT_Calc
                         s_Str = a_Str(i)
                         If Left(s_Str, 3) = "STR" Then
                             If IsNothing(a) OrElse Len(a(0)) = 0 Then
-                                MsgBox("Не выделен блок формул !!!", 16, "ВНИМАНИЕ !!!")
+                                MsgBox("Не выделен блок формул !!!", MsgBoxStyle.Critical, "ВНИМАНИЕ !!!")
                                 Return True
                             Else
                                 If IsNothing(a) = True Then

@@ -132,7 +132,7 @@ Partial Module STAT_Calc
                     If b_LINK_Xls Then o_Book.close()
                 Catch ex As Exception
                     b_Err = True
-                    MsgBox(s_File, 16, "Ошибка при сохранении рабочей книги !!!")
+                    MsgBox(s_File, MsgBoxStyle.Critical, "Ошибка при сохранении рабочей книги !!!")
                     Try
                         o_Ap.Quit()
                         o_Ap = Nothing

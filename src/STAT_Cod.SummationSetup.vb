@@ -502,7 +502,7 @@ Partial Module STAT_Cod
             A_Cnf_Add(a_Cnf, a_SS)
 
         Else
-            MsgBox("Отсутствует файл STAT_WIN.INI !!!", 16, s_Paht)
+            MsgBox("Отсутствует файл STAT_WIN.INI !!!", MsgBoxStyle.Critical, s_Paht)
             F_A_Cnf_Summ = True
             Exit Function
         End If
@@ -626,7 +626,7 @@ Partial Module STAT_Cod
                     ' Every character other than '-' must pass Is_Digit. The first bad entry shows
                     ' a message and returns True.
                     If Not Is_Digit(c) Then
-                        MsgBox("Нечисловое значение в записи диапазона !!!", 16, s)
+                        MsgBox("Нечисловое значение в записи диапазона !!!", MsgBoxStyle.Critical, s)
                         V_A_Diap = True
                         Exit For
                     End If

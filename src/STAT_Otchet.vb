@@ -38,7 +38,7 @@ Public Class STAT_Otchet
             F_Otchet_Per(STAT.g_a_Dat, STAT.g_A_Form, STAT.g_A_CNF)
 
             If IsNothing(STAT.g_a_Dat) Then
-                MsgBox("Нет данных !!!", 64)
+                MsgBox("Нет данных !!!", MsgBoxStyle.Information)
             Else
                 ' Only the first period group is shown. Each form node's tag is "<DAT path>.<form
                 ' code>", which F_Otchet recognises by its 12-character last segment.
@@ -302,7 +302,7 @@ Public Class STAT_Otchet
 
                 AAdd_S(a_RR_1, s_val)
             Catch ex As Exception
-                MsgBox("Недопустимое значение ссылки на ячейку !!!", 16, s_cell_ref)
+                MsgBox("Недопустимое значение ссылки на ячейку !!!", MsgBoxStyle.Critical, s_cell_ref)
                 bb_Error = True
                 Exit For
             End Try
@@ -319,7 +319,7 @@ Public Class STAT_Otchet
                 Else
                     ' There are fewer identifier cells than the catalogued column count for this
                     ' section.
-                    MsgBox("Число граф в матрице данных не совпадает с каталогизированным значением для раздела", 16, i_RR)
+                    MsgBox("Число граф в матрице данных не совпадает с каталогизированным значением для раздела", MsgBoxStyle.Critical, i_RR)
                     bb_Error = True
                     Exit For
                 End If
@@ -329,7 +329,7 @@ Public Class STAT_Otchet
                 For ii = 0 To a_RR_1.GetUpperBound(0)
                     s_val = s_val & a_RR_1(ii) & vbCrLf
                 Next
-                MsgBox(s_val, 16, i_RR)
+                MsgBox(s_val, MsgBoxStyle.Critical, i_RR)
             Else
                 ' Идентификаторы строк
                 For ii = 1 To a_Cnv.GetUpperBound(0)
@@ -358,7 +358,7 @@ Public Class STAT_Otchet
                             bb_Error = True
                         End If
                     Else
-                        MsgBox("Число строк в матрице данных не совпадает с каталогизированным значением для раздела", 16, i_RR)
+                        MsgBox("Число строк в матрице данных не совпадает с каталогизированным значением для раздела", MsgBoxStyle.Critical, i_RR)
                         bb_Error = True
                         Exit For
                     End If
@@ -368,7 +368,7 @@ Public Class STAT_Otchet
                     For ii = 0 To a_RR_2.GetUpperBound(0)
                         s_val = s_val & a_RR_2(ii) & vbCrLf
                     Next
-                    MsgBox(s_val, 16, i_RR)
+                    MsgBox(s_val, MsgBoxStyle.Critical, i_RR)
                     bb_Error = True
                 End If
             End If
@@ -396,10 +396,10 @@ Public Class STAT_Otchet
         Dim b_Break As Boolean = False
         Dim s_Path As String = Tree_View.SelectedNode.Tag
         If IsNothing(s_Path) Then
-            MsgBox("Выделите форму !!!", 16)
+            MsgBox("Выделите форму !!!", MsgBoxStyle.Critical)
             b_Break = True
         ElseIf s_Path.Length = 0 Then
-            MsgBox("Выделите форму !!!", 16)
+            MsgBox("Выделите форму !!!", MsgBoxStyle.Critical)
             b_Break = True
         End If
         If Not b_Break Then
@@ -544,7 +544,7 @@ Public Class STAT_Otchet
             System.IO.File.Copy(s_File_Shb, s_File_New, True)                             ' Копирование файла
         Catch ex As Exception
             F_Otchet_DOC = True
-            MsgBox("Ошибка при копировании файла !!!", 16, s_File_Shb)
+            MsgBox("Ошибка при копировании файла !!!", MsgBoxStyle.Critical, s_File_Shb)
         End Try
 
         If Not F_Otchet_DOC Then
@@ -581,7 +581,7 @@ Public Class STAT_Otchet
 
             o_Doc.Save()
 
-            MsgBox("Отчет выгружен в файл !!!" & vbCrLf & vbCrLf & s_File_New, 64, "OK !!!")
+            MsgBox("Отчет выгружен в файл !!!" & vbCrLf & vbCrLf & s_File_New, MsgBoxStyle.Information, "OK !!!")
         End If
     End Function
 
@@ -625,11 +625,11 @@ Public Class STAT_Otchet
                     If Otchet_FFF_YYMM Then Exit For
                 Next
                 If Not Otchet_FFF_YYMM Then
-                    MsgBox("Отчеты выгружены !!!!", 64)
+                    MsgBox("Отчеты выгружены !!!!", MsgBoxStyle.Information)
                 End If
             End If
         Else
-            MsgBox("Нет данных !!!", 16)
+            MsgBox("Нет данных !!!", MsgBoxStyle.Critical)
         End If
         Text = s_Text
     End Function
@@ -744,7 +744,7 @@ Public Class STAT_Otchet
                 End Try
 
                 If i_Err Then
-                    MsgBox(s_File_Out, 16, "Ошибка при записи в файл !!!")
+                    MsgBox(s_File_Out, MsgBoxStyle.Critical, "Ошибка при записи в файл !!!")
                     i_Err = True
                     Exit For
                 End If
@@ -758,7 +758,7 @@ Public Class STAT_Otchet
         ' files are already written.
         If i_Step <> i_KF Then
             ' Выгружены не все данные !!!
-            MsgBox("Выгружены не все данные !!!", 16, i_Step & " <> " & i_KF)
+            MsgBox("Выгружены не все данные !!!", MsgBoxStyle.Critical, i_Step & " <> " & i_KF)
         Else
             s_Text = ""
             For ii = 0 To a_Result.GetUpperBound(0)
@@ -766,9 +766,9 @@ Public Class STAT_Otchet
             Next
             If b_Diag Then
                 If a_Result.Length = 1 Then
-                    MsgBox(s_Text, 64, "Информация выгружена в файл !!!")
+                    MsgBox(s_Text, MsgBoxStyle.Information, "Информация выгружена в файл !!!")
                 Else
-                    MsgBox(s_Text, 64, "Информация выгружена в файлы !!!")
+                    MsgBox(s_Text, MsgBoxStyle.Information, "Информация выгружена в файлы !!!")
                 End If
             End If
         End If
@@ -881,7 +881,7 @@ Public Class STAT_Otchet
             ' fixed offsets depend on.
             b_Err = F_Cnv(a_DD, STAT.g_A_Form, STAT.g_A_CNF, ss.Substring(ss.LastIndexOf("\")), s_Cod, b_Diag)
         Else
-            MsgBox("Выберите форму или регион !!!", 64)
+            MsgBox("Выберите форму или регион !!!", MsgBoxStyle.Information)
         End If
 
         F_Otchet_ = b_Err
@@ -925,7 +925,7 @@ Public Class STAT_Otchet
                     If Not b_Err Then
                         s_File = s_Dir & "\" & s_FFF & "_" & s_BASE.Substring(2) & ".XLS"
                         If Not System.IO.File.Exists(s_File) Then
-                            MsgBox("Нет файла " & vbCrLf & s_File, 64, "ОШИБКА !!!")
+                            MsgBox("Нет файла " & vbCrLf & s_File, MsgBoxStyle.Information, "ОШИБКА !!!")
                             b_Err = True
                         End If
 
@@ -962,7 +962,7 @@ Public Class STAT_Otchet
                                 ' The template is copied over any earlier export of the same name.
                                 System.IO.File.Copy(s_File, s_FILE_New, True)
                             Catch ex As Exception
-                                MsgBox(s_File, 16, "Ошибка при копировании файла !!!")
+                                MsgBox(s_File, MsgBoxStyle.Critical, "Ошибка при копировании файла !!!")
                                 b_Err = True
                             End Try
 
@@ -985,7 +985,7 @@ Public Class STAT_Otchet
                     ' Поиск файлов HTML
                     F_A_HTM(a_Sheet_S, s_FFF, s_BASE)
                     If IsNothing(a_Sheet_S) Then
-                        MsgBox("Нет файлов *.HTM", 64, "ОШИБКА !!!")
+                        MsgBox("Нет файлов *.HTM", MsgBoxStyle.Information, "ОШИБКА !!!")
                         b_Err = True
                     Else
                         Dim s_OutTree As String
@@ -1010,7 +1010,7 @@ Public Class STAT_Otchet
                 End If
             End If
         Else
-            MsgBox("Форма не каталогизирована для данного отчетного периода !!!", 16, s_FFF)
+            MsgBox("Форма не каталогизирована для данного отчетного периода !!!", MsgBoxStyle.Critical, s_FFF)
             b_Err = True
         End If
 
@@ -1049,7 +1049,7 @@ Public Class STAT_Otchet
                 Try
                     o_Excel.Workbooks.Open(s_File)                                                      ' Открываем рабочую книгу.
                 Catch ex As Exception
-                    MsgBox("Ошибка при открытии рабочей книги MS EXCEL !!!", 16, s_File)
+                    MsgBox("Ошибка при открытии рабочей книги MS EXCEL !!!", MsgBoxStyle.Critical, s_File)
                     b_Error = True
                 End Try
 
@@ -1102,7 +1102,7 @@ Public Class STAT_Otchet
                                         If (A_Scan1(a_DD, i_L) >= 0) Then
                                             b_Error = XLS_Write_RR(o_WorkSheet, a_DD(i_L - 1)(1), a20_RR(i_S), i_R, b_New)
                                         Else
-                                            MsgBox("Ошибка при чтении данных !!!", 16, "РАЗДЕЛ " & CStr(i_L))
+                                            MsgBox("Ошибка при чтении данных !!!", MsgBoxStyle.Critical, "РАЗДЕЛ " & CStr(i_L))
                                             b_Error = True
                                             Exit For
                                         End If
@@ -1123,7 +1123,7 @@ Public Class STAT_Otchet
                     End If
                 End If
             Else
-                MsgBox(s_File, 16, "Файл не найден !!!")
+                MsgBox(s_File, MsgBoxStyle.Critical, "Файл не найден !!!")
                 b_Error = True
             End If
 
@@ -1169,9 +1169,9 @@ Public Class STAT_Otchet
 
             End If
             o_Excel.visible = True
-            If b_Diag Then MsgBox(s_File, 64, "Информация выгружена в файл !!!")
+            If b_Diag Then MsgBox(s_File, MsgBoxStyle.Information, "Информация выгружена в файл !!!")
         Catch ex As Exception
-            MsgBox("Ошибка при сохранении рабочей книги !!!", 16, s_File)
+            MsgBox("Ошибка при сохранении рабочей книги !!!", MsgBoxStyle.Critical, s_File)
         End Try
     End Function
 
@@ -1284,7 +1284,7 @@ ZAMENA:     i_1 = i_1 + 1
                         End If
                     End If
                 Catch ex As Exception
-                    MsgBox("Недопустимое значение ссылки на ячейку !!!", 16, s_cell_ref)
+                    MsgBox("Недопустимое значение ссылки на ячейку !!!", MsgBoxStyle.Critical, s_cell_ref)
                     XLS_Write_RR = True
                     Exit For
                 End Try

@@ -146,7 +146,7 @@ Partial Public Class STAT_VV
         Next
         s_Cod_Reg = "" : If Not IsNothing(aa_Summ) Then
             For i = 0 To aa_Summ.GetUpperBound(0) : s_Cod_Reg = s_Cod_Reg & aa_Summ(i) & vbNewLine : Next
-            MsgBox("Недействительное значение кода подразделения !!!" + vbNewLine + s_Cod_Reg, 16, "ОШИБКА !!!") : ff = 1
+            MsgBox("Недействительное значение кода подразделения !!!" + vbNewLine + s_Cod_Reg, MsgBoxStyle.Critical, "ОШИБКА !!!") : ff = 1
         End If : Return ff
     End Function
     Private Sub Menu_Summ_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Menu_Summ.Click
@@ -168,7 +168,7 @@ Partial Public Class STAT_VV
                             ' marker in column 0 and the all-protected marker in column 1, not
                             ' only the read-only value cells.
                             If A_Scan1(aa, s) >= 0 AndAlso .Rows(Da_Strok).Cells(ji).Style.BackColor = Color.Red Then
-                                ff = 1 : MsgBox("Суммирование запрещено !!!", 16, "ЗАЩИТА ДАННЫХ !!! Код = " + s) : Exit For
+                                ff = 1 : MsgBox("Суммирование запрещено !!!", MsgBoxStyle.Critical, "ЗАЩИТА ДАННЫХ !!! Код = " + s) : Exit For
                             End If
                         Next : If ff Then Exit For
                     End If

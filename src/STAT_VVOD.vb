@@ -346,7 +346,7 @@ Partial Public Class STAT_VVOD
                     System.IO.File.Delete(G_Card)
                 Catch ex As Exception
                     ' A failed delete is only reported, and closing goes on.
-                    MsgBox(ex.Message, 16, "Ошибка при удалении файла блокировки !!!")
+                    MsgBox(ex.Message, MsgBoxStyle.Critical, "Ошибка при удалении файла блокировки !!!")
                 End Try
             End If
         End If

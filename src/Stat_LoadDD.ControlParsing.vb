@@ -21,7 +21,7 @@ Partial Public Class Stat_LoadDD
                 End Try : End If
             If System.IO.Directory.Exists(s_ARC_D) = True Then : If System.IO.File.Exists(s_File) = True Then : s_C = Now : s_C = s_C.Replace(":", "-") : s_ARC_P = Now.ToString : s_ARC_P = s_ARC_P.Replace(":", "_")
                     s_ARC_P = s_ARC_D & "\" & s_Cod & "." & STAT_Cod.N_Char(i + 1) & " - " & s_ARC_P
-                    Try : System.IO.File.Move(s_File, s_ARC_P) : Catch ex As Exception : MsgBox(s_ARC_P, 64, "Ошибка при переносе файла " & s_Cod & "." & STAT_Cod.N_Char(i + 1) & " в архив !!!") : End Try : End If
+                    Try : System.IO.File.Move(s_File, s_ARC_P) : Catch ex As Exception : MsgBox(s_ARC_P, MsgBoxStyle.Information, "Ошибка при переносе файла " & s_Cod & "." & STAT_Cod.N_Char(i + 1) & " в архив !!!") : End Try : End If
             End If
             ' On a write failure the function returns True and stops, but sections already written
             ' stay on disk. a_True, when given, is indexed by section, so it needs at least as
