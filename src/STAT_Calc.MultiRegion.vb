@@ -116,15 +116,12 @@ Partial Module STAT_Calc
                 s_Shif = F_Dir_From_Cnf(a_Cnf, "SHIF")
                 If Len(s_Shif) = 0 Then
                     s_Shif = IO.Directory.GetCurrentDirectory() & "\SHIF\"
-                    If UCase(Right(s_F, 4)) <> ".TXT" Then s_F = s_F & ".TXT"
-                    s_F = s_Shif & s_F
                 Else
                     s_Shif = s_Shif & "\"
-                    ' The test ignores case, so a name ending in ".txt" keeps its extension as
-                    ' it is.
-                    If UCase(Right(s_F, 4)) <> ".TXT" Then s_F = s_F & ".TXT"
-                    s_F = s_Shif & s_F
                 End If
+                ' The test ignores case, so a name ending in ".txt" keeps its extension as it is.
+                If UCase(Right(s_F, 4)) <> ".TXT" Then s_F = s_F & ".TXT"
+                s_F = s_Shif & s_F
                 If IO.File.Exists(s_F) Then
                     ' Reset so that F_A_Reg builds a fresh list instead of adding to the previous
                     ' file's list.

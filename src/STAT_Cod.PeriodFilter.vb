@@ -609,21 +609,19 @@ Partial Module STAT_Cod
 
                 s_Path = F_Str(s_Data, ".", s_Data)
                 If s_Path.Length = 2 AndAlso IsNumeric(s_Path) Then
-                    If IsNumeric(s_Path) Then
-                        ' This returns True once the name has a two-digit numeric section, even
-                        ' when the form is uncatalogued or the template is missing. That True
-                        ' stops TreeView_AfterSelect from trying its other branches.
-                        Gen_Pasp = True
+                    ' This returns True once the name has a two-digit numeric section, even
+                    ' when the form is uncatalogued or the template is missing. That True
+                    ' stops TreeView_AfterSelect from trying its other branches.
+                    Gen_Pasp = True
 
-                        For i = 0 To a_Form.GetUpperBound(0)
-                            s_Pasp = a_Form(i)(STAT.i_FORM_BASE_PER)
+                    For i = 0 To a_Form.GetUpperBound(0)
+                        s_Pasp = a_Form(i)(STAT.i_FORM_BASE_PER)
 
-                            If s_FFF = a_Form(i)(STAT.i_FORM_COD) And s_BasePer = s_Pasp Then
-                                a_Form_Row = a_Form(i)(STAT.i_FORM_RR)
-                                Exit For
-                            End If
-                        Next
-                    End If
+                        If s_FFF = a_Form(i)(STAT.i_FORM_COD) And s_BasePer = s_Pasp Then
+                            a_Form_Row = a_Form(i)(STAT.i_FORM_RR)
+                            Exit For
+                        End If
+                    Next
 
                     If IsNothing(a_Form_Row) Then
                         MsgBox("Форма " & s_FFF & " некаталогизирована для указанного периода !!!", _

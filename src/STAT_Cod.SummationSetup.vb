@@ -952,11 +952,7 @@ Partial Module STAT_Cod
         ' The prefix depends on the previous maximum. i_Max 3 gives "- 4 - новый запрос", 42 gives
         ' "-43 - новый запрос", and 120 gives "-121 - новый запрос".
         If i_Max > 9 Then
-            If i_Max > 99 Then
-                s_NN = "-" & (i_Max + 1) & " - новый запрос"
-            Else
-                s_NN = "-" & (i_Max + 1) & " - новый запрос"
-            End If
+            s_NN = "-" & (i_Max + 1) & " - новый запрос"
         Else
             s_NN = "- " & (i_Max + 1) & " - новый запрос"
         End If
