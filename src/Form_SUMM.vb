@@ -257,7 +257,8 @@ Public Class Form_SUMM
                 End If
             Next
 
-            STAT_Cod.A_AddOO(a_Summ, a_AA)
+            ' A group whose children all have children of their own has no member to write.
+            If Not IsNothing(a_AA(1)) Then STAT_Cod.A_AddOO(a_Summ, a_AA)
         End If
 
         Return b_ret

@@ -36,9 +36,9 @@ Public Class Form_Классификатор
 
         Data_Grid.Rows.Clear()
 
-        ' The master list and the combo are filled only when at least two SHIF*.TXT files exist.
-        ' Index 0 after sorting is never offered in the combo.
-        If aFiles.Length > 1 Then
+        ' The master list is filled whenever a SHIF*.TXT file exists. Index 0 after sorting, the
+        ' master file, is never offered in the combo.
+        If aFiles.Length > 0 Then
             Array.Sort(aFiles)
             For i = 1 To aFiles.Length - 1
                 sValue = aFiles(i).ToUpper
@@ -171,6 +171,11 @@ Public Class Form_Классификатор
         If sValue.Length > 0 Then
             sFilePath = sFilePath & sValue & ".TXT"
             If System.IO.File.Exists(sFilePath) Then
+                ' Switching to another subset is refused while changes are unsaved, as in menu_SHIF.
+                If mnu_Сохранить.Enabled Then
+                    MsgBox(Me.Text, MsgBoxStyle.Critical, "НЕ СОХРАНЕНО !!!")
+                    Exit Sub
+                End If
                 Me.Text = sFilePath
                 ' The loop is bounded by a_Reg, not by the row count, so there must be at least as
                 ' many Data_SHIF rows as a_Reg entries.

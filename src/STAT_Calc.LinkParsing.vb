@@ -452,12 +452,15 @@ Partial Module STAT_Calc
                                                 s_NN = NN(s_ValNN, s_ValNN)
 
                                                 If s_FIXED = "+" Then
-                                                    ' The month shift does not carry into the year; the
-                                                    ' raw sum or difference goes to N_Char.
-                                                    s_MM = N_Char(CInt(s_MM) + CInt(s_NN))
+                                                    ' A month past December or before January
+                                                    ' carries into the year.
+                                                    s_MM = CInt(s_MM) + CInt(s_NN)
                                                 Else
-                                                    s_MM = N_Char(CInt(s_MM) - CInt(s_NN))
+                                                    s_MM = CInt(s_MM) - CInt(s_NN)
                                                 End If
+                                                If CInt(s_MM) > 12 Then s_YYYY = N_Char_(CInt(s_YYYY) + 1, 4) : s_MM = CInt(s_MM) - 12
+                                                If CInt(s_MM) < 1 Then s_YYYY = N_Char_(CInt(s_YYYY) - 1, 4) : s_MM = CInt(s_MM) + 12
+                                                s_MM = N_Char(CInt(s_MM))
                                                 s_Link_MONTH = s_MM
                                             End If
                                         Else

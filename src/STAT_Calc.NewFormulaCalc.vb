@@ -486,7 +486,8 @@ Partial Module STAT_Calc
         a_CALC = Nothing
         b_Err = F__A_Formul(a_Form, a_Str_All, a_CALC, i_Graf, a_Dec, a_Rang, a_Ind, a_Summ, a_Mid, _
                             a_Sort, a_Link, a_VV, a_Del, i_Cod, a_reg, a_SSort)
-        b_Err = F__A_Calc(a_Form, a_CALC, a_Link, a_reg)
+        If Not b_Err Then b_Err = F__A_Calc(a_Form, a_CALC, a_Link, a_reg)
+        If b_Err Then Return b_Err
         STAT.Progress_Bar.Minimum = 0
         STAT.Progress_Bar.Maximum = a_Str_All.GetUpperBound(0)
 

@@ -368,7 +368,7 @@ Partial Module STAT_Calc
                                ByRef a_Dec As Object(), ByRef a_Summ As Integer(), _
                                ByRef a_Mid As Integer(), ByRef a_Sort As Integer(), _
                                ByRef a_VV As String(), ByRef a_Del As Integer(), _
-                               ByVal a_SSort As String()) As Boolean
+                               ByRef a_SSort As String()) As Boolean
         Dim _Add_A_All As Boolean
         If Left(a_Str(ii), 2) = "VV" Then
             _Add_A_All = Add_A_VV(a_Str, ii, i_Len, a_VV)
@@ -428,7 +428,7 @@ Partial Module STAT_Calc
                                 ByRef a_Ind As Object(), ByRef a_Dec As Object(), _
                                 ByRef a_Summ As Integer(), ByRef a_Mid As Integer(), _
                                 ByRef a_Sort As Integer(), ByRef a_VV As String(), _
-                                ByRef a_Del As Integer(), ByVal a_SSort As String()) As Boolean
+                                ByRef a_Del As Integer(), ByRef a_SSort As String()) As Boolean
         Dim i As Integer
         Dim i_Len As Integer
         i_Len = a_Str.GetUpperBound(0)
@@ -462,7 +462,7 @@ Partial Module STAT_Calc
 
     Private Function Add_A_Sort(ByRef aa As String(), ByRef ii As Integer, _
                                 ByRef i_Len As Integer, ByRef a_sort As Integer(), _
-                                s_Sign As String, ByVal a_SSort As String()) As Boolean
+                                s_Sign As String, ByRef a_SSort As String()) As Boolean
         Dim i As Integer
         Dim s, s1 As String
         s = "" : s1 = ""

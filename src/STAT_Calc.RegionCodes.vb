@@ -322,6 +322,8 @@ Partial Module STAT_Calc
                                     End If
                                     s_1 = Mid(s_1, i_1 + 2)
                                     s_2 = STAT_Cod.NN(s_1, s_1)
+                                    ' The search starts again at the head of the shortened text.
+                                    i_2 = 0
                                     i_3 = STAT_Cod.A_Scan(a2, s_2)
                                     If i_3 = -1 Then
                                         MsgBox("Недопустимое значение ссылки (" & s_2 & ") на виртуальную графу -> " & vbCrLf & vbCrLf & a1(i)(0) & "=" & a1(i)(1), MsgBoxStyle.Critical, "ОШИБКА !!!")
@@ -435,7 +437,8 @@ Partial Module STAT_Calc
 
 
         b_Fault = F__A_Formul(a_Form, a_Str_All, a_Out, i_Graf, a_Dec, a_Rang, a_Ind, a_Summ, a_Mid, a_Sort, a_Link, a_VV, a_Del, i_Cod, a_reg, a_SSort)
-        b_Fault = F__A_Calc(a_Form, a_Out, a_Link, a_reg)
+        If Not b_Fault Then b_Fault = F__A_Calc(a_Form, a_Out, a_Link, a_reg)
+        If b_Fault Then Return b_Fault
         STAT.Progress_Bar.Minimum = 0
         ' The progress bar maximum is the last row index, matching the Value set inside the loop.
         STAT.Progress_Bar.Maximum = a_Str_All.GetUpperBound(0)

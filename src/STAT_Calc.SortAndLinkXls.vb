@@ -146,7 +146,7 @@ Partial Module STAT_Calc
     End Function
     Private Function F__A_Formul(ByRef a_Form() As Object, ByRef a_Str_All() As Object, ByRef a_Formul() As Object, ByRef i_Graf As Integer, ByRef a_Dec() As Object, ByRef a_Rang() As Object,
                                                      ByRef a_Ind() As Object, ByRef a_Summ() As Integer, ByRef a_Mid() As Integer, ByRef a_Sort() As Integer, ByRef a_Link() As Object, ByRef a_VV() As String,
-                                                     ByRef a_Del() As Integer, ByVal i_Cod As Integer, ByRef a_Reg() As Object, ByVal a_SSort() As String) As Boolean
+                                                     ByRef a_Del() As Integer, ByVal i_Cod As Integer, ByRef a_Reg() As Object, ByRef a_SSort() As String) As Boolean
         a_Formul = Nothing
         Dim i_Str As Integer
         Dim Arr_DEC() : Dim Arr_Form()

@@ -437,13 +437,17 @@ Partial Public Class Stat_LoadDD
                         s_Rep = s.Replace("\G", "\" & jj_B)
                         s_Rep = s_Rep.Replace(",G", "," & jj_B)
                     End If
+                    ' Each number of the span also fills the offset placeholders.
+                    If Podst_SG_Delta(s_Rep, jj_B, s_Par) Then R_Error = True
 
                     aa(i_Poz) = s_Rep
                     A_Ins(aa, "", i_Poz)
                 Next
             Else
-                R_Error = Podst_SG_Delta(s, s_Diap, s_Par)
-                aa(i_Poz) = s
+                ' Each value fills a copy, so the placeholders stay for the next one.
+                Dim s_One As String = s
+                If Podst_SG_Delta(s_One, s_Diap, s_Par) Then R_Error = True
+                aa(i_Poz) = s_One
                 If jj > 0 Then
                     A_Ins(aa, "", i_Poz)
                 End If
@@ -504,10 +508,11 @@ Partial Public Class Stat_LoadDD
                         Exit Do
                     End If
 
+                    ' Every offset applies to the base value s_Diap.
                     If b_plus Then
-                        s_Diap = CInt(s_Diap) + CInt(s_sk)
+                        s_sk = CInt(s_Diap) + CInt(s_sk)
                     Else
-                        s_Diap = CInt(s_Diap) - CInt(s_sk)
+                        s_sk = CInt(s_Diap) - CInt(s_sk)
                     End If
 
                     If ss.Length = 0 Then
@@ -516,7 +521,7 @@ Partial Public Class Stat_LoadDD
                     End If
 
                     If ss.Substring(0, 1) = ")" Then
-                        sn &= s_Diap
+                        sn &= s_sk
                         ss = ss.Substring(1)
                     Else
                         R_Error = True

@@ -1118,7 +1118,8 @@ Public Class STAT_Otchet
                             o_UseRange = Nothing
                             o_WorkSheet = Nothing
 
-                            Workbook_Save(o_Excel, b_Diag, s_File, a_Cnv)
+                            ' A section that failed leaves the workbook unsaved.
+                            If Not b_Error Then Workbook_Save(o_Excel, b_Diag, s_File, a_Cnv)
                         End With
                     End If
                 End If

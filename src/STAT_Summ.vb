@@ -488,13 +488,10 @@ Public Class STAT_Summ
         Dim i, j, k, n_Row, n_Col As Integer
         Dim a_Path_Full, a_Path_Full_Arch, s_H, s_WC As String
         Dim a_DAT(,) As Object
-        ' s_YY holds the month from Text_MM and s_YY4 the last two digits of the year from
-        ' Text_YYYY. Both boxes must hold integers or CInt throws before anything is written. The
-        ' header period always comes from these boxes, not from s_Dir.
-        Dim s_YY As String = N_Char(CInt(STAT.Text_MM.Text.Trim))
-        Dim s_YY4 As String = N_Char_(CInt(STAT.Text_YYYY.Text.Trim), 4)
-
-        s_YY4 = s_YY4.Substring(2)
+        ' s_YY holds the month and s_YY4 the last two digits of the year of the summed folder
+        ' s_Dir, named DAT_YYMM.FFF.
+        Dim s_YY As String = s_Dir.Substring(s_Dir.LastIndexOf("\DAT_") + 7, 2)
+        Dim s_YY4 As String = s_Dir.Substring(s_Dir.LastIndexOf("\DAT_") + 5, 2)
 
         ' Section j + 1 is written to s_Dir\s_Summ.N_Char(j + 1) from the matrix a_DD(j).
         For j = 0 To i_RR - 1

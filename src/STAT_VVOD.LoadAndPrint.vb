@@ -513,11 +513,11 @@ Partial Public Class STAT_VVOD
         End If
         If System.IO.File.Exists(s_FileL) Then 'завершено
             ' A read-only file attribute on the data file forces view-only mode. Otherwise, with
-            ' network locking on, a .LOCK file is created so other users detect this session.
+            ' network locking on, an editing session creates a .LOCK file so other users detect it.
             If (System.IO.File.GetAttributes(s_File_DD) And System.IO.FileAttributes.ReadOnly) <> 0 Then
                 b_Save_Old_DD = True
             Else
-                If b_ReadOnly Then File_Create(s_FileLock)
+                If b_ReadOnly AndAlso Not b_Save_Old_DD Then File_Create(s_FileLock)
             End If
             Set_Colors(b_Save_Old_DD, s_FFF, s_BasePer, i_RR)
             ' Once a data file exists, the "+" formulas are dropped and only the plain ".CALC" set

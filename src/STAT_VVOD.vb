@@ -308,8 +308,8 @@ Partial Public Class STAT_VVOD
     End Sub
 
     ''' <summary>
-    ''' Removes this cell's lock file first and saves afterwards when allowed. A failed save cancels
-    ''' the close.
+    ''' Saves when allowed, then removes this cell's lock file. A failed save cancels the close and
+    ''' keeps the lock.
     ''' </summary>
     Private Sub STAT_VVOD_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
@@ -338,18 +338,7 @@ Partial Public Class STAT_VVOD
         G_Card = STAT.g_Dir_Dat + "\DAT_" + STAT_VV.Txt_YYYY.Text.Substring(2, 2) + G_Card + "." + G_Pap + "\" + G_D_Str _
                     + "." + STAT_Cod.N_Char(G_I_Gr) + ".LOCK"
         ' The lock path uses the last two digits of the year, so 2024 gives 24. A year text
-        ' shorter than four characters throws here. A read-only grid leaves the lock file in
-        ' place.
-        If Not Data_DD.ReadOnly Then
-            If System.IO.File.Exists(G_Card) Then
-                Try
-                    System.IO.File.Delete(G_Card)
-                Catch ex As Exception
-                    ' A failed delete is only reported, and closing goes on.
-                    MsgBox(ex.Message, MsgBoxStyle.Critical, "Ошибка при удалении файла блокировки !!!")
-                End Try
-            End If
-        End If
+        ' shorter than four characters throws here.
 
         '___ Проверка начальных условий
         G_Que = False
@@ -365,6 +354,19 @@ Partial Public Class STAT_VVOD
         If Err1 Then
             e.Cancel = True
             Exit Sub
+        End If
+
+        ' The lock is removed only once the window closes. A read-only grid leaves the lock file
+        ' in place.
+        If Not Data_DD.ReadOnly Then
+            If System.IO.File.Exists(G_Card) Then
+                Try
+                    System.IO.File.Delete(G_Card)
+                Catch ex As Exception
+                    ' A failed delete is only reported, and closing goes on.
+                    MsgBox(ex.Message, MsgBoxStyle.Critical, "Ошибка при удалении файла блокировки !!!")
+                End Try
+            End If
         End If
 
     End Sub

@@ -125,7 +125,7 @@ Partial Public Class STAT_Z
         If i_Poz = -1 Then
             AAdd_S(a_Link, s_FFF + " " + s_RR)
             AAdd_S(a_Link, s_FFF + " " + s_RR + " -1")
-            i_Poz = a_Link.GetUpperBound(0)
+            i_Poz = a_Link.GetUpperBound(0) - 1
         End If
     End Function
 
@@ -271,7 +271,7 @@ Partial Public Class STAT_Z
                     If List_Box.Items.Count = 0 Then Exit For
                     ss = List_Box.Items(i)
                     If Mid$(ss, 1, 1) <> " " Then Exit For
-                    Me.List_Box.Items.Remove(ss)
+                    Me.List_Box.Items.RemoveAt(i)
                     If List_Box.Items.Count = 0 Then Exit For
                     If i = List_Box.Items.Count Then Exit For
                     i = i - 1

@@ -205,7 +205,7 @@ Public Class STAT_mail
             End Try
             '
             s_FFF = s_FFF.Trim
-            If s_FFF.Length > 0 Then
+            If s_FFF.Split(" "c).Length >= 3 Then
                 a_InpTmp = s_FFF.Split(" "c)
                 ' The header needs at least three space-separated tokens. The period is the third-
                 ' and second-to-last tokens joined, and the form code is token 2. For example, "!

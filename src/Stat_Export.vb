@@ -518,7 +518,7 @@ Public Class Stat_Export
                                 ss_Pod = A_REG(j)
                                 ss_YY = System.IO.File.ReadAllText(ss_Pod, System.Text.Encoding.Default)
                                 If System.IO.File.Exists(ss_Nm) Then
-                                    ss_Pod = System.IO.File.ReadAllText(ss_Nm)
+                                    ss_Pod = System.IO.File.ReadAllText(ss_Nm, System.Text.Encoding.Default)
                                     Try
                                         System.IO.File.WriteAllText(ss_Nm, ss_Pod & vbCrLf & ss_YY, System.Text.Encoding.Default)
                                     Catch ex As Exception

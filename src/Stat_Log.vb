@@ -816,7 +816,7 @@ Module Stat_Log
                                 ' not marked as failed.
                                 MsgBox("При чтении матрицы данных не найден идентификатор строки !!!", MsgBoxStyle.Critical, s_File)
                             Else
-                                For j = 1 To aa.GetUpperBound(0) - 1
+                                For j = 1 To aa.GetUpperBound(0)
                                     a_DD(i_Str)(j - 1) = aa(j)
                                 Next j
                             End If
