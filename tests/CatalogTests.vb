@@ -110,6 +110,7 @@ Public Class CatalogTests
     <Fact>
     Public Sub ClassifierSubsetGetsAUnitFromTheMasterList()
         Dim dir = TestEnv.Prepare("catalog")
+        File.WriteAllText(Path.Combine(dir, "SHIF", "SHIFB.TXT"), "3 ЮЖНЫЙ РАЙОН" & vbCrLf)
         Dim units = 0, subset = ""
         Run(Sub()
                           Dim main = TestEnv.StartStat()
@@ -121,6 +122,8 @@ Public Class CatalogTests
                                                                     k.Data_SHIF.Rows(2).Cells(0).Value = True
                                                                     TestCalls.CallPrivate(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 2, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
                                                                     k.mnu_Перенести.PerformClick()
+                                                                    ' Another subset is refused while this one is unsaved.
+                                                                    k.Combo_Box.Text = "B"
                                                                     k.mnu_Сохранить.PerformClick()
                                                                     f.Close()
                                                                 End Sub)
@@ -128,8 +131,28 @@ Public Class CatalogTests
                       End Sub)
         Assert.Equal(5, units)
         Assert.Equal("1", subset)
+        Assert.Contains(TestEnv.Messages, Function(m) m.StartsWith("НЕ СОХРАНЕНО !!!"))
         Dim lines = TestEnv.ReadText(Path.Combine(dir, "SHIF", "SHIFA.TXT")).Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal({"1 ЦЕНТРАЛЬНЫЙ РАЙОН", "2 СЕВЕРНЫЙ РАЙОН"}, lines.Take(2).ToArray())
+        ' With the master list alone, it is still shown and a new subset can be made.
+        File.Delete(Path.Combine(dir, "SHIF", "SHIFA.TXT"))
+        File.Delete(Path.Combine(dir, "SHIF", "SHIFB.TXT"))
+        Run(Sub()
+                          Dim main = TestEnv.StartStat()
+                          TestCalls.WhenShown("Form_Классификатор", Sub(f)
+                                                                    Dim k = CType(f, Form_Классификатор)
+                                                                    units = k.Data_SHIF.Rows.Count
+                                                                    TestEnv.OnShown("Form", Sub(box)
+                                                                                                box.Controls.OfType(Of TextBox)().First().Text = "C"
+                                                                                                box.DialogResult = DialogResult.OK
+                                                                                            End Sub)
+                                                                    k.menu_SHIF.PerformClick()
+                                                                    f.Close()
+                                                                End Sub)
+                          main.Menu_Классификатор_Редактировать.PerformClick()
+                      End Sub)
+        Assert.Equal(5, units)
+        Assert.True(File.Exists(Path.Combine(dir, "SHIF", "SHIFC.TXT")))
     End Sub
 
     <Theory>

@@ -55,14 +55,19 @@ Public Class LoadTests
     Public Sub LogicControlRules()
         ' Unit 3 breaks every rule of the LOG: a comparison, a link to section 02, to the year before
         ' and to December of the year before (-0-12), a row range, SUMM_S, SUMM_G and an IF; its file
-        ' carries a third section, which form 001 does not have.
+        ' carries a third section, which form 001 does not have. Then offset placeholders: several values,
+        ' a span, two offsets on one line.
         Dim dir = TestEnv.Prepare("load")
+        File.AppendAllText(Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.LOG"),
+                           String.Join(vbCrLf, "", "// СДВИГ ЗНАЧЕНИЙ", "S= 3,2", "1\(S-1)\1 > 0", "",
+                                       "// СДВИГ ДИАПАЗОНА", "S= 2-3", "1\(S-1)\1 > 0", "", "// ДВА СДВИГА", "S= 0", "1\(S+1)\1 - 1\(S+2)\1 < 10", ""))
         Menu("Menu_Load_1_Click", "Stat_LoadDD", Sub(f) Open(CType(f, Stat_LoadDD).Tree_View, "3_001_2412"))
         Assert.StartsWith("PR_??" & vbCrLf & "! 0000 001 01 24 12 3" & vbCrLf & "1 10 20 5", Dat(dir, "2412", "3.01"))
         Dim log = TestEnv.ReadText(Directory.GetFiles(Path.Combine(dir, "TEMP"), "LOG_3_001-*.HTM").Single())
         For Each part In {"// СРАВНЕНИЕ", "10  <> -2 * 10", "// ДРУГОЙ РАЗДЕЛ", "10  <  50", "// ПРОШЛЫЙ ГОД",
                           "// ДЕКАБРЬ ПРОШЛОГО ГОДА", "20  <  30", "// ДИАПАЗОН СТРОК", "-2 < 0",
-                          "// СУММА СТРОК", "8 <> 99", "// СУММА ГРАФ", "121 <> 40", "// УСЛОВИЕ", "НАРУШЕНО УСЛОВИЕ : ЕСЛИ"}
+                          "// СУММА СТРОК", "8 <> 99", "// СУММА ГРАФ", "121 <> 40", "// УСЛОВИЕ", "НАРУШЕНО УСЛОВИЕ : ЕСЛИ",
+                          "// СДВИГ ЗНАЧЕНИЙ", "// СДВИГ ДИАПАЗОНА", "// ДВА СДВИГА"}
             Assert.Contains(part, log)
         Next
         Assert.DoesNotContain("ВНИМАНИЕ", log)

@@ -57,10 +57,13 @@ Public Class MailTests
         Dim dir = TestEnv.Prepare("mail")
         Directory.Delete(Path.Combine(dir, "MAIL", "INBOX", "1"), True)
         File.WriteAllText(Path.Combine(dir, "MAIL", "INBOX", "2", "1_001.rar"), "RAR")
+        File.WriteAllText(Path.Combine(dir, "MAIL", "INBOX", "2", "4_001.txt"), "Добрый день!" & vbCrLf)
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
         File.WriteAllText(ini, File.ReadAllText(ini).Replace("MM=12", "MM=5"))
         Dim texts = CheckMail(dir, "MAIL_IN" & vbCrLf & "MAIL_LOAD" & vbCrLf & "SUPER_LOG")
         Assert.Contains(texts, Function(t) t.StartsWith("ОШИБКА !!! Недопустимое значение даты !!! 3_001.TXT - cкопирован как 3_001_2412 ["))
+        ' A letter whose "!" line is no header takes the window's period, as a name without one.
+        Assert.Contains(texts, Function(t) t.StartsWith("ОШИБКА !!! Недопустимое значение кода региона !!! 4_001.TXT - cкопирован как 4_001_2405 ["))
         Assert.Equal(2, Directory.GetFiles(Path.Combine(dir, "IMPORT"), "?_001_2412 [*].TXT").Length)
         Assert.False(Directory.Exists(Path.Combine(dir, "DAT", "DAT_2412.001")))
         Assert.True(File.Exists(Path.Combine(dir, "IMPORT", "ARCHIVE", "2405", "001", "1_001_2405.RAR")))
