@@ -155,6 +155,27 @@ Public Class ExportTests
         Assert.Equal(TestEnv.ReadText(Path.Combine(TestEnv.RepoDir(), "config", "SHIF", "SUMM2.TXT")), TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
         Assert.Equal("100:" & Crlf & "99" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM3.TXT")))
         Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
+        ' A chain 99 > 1 > 2 > 3: group 1 has no member without children, so it is not written.
+        dir = TestEnv.Prepare("export")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          TestCalls.WhenShown("Form_SUMM", Sub(f)
+                                                    Dim fs = CType(f, Form_SUMM)
+                                                    fs.menu_Группу.PerformClick()
+                                                    RowDoubleClick(fs.Data_Grid, 4)
+                                                    Dim parent = fs.Tree_View.Nodes(0)
+                                                    For Each r In {1, 2, 3}
+                                                        fs.Tree_View.SelectedNode = parent
+                                                        RowDoubleClick(fs.Data_Grid, r)
+                                                        parent = parent.Nodes(0)
+                                                    Next
+                                                    fs.menu_Сохранить.PerformClick()
+                                                End Sub)
+                          main.menu_ФормированиеСумматоров.PerformClick()
+                      End Sub)
+        Assert.Null(TestCalls.Failure)
+        Assert.Equal("99:" & Crlf & "1" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
+        Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
     End Sub
 
     Private Shared Sub RowDoubleClick(g As DataGridView, row As Integer)

@@ -140,6 +140,53 @@ Public Class STZTests
     End Sub
 
     <Fact>
+    Public Sub FreeTableLinksEachSectionThroughItsOwnPair()
+        Dim dir = TestEnv.Prepare("stz")
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          z.Menu_Reg.PerformClick()
+                          ClickCell(z, 0, 1)
+                          z.Tree_View.SelectedNode = z.Tree_View.Nodes(0).Nodes(1)
+                          TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+                          ClickCell(z, 0, 1)
+                          z.Btn_Save.PerformClick()
+                          TestEnv.OnShown("Form", Sub(f)
+                                                      f.Controls.OfType(Of TextBox)().First().Text = "Таблица"
+                                                      CType(f.AcceptButton, Button).PerformClick()
+                                                  End Sub)
+                          z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
+                          TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+                          ' Each section's cells go through its own pair of links.
+                          Assert.Equal({"1: 001 01", "2: 001 01 -1", "3: 001 02", "4: 001 02 -1", "STR 1", "1 = 1\1\2", "2 = 2\1\2", "3 = 100* (g1- g2) / g2",
+                                        "DEC", "3 2", "STR 2", "1 = 3\1\2", "2 = 4\1\2", "3 = 100* (g1- g2) / g2", "DEC", "3 2", "COD", "0"},
+                                       Lines(Path.Combine(dir, "PASP", "Таблица.PSP")))
+                      End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DeletingACustomLineTakesItsOwnDerivedLines()
+        TestEnv.Prepare("stz")
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          z.Menu_Formul_APPG.PerformClick()
+                          ClickCell(z, 0, 1)
+                          z.Menu_Formul_APPG.PerformClick()
+                          ClickCell(z, 0, 2)
+                          z.Menu_Formul_APPG.PerformClick()
+                          z.Menu_Formul_CalcName.Text = "доля"
+                          z.Menu_Formul_CalcFormul.Text = "00101\1\2/00101\1\1"
+                          z.Menu_Formul_CalcDec.Text = "1"
+                          z.Menu_Formul_CalcAdd.PerformClick()
+                          ' The custom line's prior-year line goes with it, not the equal one of the first cell.
+                          z.List_Box.SelectedIndex = 3
+                          z.Menu_Formul_CalcDel.PerformClick()
+                          Assert.Equal({"Форма 001 раздел 01 стр.1 гр.2", " - показатель АППГ", "Форма 001 раздел 01 стр.1 гр.3"}, z.List_Box.Items.Cast(Of String)().ToArray())
+                      End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ShareWithoutChosenLineIsNotSaved()
         Dim dir = TestEnv.Prepare("stz")
         TestEnv.RunUi(Sub()
