@@ -140,7 +140,9 @@ Public Class EntryTests
         Assert.Empty(TestEnv.Messages)
     End Sub
 
-    ''' <summary>A letter typed into a cell is refused; once corrected the table saves.</summary>
+    ''' <summary>A letter typed into a cell is refused; once corrected the table saves. With NET_LOCK an
+    ''' open table is locked, also while a save on close fails; a table of another period opens
+    ''' view-only and leaves no lock.</summary>
     <Fact>
     Public Sub NonNumericCellIsRefused()
         Dim dir = TestEnv.Prepare("entry")
@@ -154,6 +156,22 @@ Public Class EntryTests
                                             End Sub)
                       End Sub)
         Assert.Contains("1 10 0 0" & vbCrLf, Dat(dir, "1.01"))
+        AddToStatWin(dir, "NET_LOCK")
+        Dim lock = Path.Combine(dir, "DAT", "DAT_2412.001", "1.01.LOCK")
+        Dim locked As New List(Of Boolean)
+        TestEnv.RunUi(Sub() EnterTable(OpenVV(), 1, Sub(d)
+                                                         locked.Add(File.Exists(lock))
+                                                         EntryEnv.TypeCell(d.Data_DD, 0, 0, "1о")
+                                                         d.Menu_ExitWrite.PerformClick()
+                                                         locked.Add(File.Exists(lock))
+                                                         EntryEnv.TypeCell(d.Data_DD, 0, 0, "10")
+                                                         d.Menu_ExitWrite.PerformClick()
+                                                     End Sub))
+        locked.Add(File.Exists(lock))
+        Assert.Equal({True, True, False}, locked)
+        CopyToJanuary(dir)
+        TestEnv.RunUi(Sub() EnterTable(OpenInJanuary(), 2, Sub(d) d.Menu_Exit_NotWrite.PerformClick()))
+        Assert.False(File.Exists(Path.Combine(dir, "DAT", "DAT_2501.001", "2.01.LOCK")))
     End Sub
 
     <Fact>
