@@ -238,6 +238,8 @@ Public Class CalcTests
     Public Sub FormulaRulesLinksShiftsIfDecRangSortAndDivisionByZero()
         Dim dir = TestEnv.Prepare("calc")
         ' Ranks of a DEC 6 column whose values have fewer decimals (27,5).
+        File.WriteAllText(Path.Combine(dir, "PASP", "Сдвиг.PSP"), "1: 001 01 -0 -12" & vbCrLf & "DAT" & vbCrLf & "1= 1\1\1" & vbCrLf)
+        File.WriteAllText(Path.Combine(dir, "PASP", "Вирт.PSP"), "1: 001 01" & vbCrLf & "DAT" & vbCrLf & "V1= 1\1\1" & vbCrLf & "V2= 1\1\2" & vbCrLf & "1= 0+VV1+V1+V2" & vbCrLf)
         File.WriteAllText(Path.Combine(dir, "PASP", "Ранг.PSP"), "1: 001 01" & vbCrLf & "DAT" & vbCrLf & "1= 1\1\1/4" & vbCrLf & "2= 0" & vbCrLf & "DEC" & vbCrLf & "1 6" & vbCrLf & "RANG" & vbCrLf & "1 2" & vbCrLf)
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
@@ -258,6 +260,12 @@ Public Class CalcTests
                           t = Rows(Path.Combine(dir, "EXPORT", "1.HTM"))
                           Assert.Equal({"Центральный район", "27,5000", "1"}, t(2))
                           Assert.Empty(TestEnv.Messages)
+                          ' A month shift past January carries into the year: December of 2023.
+                          Run(main, "Сдвиг")
+                          Assert.Equal({"Центральный район", "100"}, Rows(Path.Combine(dir, "EXPORT", "1.HTM"))(2))
+                          ' Both V after an inner VV are substituted; the VV itself cannot be computed.
+                          Run(main, "Вирт")
+                          Assert.Equal({"Ошибка вычисления !!!: 0+VV1+(110)+(20)"}, TestEnv.Messages)
                       End Sub)
     End Sub
 
