@@ -52,6 +52,13 @@ Public Class ReportsTests
         sh = Sheet(Path.Combine(dir, "EXPORT", "2_002_2412 - Северный район.XLS"))
         Assert.Equal("Руководитель: Петров П.П.", sh.GetRow(2).GetCell(0).StringCellValue)
         Assert.Equal(11.0, sh.GetRow(5).GetCell(1).NumericCellValue)
+        ' Column identifiers that do not read 1, 2: the unit's workbook is left unsaved.
+        dir = TestEnv.Prepare("reports")
+        Dim cnv = Path.Combine(dir, "FORM", "2024_12.002", "002_1.CNV")
+        File.WriteAllText(cnv, TestEnv.ReadText(cnv).Replace("A5 B5 C5", "A5 C5 B5"))
+        ExportAll("2024 12", "002", "Центральный район")
+        Assert.DoesNotContain(TestEnv.Messages, Function(m) m.StartsWith("Информация выгружена"))
+        Assert.Equal("Форма 002. Выпуск продукции за отчетный_период", Sheet(Path.Combine(dir, "EXPORT", "002_2412 - Центральный район.XLS")).GetRow(0).GetCell(0).StringCellValue)
     End Sub
 
     ''' <summary>Form 001, one unit: the .DOC template (a text file to the Word stand-in), for a
