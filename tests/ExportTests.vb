@@ -133,22 +133,13 @@ Public Class ExportTests
     <Fact>
     Public Sub FormingSummatorsFromTheUnitRegisterWritesSummFiles()
         Dim dir = TestEnv.Prepare("export")
-        TestEnv.RunUi(Sub()
-                          Dim main = TestEnv.StartStat()
-                          TestCalls.WhenShown("Form_SUMM", Sub(f)
-                                                    Dim fs = CType(f, Form_SUMM)
-                                                    fs.menu_Группу.PerformClick()
-                                                    ' Rows 0-4 are the whole (100, marked), units 1, 2, 3 and 99: 99 as a root, 1, 2 and 3 below it.
-                                                    RowDoubleClick(fs.Data_Grid, 4)
-                                                    fs.Tree_View.SelectedNode = fs.Tree_View.Nodes(0)
-                                                    For Each r In {0, 1, 2, 3}
-                                                        RowDoubleClick(fs.Data_Grid, r)
-                                                    Next
-                                                    fs.menu_Сохранить.PerformClick()
-                                                End Sub)
-                          main.menu_ФормированиеСумматоров.PerformClick()
+        ' Rows 0-4 are the whole (100, marked), units 1, 2, 3 and 99: 99 as a root, 1, 2 and 3 below it.
+        FormSummators(Sub(fs)
+                          fs.Tree_View.SelectedNode = fs.Tree_View.Nodes(0)
+                          For Each r In {0, 1, 2, 3}
+                              RowDoubleClick(fs.Data_Grid, r)
+                          Next
                       End Sub)
-        Assert.Null(TestCalls.Failure)
         ' What the dialog writes is the shipped summator, which Суммирование reads at the start
         ' (SummationAddsMembersIntoTargetPerSectionAndArchivesOldTotals); the header is the first line of SHIF.TXT, the whole.
         Assert.Equal("99:" & Crlf & "1" & Crlf & "2" & Crlf & "3" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
@@ -157,25 +148,33 @@ Public Class ExportTests
         Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
         ' A chain 99 > 1 > 2 > 3: group 1 has no member without children, so it is not written.
         dir = TestEnv.Prepare("export")
+        FormSummators(Sub(fs)
+                          Dim parent = fs.Tree_View.Nodes(0)
+                          For Each r In {1, 2, 3}
+                              fs.Tree_View.SelectedNode = parent
+                              RowDoubleClick(fs.Data_Grid, r)
+                              parent = parent.Nodes(0)
+                          Next
+                      End Sub)
+        Assert.Equal("99:" & Crlf & "1" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
+        Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
+    End Sub
+
+    ''' <summary>Формирование сумматоров in group mode: unit 99 (row 4) as the root, then build adds
+    ''' below it, and Сохранить.</summary>
+    Private Shared Sub FormSummators(build As Action(Of Form_SUMM))
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           TestCalls.WhenShown("Form_SUMM", Sub(f)
                                                     Dim fs = CType(f, Form_SUMM)
                                                     fs.menu_Группу.PerformClick()
                                                     RowDoubleClick(fs.Data_Grid, 4)
-                                                    Dim parent = fs.Tree_View.Nodes(0)
-                                                    For Each r In {1, 2, 3}
-                                                        fs.Tree_View.SelectedNode = parent
-                                                        RowDoubleClick(fs.Data_Grid, r)
-                                                        parent = parent.Nodes(0)
-                                                    Next
+                                                    build(fs)
                                                     fs.menu_Сохранить.PerformClick()
                                                 End Sub)
                           main.menu_ФормированиеСумматоров.PerformClick()
                       End Sub)
         Assert.Null(TestCalls.Failure)
-        Assert.Equal("99:" & Crlf & "1" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
-        Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
     End Sub
 
     Private Shared Sub RowDoubleClick(g As DataGridView, row As Integer)

@@ -27,6 +27,16 @@ Public Class STZTests
         z.Numeric_UpDown.Value = n
     End Sub
 
+    ''' <summary>Names the query in the InputBox that Сохранить shows and double-clicks the first target folder.</summary>
+    Private Shared Sub SaveAs(z As STAT_Z, name As String)
+        TestEnv.OnShown("Form", Sub(f)
+                                    f.Controls.OfType(Of TextBox)().First().Text = name
+                                    CType(f.AcceptButton, Button).PerformClick()
+                                End Sub)
+        z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
+        TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+    End Sub
+
     Private Shared Function Lines(path As String) As String()
         Return TestEnv.ReadText(path).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
@@ -42,12 +52,7 @@ Public Class STZTests
                           ClickCell(z, 0, 1)
                           z.Btn_Save.PerformClick()
                           Assert.Equal(" >> .\PASP", z.Tree_View.Nodes(0).Text)
-                          TestEnv.OnShown("Form", Sub(f)
-                                                      f.Controls.OfType(Of TextBox)().First().Text = "Занятые"
-                                                      CType(f.AcceptButton, Button).PerformClick()
-                                                  End Sub)
-                          z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
-                          TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+                          SaveAs(z, "Занятые")
                           Assert.Equal({"1: 001 01", "2: 001 01 -1", "DAT", "1= 1\1\2", "2= 2\1\2",
                                         "3= 100*(1\1\2 - 2\1\2)/2\1\2", "DEC", "3 2"},
                                        Lines(Path.Combine(dir, "PASP", "Занятые.PSP")))
@@ -151,12 +156,7 @@ Public Class STZTests
                           TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
                           ClickCell(z, 0, 1)
                           z.Btn_Save.PerformClick()
-                          TestEnv.OnShown("Form", Sub(f)
-                                                      f.Controls.OfType(Of TextBox)().First().Text = "Таблица"
-                                                      CType(f.AcceptButton, Button).PerformClick()
-                                                  End Sub)
-                          z.Tree_View.SelectedNode = z.Tree_View.Nodes(0)
-                          TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
+                          SaveAs(z, "Таблица")
                           ' Each section's cells go through its own pair of links.
                           Assert.Equal({"1: 001 01", "2: 001 01 -1", "3: 001 02", "4: 001 02 -1", "STR 1", "1 = 1\1\2", "2 = 2\1\2", "3 = 100* (g1- g2) / g2",
                                         "DEC", "3 2", "STR 2", "1 = 3\1\2", "2 = 4\1\2", "3 = 100* (g1- g2) / g2", "DEC", "3 2", "COD", "0"},
