@@ -53,6 +53,7 @@ Public Module TestEnv
                                 Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
                                 AddHandler timer.Tick, AddressOf Tick
                                 timer.Start()
+                                AddHandler Application.ThreadException, Sub(s, e) failure = e.Exception
                                 Try
                                     body()
                                 Catch ex As Exception
