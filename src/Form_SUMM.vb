@@ -67,10 +67,13 @@ Public Class Form_SUMM
                         End Try
                     Next
                 End If
+            Else
+                menu_Добавить.Visible = False
+                menu_Сохранить.Visible = False
             End If
         Else
-            ' Without the register there is nothing to list, so adding and saving are hidden and
-            ' old files stay.
+            ' Without the register there is nothing to list, so adding and saving are hidden (as for
+            ' a register without entries above) and old files stay.
             menu_Добавить.Visible = False
             menu_Сохранить.Visible = False
         End If

@@ -512,7 +512,7 @@ Public Class Stat_Export
 
                     For i = 0 To A_Files.Length - 1
                         ss_MM = A_Files(i)
-                        A_REG = System.IO.Directory.GetFiles(ss_MM, ss_Cod & ".??")
+                        A_REG = System.IO.Directory.GetFiles(ss_MM, CInt(ss_Cod) & ".??")
                         If A_REG.Length > 0 Then
                             For j = 0 To A_REG.Length - 1
                                 ss_Pod = A_REG(j)
@@ -603,8 +603,8 @@ Public Class Stat_Export
                     o_T = o_Node.Nodes(i)
                     Text = o_T.Text
                     ' b_Inf is False, so each report only returns text, and the single file is
-                    ' written below.
-                    ss_Pod = Export_Reg(o_T.Tag, o_T.Text, o_Node.Text, b_Inf, k)
+                    ' written below. The "Нет данных" node of an empty folder gives no text.
+                    ss_Pod = If(IsNothing(o_T.Tag), "", Export_Reg(o_T.Tag, o_T.Text, o_Node.Text, b_Inf, k))
 
                     If ss_Pod.Length = 0 Then
                         MsgBox(o_T.Text, MsgBoxStyle.Critical, "Ошибка при экспорте данных !!!")
@@ -637,11 +637,11 @@ Public Class Stat_Export
                 ' Text showed the report being processed and is restored here.
                 Text = ss_YY
 
-            Else
+            ElseIf Not IsNothing(o_Node.Tag) Then
 
                 b_Inf = True
                 ' A report node is exported alone to its own file. The parent text supplies the
-                ' year, month and form parts.
+                ' year, month and form parts. The "Нет данных" node of an empty folder has no Tag.
                 Export_Reg(o_Node.Tag, o_Node.Text, o_Node.Parent.Text, b_Inf, k)
 
             End If
@@ -837,9 +837,8 @@ Public Class Stat_Export
 
         ss_FFFF = ""
 
-        ' The code is matched as written, without the integer conversion applied in
-        ' Stat_Export_Load.
-        A_Files = System.IO.Directory.GetFiles(ss_Prod, s_COD & ".??")
+        ' The code is matched in its integer form, as in Stat_Export_Load.
+        A_Files = System.IO.Directory.GetFiles(ss_Prod, CInt(s_COD) & ".??")
 
         ' Finding no files is only reported; the function still returns False, so the caller
         ' removes the node.
@@ -1191,10 +1190,9 @@ Public Class Stat_Export
                         s_YY = s_YY.Substring(0, i).Trim
                     End If
 
-                    ' ss_Nm is the bracket text as written, while Load found these files through
-                    ' the integer form of the code. The two agree only for codes without leading
-                    ' zeros.
-                    A_Files = System.IO.Directory.GetFiles(ss_Prod & s_YY, ss_Nm & ".??")
+                    ' ss_Nm is the bracket text as written; the files are named by the integer form
+                    ' of the code, as Load found them.
+                    A_Files = System.IO.Directory.GetFiles(ss_Prod & s_YY, CInt(ss_Nm) & ".??")
 
                     If A_Files.Length > 0 Then
 

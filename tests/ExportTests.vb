@@ -32,6 +32,14 @@ Public Class ExportTests
         Return Path.Combine(dir, "DAT", "DAT_2412.001", name)
     End Function
 
+    ''' <summary>Writes unit 2's code in the register and the summator as 02; its files stay named 2.NN.</summary>
+    Private Shared Sub LeadingZero(dir As String)
+        For Each name In {"SHIF.TXT", "SUMM2.TXT"}
+            Dim file = Path.Combine(dir, "SHIF", name)
+            IO.File.WriteAllText(file, TestEnv.ReadText(file).Replace(Crlf & "2", Crlf & "02"))
+        Next
+    End Sub
+
     Private Shared Sub AddKeys(dir As String, keys As String)
         Dim ini = Path.Combine(dir, "STAT_WIN.INI")
         File.WriteAllText(ini, TestEnv.ReadText(ini).Replace("SUMM2.TXT" & Crlf, "SUMM2.TXT" & Crlf & keys & Crlf))
@@ -69,12 +77,13 @@ Public Class ExportTests
     <Fact>
     Public Sub ExportForPeriodWritesUnitReportPeriodAndAllPeriodsFiles()
         Dim dir = TestEnv.Prepare("export")
+        LeadingZero(dir)
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Assert.True(ex.Button_ALL.Visible AndAlso ex.Button_REG.Visible)
-                                                      DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[2]"))
+                                                      DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[02]"))
                                                       DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[1]").Nodes(0))
                                                       ex.Tree_View.SelectedNode = Node(ex.Tree_View.Nodes, "[3]")
                                                       ex.Button_REG.PerformClick()
@@ -83,7 +92,7 @@ Public Class ExportTests
                           main.Menu_Exp_Period.PerformClick()
                       End Sub)
         Assert.Null(TestCalls.Failure)
-        Dim unit = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "2_202412.TXT"))
+        Dim unit = TestEnv.ReadText(Path.Combine(dir, "EXPORT", "02_202412.TXT"))
         Assert.StartsWith("PR_++" & Crlf & "! 0000 001 01 24 12 2" & Crlf & "1 10 20 30", unit)
         Assert.Contains("! 0000 001 02 24 12 2" & Crlf & "1 0.25 1", unit)
         Assert.StartsWith("! 0000 001 01 24 12 1" & Crlf & "1 1 2 3", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "1_001_2412.TXT")))
@@ -158,6 +167,16 @@ Public Class ExportTests
                       End Sub)
         Assert.Equal("99:" & Crlf & "1" & Crlf, TestEnv.ReadText(Path.Combine(dir, "SHIF", "SUMM2.TXT")))
         Assert.False(File.Exists(Path.Combine(dir, "SHIF", "SUMM1.TXT")))
+        ' A register without entries (and no summators) offers no adding.
+        dir = TestEnv.Prepare("export")
+        Array.ForEach(Directory.GetFiles(Path.Combine(dir, "SHIF"), "SUMM*.TXT"), Sub(f) File.Delete(f))
+        File.WriteAllText(Path.Combine(dir, "SHIF", "SHIF.TXT"), "")
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          TestCalls.WhenShown("Form_SUMM", Sub(f) Assert.False(CType(f, Form_SUMM).menu_Добавить.Available))
+                          main.menu_ФормированиеСумматоров.PerformClick()
+                      End Sub)
+        Assert.Null(TestCalls.Failure)
     End Sub
 
     ''' <summary>Формирование сумматоров in group mode: unit 99 (row 4) as the root, then build adds
@@ -185,12 +204,13 @@ Public Class ExportTests
     Public Sub DeletionFollowsMenuAndRightsAndExportAfterItOpensInExportMode()
         Dim dir = TestEnv.Prepare("export")
         AddKeys(dir, "DEL_PODR" & Crlf & "DEL_0PODR")
+        LeadingZero(dir)
         TestEnv.RunUi(Sub()
                           Dim main = TestEnv.StartStat()
                           TestCalls.WhenShown("Stat_Export", Sub(f)
                                                       Dim ex = CType(f, Stat_Export)
                                                       Assert.Equal("Удаление подразделения.", ex.Text)
-                                                      DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[2]").Nodes(0))
+                                                      DoubleClick(ex.Tree_View, Node(ex.Tree_View.Nodes, "[02]").Nodes(0))
                                                   End Sub)
                           main.Menu_Уд_Подр.PerformClick()
                           TestCalls.WhenShown("Stat_Export", Sub(f)
@@ -240,6 +260,22 @@ Public Class ExportTests
                           main.Menu_Export.PerformClick()
                       End Sub)
         Assert.Equal({"Ошибка при экспорте данных !!!: Thumbs"}, TestEnv.Messages.ToArray())
+        Assert.False(File.Exists(Path.Combine(dir, "EXPORT", "2024 12 001.TXT")))
+        ' An emptied folder: its "Нет данных" node exports nothing, and the folder reports it.
+        dir = TestEnv.Prepare("export")
+        Array.ForEach(Directory.GetFiles(Path.Combine(dir, "DAT", "DAT_2412.001")), Sub(f) File.Delete(f))
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          TestCalls.WhenShown("Stat_Export", Sub(f)
+                                                      Dim tv = CType(f, Stat_Export).Tree_View
+                                                      tv.SelectedNode = tv.Nodes(0)
+                                                      DoubleClick(tv, tv.Nodes(0).Nodes(0))
+                                                      DoubleClick(tv, tv.Nodes(0))
+                                                  End Sub)
+                          main.Menu_Export.PerformClick()
+                      End Sub)
+        Assert.Null(TestCalls.Failure)
+        Assert.Equal({"Ошибка при экспорте данных !!!: Нет данных"}, TestEnv.Messages.ToArray())
         Assert.False(File.Exists(Path.Combine(dir, "EXPORT", "2024 12 001.TXT")))
     End Sub
 End Class
