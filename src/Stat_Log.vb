@@ -301,6 +301,7 @@ Module Stat_Log
                             If i > aa.GetUpperBound(0) Then
                                 MsgBox("Ошибка в блоке контроля логики !!!" & vbCrLf & a_Txt(i_Log))
                                 b_Error = True
+                                Exit For
                             End If
                         End If
                         ss = aa(i)
@@ -1145,6 +1146,7 @@ Module Stat_Log
                         ' marker.
                         If ss.IndexOf("//") = -1 Then ss = ss & " //"
                         F_A_Sel = A_Sel_Add(s_Cod, ss, a_Sel, a_DD, a_Cnf, a_Form, s_FFF, i_RR, s_YYMM)
+                        If F_A_Sel Then Exit For
 
                     ElseIf ss.IndexOf(":") = 0 Then
                         MsgBox("Не выделена ссылка на формо-раздел-дату !!!", MsgBoxStyle.Critical, ss)
@@ -1160,7 +1162,7 @@ Module Stat_Log
 
         ' When no rule referenced any data, the form's own section is selected.
         If IsNothing(a_Sel) Then
-            F_A_Sel = A_Sel_Add1(s_Cod, a_Sel, a_DD, a_Cnf, a_Form, s_FFF, i_RR, s_YYMM, s_BasePer)
+            F_A_Sel = A_Sel_Add1(s_Cod, a_Sel, a_DD, a_Cnf, a_Form, s_FFF, i_RR, s_YYMM, s_BasePer) Or F_A_Sel
         End If
     End Function
 

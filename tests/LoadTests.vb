@@ -83,6 +83,21 @@ Public Class LoadTests
         Assert.Equal({"SUMM_S(1,4,1) >= 0: Конечная позиция суммарного диапазона > количества строк !!!"}, TestEnv.Messages)
     End Sub
 
+    ''' <summary>A reference that fails before good ones, and a PERIOD line that closes its block: each is
+    ''' reported, and the report is not loaded.</summary>
+    <Fact>
+    Public Sub FaultyReferenceAndPeriodBlockAreReported()
+        For Each c In {("5: 001 09" & vbCrLf, "", "Недопустимое значение идентификатора раздела"),
+                       ("", String.Join(vbCrLf, "", "// ТРИ ПЕРИОДА", "PERIOD 12", "1\1\1 >= 0", "PERIOD 12", "1\1\2 >= 0", "PERIOD 12"), "Ошибка в блоке контроля логики")}
+            Dim log = Path.Combine(TestEnv.Prepare("load"), "FORM", "2024_12.001", "001_2412.01.LOG")
+            File.WriteAllText(log, c.Item1 & TestEnv.ReadText(log) & c.Item2)
+            Dim node = ""
+            Menu("Menu_Load_1_Click", "Stat_LoadDD", Sub(f) node = Open(CType(f, Stat_LoadDD).Tree_View, "1_001_2412").Text)
+            Assert.Equal("Центральный район - 1_001_2412.TXT", node)
+            Assert.Contains(c.Item3, TestEnv.Messages.Single())
+        Next
+    End Sub
+
     <Fact>
     Public Sub RejectedFilesAreNotLoaded()
         Dim dir = TestEnv.Prepare("load")
