@@ -139,8 +139,8 @@ Partial Public Class STAT_Z
     ByVal s_FFF As String, ByVal s_RR As String) As Boolean
         If IsNothing(a_Link) Then
             AAdd_S(a_Link, s_FFF + " " + s_RR + " -1")
-            i_Poz_Pok = 0
-            i_Poz = 1
+            i_Poz_Pok = -1
+            i_Poz = 0
         Else
             i_Poz_Pok = Array.IndexOf(a_Link, s_FFF + " " + s_RR)
             i_Poz = Array.IndexOf(a_Link, s_FFF + " " + s_RR + " -1")
@@ -1434,12 +1434,12 @@ ByRef a_Link() As String, ByVal s_FFF As String, ByVal s_RR As String) As Boolea
         Dim a() As Object
         Dim aa() As Object
         Dim s_Form_Period As String
-        s_Form_Period = Text_YYYY.Text.Trim & N_Char(CType(Text_MM.Text.Trim, Integer))
         a = Nothing
-        If Not IsNumeric(s_Form_Period) Then
+        If Not IsNumeric(Text_YYYY.Text) OrElse Not IsNumeric(Text_MM.Text) Then
             MsgBox("Неправильно введены месяц и год !!!", MsgBoxStyle.Critical)
             Exit Function
         End If
+        s_Form_Period = Text_YYYY.Text.Trim & N_Char(CType(Text_MM.Text.Trim, Integer))
         If IsNothing(a_Form) Then
             MsgBox("Не сформирован классификатор форм !!!", MsgBoxStyle.Critical, "ОШИБКА !!!")
             Exit Function

@@ -142,6 +142,15 @@ Public Class STZTests
                           Assert.Contains("2= 2\1\2", Lines(Path.Combine(dir, "EXPORT", "1.PSP")))
                           Assert.Contains(">мужчины занятые<", TestEnv.ReadText(Path.Combine(dir, "EXPORT", "1.HTM")))
                       End Sub)
+        ' No month: the message, and no form listed.
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          main.Text_MM.Text = ""
+                          Dim z As STAT_Z = WindowsApplication1.My.MyProject.Forms.STAT_Z
+                          z.Show()
+                          Assert.Equal(0, z.Tree_View.Nodes.Count)
+                      End Sub)
+        Assert.Contains(TestEnv.Messages, Function(m) m.EndsWith("Неправильно введены месяц и год !!!"))
     End Sub
 
     <Fact>
@@ -184,6 +193,22 @@ Public Class STZTests
                           z.Menu_Formul_CalcDel.PerformClick()
                           Assert.Equal({"Форма 001 раздел 01 стр.1 гр.2", " - показатель АППГ", "Форма 001 раздел 01 стр.1 гр.3"}, z.List_Box.Items.Cast(Of String)().ToArray())
                       End Sub)
+    End Sub
+
+    ''' <summary>A custom line whose first reference is to the year before: that link is the first.</summary>
+    <Fact>
+    Public Sub CustomLineWhosePriorYearLinkComesFirst()
+        Dim dir = TestEnv.Prepare("stz")
+        TestEnv.RunUi(Sub()
+                          TestEnv.StartStat()
+                          Dim z = OpenSection()
+                          z.Menu_Formul_CalcName.Text = "рост"
+                          z.Menu_Formul_CalcFormul.Text = "00199\1\2/00101\1\2"
+                          z.Menu_Formul_CalcDec.Text = "1"
+                          z.Menu_Formul_CalcAdd.PerformClick()
+                          z.Btn_Calc.PerformClick()
+                      End Sub)
+        Assert.Equal({"1: 001 01 -1", "2: 001 01", "DAT", "1= 1\1\2/2\1\2", "DEC", "1  1"}, Lines(Path.Combine(dir, "EXPORT", "1.PSP")))
     End Sub
 
     <Fact>
