@@ -174,6 +174,7 @@ Partial Public Class STAT_VVOD
                 If a_Err Then Exit For
                 a_Str_DD(i_Int) = a_Str_DD_
             Next
+            If a_Err Then Return a_Err
 
             a_Calc = a_Str_DD
 
@@ -209,6 +210,10 @@ Partial Public Class STAT_VVOD
 
         If F_Id_Str = "I" Then
             ii += i_Int
+        ElseIf Not IsNumeric(F_Id_Str) Then
+            MsgBox("Нечисловое значение идентификатора строки ( " & F_Id_Str & " ) !!!", MsgBoxStyle.Critical, s_Info)
+            F_Id_Str = ""
+            Return F_Id_Str
         ElseIf CType(F_Id_Str, Integer) > a_Int(1) Then
             MsgBox("Значение идентификатора строки ( " & _
                    F_Id_Str & " ) больше допустимого ( " & _

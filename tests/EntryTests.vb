@@ -95,6 +95,11 @@ Public Class EntryTests
             TestEnv.RunUi(Sub() EnterTable(OpenVV(), 1, Sub(d) d.Menu_Exit_NotWrite.PerformClick()))
         Next
         Assert.Equal({"ВНИМАНИЕ !!!: Данные были изменены при перерасчете !!!" & vbCrLf & vbCrLf & "стр.3 гр.1 = 15 ( было 16 )"}, TestEnv.Messages)
+        ' A row identifier in .CALC that is no number is reported.
+        Dim calc = Path.Combine(dir, "FORM", "2024_12.001", "001_2412.01.CALC")
+        File.WriteAllText(calc, TestEnv.ReadText(calc).Replace("1=1\1\1", "1=1\X\1"))
+        TestEnv.RunUi(Sub() EnterTable(OpenVV(), 1, Sub(d) d.Menu_Exit_NotWrite.PerformClick()))
+        Assert.Contains("1\X\1+1\2\1: Нечисловое значение идентификатора строки ( X ) !!!", TestEnv.Messages)
     End Sub
 
     ''' <summary>Unit 2's saved table: decimals cut to .Dec, a row summing to zero, a .ZERO cell, and
