@@ -105,6 +105,8 @@ Public Class Form_Классификатор
         Dim ix As Integer
         Dim k As Integer = e.RowIndex
         Dim i As Integer = 0
+        ' The row for a new entry holds nothing to remove.
+        If Data_Grid.Rows(k).IsNewRow Then Exit Sub
         Dim sS As String = CStr(Data_Grid.Rows(k).Cells(2).Value)
         ' A negative result means the code is not in the master list, so there is no highlight to
         ' undo.

@@ -45,6 +45,7 @@ Public Class STAT_mail
             o_NameSpace = STAT.g_Mail.GetNamespace("MAPI")
         Catch ex As Exception
             MsgBox("Ошибка при запуске MS Outlook", MsgBoxStyle.Critical)
+            Button_Start.Enabled = False
             flag = True
         End Try
         If flag = False Then

@@ -119,6 +119,10 @@ Public Class CatalogTests
                                                                     units = k.Data_SHIF.Rows.Count
                                                                     k.Combo_Box.Text = CStr(k.Combo_Box.Items(0))
                                                                     subset = CStr(k.Data_Grid.Rows(0).Cells(2).Value)
+                                                                    ' The row for a new entry is not removed.
+                                                                    Dim rows = k.Data_Grid.Rows.Count
+                                                                    TestCalls.CallPrivate(k, "Data_Grid_RowHeaderMouseDoubleClick", k.Data_Grid, New DataGridViewCellMouseEventArgs(-1, rows - 1, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)))
+                                                                    Assert.Equal(rows, k.Data_Grid.Rows.Count)
                                                                     k.Data_SHIF.Rows(2).Cells(0).Value = True
                                                                     TestCalls.CallPrivate(k, "Data_SHIF_CellMouseClick", k.Data_SHIF, New DataGridViewCellMouseEventArgs(0, 2, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
                                                                     k.mnu_Перенести.PerformClick()

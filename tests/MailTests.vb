@@ -71,4 +71,21 @@ Public Class MailTests
         ' Nothing loaded: the summary protocol is empty.
         Assert.Equal({"OK !!!: НЕТ ОШИБОК !!!"}, TestEnv.Messages)
     End Sub
+
+    ''' <summary>Outlook gone after the start: Старт stays disabled.</summary>
+    <Fact>
+    Public Sub OutlookGoneAfterStartLeavesStartDisabled()
+        Dim ini = Path.Combine(TestEnv.Prepare("mail"), "STAT_WIN.INI")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("[STAT_WIN]", "[STAT_WIN]" & vbCrLf & "MAIL_IN"))
+        Dim enabled = True
+        TestEnv.RunUi(Sub()
+                          Dim main = TestEnv.StartStat()
+                          main.g_Mail = Nothing
+                          TestCalls.WhenShown("STAT_mail", Sub(f) Return)
+                          main.Menu_Mail.PerformClick()
+                          enabled = WindowsApplication1.My.MyProject.Forms.STAT_mail.Button_Start.Enabled
+                      End Sub)
+        Assert.False(enabled)
+        Assert.Contains(TestEnv.Messages, Function(m) m.EndsWith("Ошибка при запуске MS Outlook"))
+    End Sub
 End Class
