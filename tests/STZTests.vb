@@ -37,6 +37,14 @@ Public Class STZTests
         TestCalls.CallPrivate(z, "Tree_View_NodeMouseDoubleClick", z.Tree_View, Nothing)
     End Sub
 
+    ''' <summary>Adds a custom line with one decimal through the Расчетный показатель menu.</summary>
+    Private Shared Sub AddCustomLine(z As STAT_Z, name As String, formula As String)
+        z.Menu_Formul_CalcName.Text = name
+        z.Menu_Formul_CalcFormul.Text = formula
+        z.Menu_Formul_CalcDec.Text = "1"
+        z.Menu_Formul_CalcAdd.PerformClick()
+    End Sub
+
     Private Shared Function Lines(path As String) As String()
         Return TestEnv.ReadText(path).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
     End Function
@@ -96,10 +104,7 @@ Public Class STZTests
                           ChooseLine(z, 1)
                           z.Menu_Formul_APPG.PerformClick()
                           z.Menu_Formul_TMP.PerformClick()
-                          z.Menu_Formul_CalcName.Text = "доля"
-                          z.Menu_Formul_CalcFormul.Text = "00101\1\2/00101\1\1"
-                          z.Menu_Formul_CalcDec.Text = "1"
-                          z.Menu_Formul_CalcAdd.PerformClick()
+                          AddCustomLine(z, "доля", "00101\1\2/00101\1\1")
                           ChooseLine(z, 1)
                           z.Btn_Calc.PerformClick()
                           Assert.Equal({"00199: 001 01 -1", "1: 001 01", "DAT", "1= 1\1\1", "2= 1\1\2",
@@ -184,10 +189,7 @@ Public Class STZTests
                           z.Menu_Formul_APPG.PerformClick()
                           ClickCell(z, 0, 2)
                           z.Menu_Formul_APPG.PerformClick()
-                          z.Menu_Formul_CalcName.Text = "доля"
-                          z.Menu_Formul_CalcFormul.Text = "00101\1\2/00101\1\1"
-                          z.Menu_Formul_CalcDec.Text = "1"
-                          z.Menu_Formul_CalcAdd.PerformClick()
+                          AddCustomLine(z, "доля", "00101\1\2/00101\1\1")
                           ' The custom line's prior-year line goes with it, not the equal one of the first cell.
                           z.List_Box.SelectedIndex = 3
                           z.Menu_Formul_CalcDel.PerformClick()
@@ -202,10 +204,7 @@ Public Class STZTests
         TestEnv.RunUi(Sub()
                           TestEnv.StartStat()
                           Dim z = OpenSection()
-                          z.Menu_Formul_CalcName.Text = "рост"
-                          z.Menu_Formul_CalcFormul.Text = "00199\1\2/00101\1\2"
-                          z.Menu_Formul_CalcDec.Text = "1"
-                          z.Menu_Formul_CalcAdd.PerformClick()
+                          AddCustomLine(z, "рост", "00199\1\2/00101\1\2")
                           z.Btn_Calc.PerformClick()
                       End Sub)
         Assert.Equal({"1: 001 01 -1", "2: 001 01", "DAT", "1= 1\1\2/2\1\2", "DEC", "1  1"}, Lines(Path.Combine(dir, "EXPORT", "1.PSP")))
